@@ -177,7 +177,7 @@ Public Class EditEnd
                 pLayer2 = enmLayer.Next()
 
             End While
-            ClearSelection()
+            ClearSelectionRedraw(EditLayerName)
             ' Raised once on the map after every layer has been cleared.
             CType(vMap, ISelectionEvents).SelectionChanged()
         Catch ex As Exception

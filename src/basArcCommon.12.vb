@@ -420,7 +420,7 @@ Partial Module basArcCommon
 	''' <summary>
 	''' Looks up by key, not by value. Any lookup error reads as absent.
 	''' </summary>
-	Public Function fncIsValidColKey(ByVal col As Collection, ByVal vKey) As Boolean
+	Public Function fncIsValidColKey(ByVal col As Collection, ByVal vKey As Object) As Boolean
 		Try
 			If Not col.Contains(vKey.ToString) Then
 				Return False
@@ -596,7 +596,7 @@ Partial Module basArcCommon
 	''' In-place quicksort of strKeys(l..r) by numeric value, so "9" sorts before "10". Every
 	''' element in that range must convert with CLng.
 	''' </summary>
-	Private Sub SortStrKeys(ByRef strKeys As String(), ByVal l, ByVal r)
+	Private Sub SortStrKeys(ByRef strKeys As String(), ByVal l As Long, ByVal r As Long)
 		Dim key As Long
 		Dim i As Long, j As Long
 		key = strKeys((l + r) \ 2)

@@ -383,7 +383,7 @@ Public Class frmImportSHP
                             strWhere = "from 水系マスタ Where 地整都道府県コード = " & strRiverInfo(0, 0) & " And 水系コード = " & strRiverInfo(0, 1)
                             strSuikeiInfo = Nothing
                             If 0 = GetMdb2ListInfo(MASTERMDB, strFields, strWhere, strSuikeiInfo, "") Then
-                                subMyLogWrite(strShapeFileName & ".shp は河川ツール対象レイヤーではありません。該当する水系が存在しません。", ERRLOGFaileName, True)
+                                subMyLogWrite(strShapeFileName & ".shp は河川ツール対象レイヤーではありません。該当する水系が存在しません。", strErrMsg, True)
                             Else
 
                                 ' These are system fields; the geometry is copied separately

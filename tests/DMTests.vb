@@ -1,0 +1,283 @@
+''' <summary>
+''' DM files (issues 7, 9): the readers on good and bad files; インポート (J3 mesh folders, J4 kankyo.ctl,
+''' J5 新規レイヤー追加) through frmImportGDB; エクスポート (J7) through frmExportGDB and the export→import round trip.
+''' </summary>
+Public Class DMTests
+
+    Private Shared ReadOnly SJis As Text.Encoding = Text.Encoding.GetEncoding("shift_jis")
+    Private Shared ReadOnly LayerKanriRows() As String = {"KL1001", "KL1002", "KA1003", "RP2001", "RA2002"}
+
+    ''' <summary>Writes a Shift_JIS DM file dir/name and returns its path.</summary>
+    Private Shared Function Dm(dir As String, name As String, ParamArray lines() As String) As String
+        Directory.CreateDirectory(dir)
+        File.WriteAllLines(Path.Combine(dir, name), lines, SJis)
+        Return Path.Combine(dir, name)
+    End Function
+
+    ''' <summary>The input mesh folder 533945: a line, a polygon from two arcs, a point, a 2x2 flood mesh, their attributes.</summary>
+    Private Shared Sub WriteMeshFolder(dir As String)
+        Dm(dir, "kchusin.arc", "FH,533945,kchusin.arc,4,001", "KL1001,00100001,2,0", "1000.00,2000.00", "9000.00,8000.00")
+        Dm(dir, "kchusin.atr", "FH,533945,kchusin.atr,2,001", "KL1001,00100001,1,多摩川")
+        Dm(dir, "ksuiiki.arc", "FH,533945,ksuiiki.arc,9,002", "KL1002,00200001,3,0", "2000.00,2000.00", "2000.00,4000.00", "4000.00,4000.00",
+           "KL1002,00200002,3,0", "2000.00,2000.00", "4000.00,2000.00", "4000.00,4000.00")
+        Dm(dir, "ksuiiki.pgn", "FH,533945,ksuiiki.pgn,4,003", "KA1003,00001,2,0", "00200001", "-00200002")
+        Dm(dir, "ksuiiki.atr", "FH,533945,ksuiiki.atr,2,003", "KA1003,00001,1,本川水域")
+        Dm(dir, "rkansoku.pnt", "FH,533945,rkansoku.pnt,3,004", "RP2001,00001,1,7", "5000.00,5000.00")
+        Dm(dir, "rkansoku.atr", "FH,533945,rkansoku.atr,2,004", "RP2001,00001,2,石原,8305010001")
+        Dm(dir, "rsohan.msh", "MH,533945,rsohan.msh,5,0,0,0,0,10000,10000,10000,10000,0,2,2,4,湛水深,メッシュ番号,氾濫条件,河川コード",
+           "RA2002,1,0.5,1,A,8305010001", "RA2002,2,1.5,2,B,8305010001", "RA2002,3,0,3,A,8305010001", "RA2002,4,2,4,C,8305010001")
+    End Sub
+
+    ''' <summary>A fresh install with a river geodatabase made by the create command (河川, 多摩川, .gdb); returns tmp.</summary>
+    Private Shared Function NewRiverGdb() As String
+        Dim tmp = TestEnv.NewInstall()
+        CreateGDBTests.CreateThroughForm(tmp, 1, 1, 1)
+        Return tmp
+    End Function
+
+    ''' <summary>
+    ''' Clicks インポート, picks folder through the folder button (its dialog is closed, keeping the folder), selects
+    ''' entries, runs onForm on the form and presses the import button; notes the message and presses OK; then runs
+    ''' more. Returns the messages shown.
+    ''' </summary>
+    Private Shared Function ImportThroughForm(folder As String, entries() As String, Optional onForm As Action(Of frmImportGDB) = Nothing,
+                                              Optional more As Action(Of Form) = Nothing) As List(Of String)
+        Dim msgs As New List(Of String)
+        Dim steps As New List(Of Action(Of Form)) From {
+            Sub(f)
+                Dim frm = CType(f, frmImportGDB)
+                frm.labInputFolder.Text = folder
+                frm.BeginInvoke(Sub() frm.btnFolderSelect.PerformClick())
+            End Sub,
+            Sub(d) d.Close(),
+            Sub(f)
+                Dim frm = CType(f, frmImportGDB)
+                For i = 0 To frm.lstImportFolderList.Items.Count - 1
+                    frm.lstImportFolderList.SetSelected(i, entries.Contains(CStr(frm.lstImportFolderList.Items(i))))
+                Next
+                If onForm IsNot Nothing Then onForm(frm)
+                frm.BeginInvoke(Sub() frm.btnImport.PerformClick())
+            End Sub,
+            CreateGDBTests.Ok(msgs)}
+        If more IsNot Nothing Then steps.Add(more)
+        TestEnv.RunModal(Sub() TestEnv.Host.Click("ImportGDB"), steps.ToArray())
+        Return msgs
+    End Function
+
+    ''' <summary>Clicks エクスポート, fills the form and presses エクスポート; then runs more. Returns the messages shown.</summary>
+    Private Shared Function ExportThroughForm(outDir As String, meshes As String, ParamArray more() As Action(Of Form)) As List(Of String)
+        Dim msgs As New List(Of String)
+        Dim steps As New List(Of Action(Of Form)) From {
+            Sub(f)
+                Dim frm = CType(f, frmExportGDB)
+                frm.txtOutputFolder.Text = outDir
+                frm.txtMeshCd.Text = meshes
+                frm.BeginInvoke(Sub() frm.btnExport.PerformClick())
+            End Sub,
+            CreateGDBTests.Ok(msgs)}
+        steps.AddRange(more)
+        TestEnv.RunModal(Sub() TestEnv.Host.Click("ExportGDB"), steps.ToArray())
+        Return msgs
+    End Function
+
+    ''' <summary>A feature class's rows as text: fields after OBJECTID, the shape normalized, numbers rounded to 7 places.</summary>
+    Private Shared Function Rows(gdb As String, fc As String) As List(Of String)
+        Dim reader As New NetTopologySuite.IO.WKTReader()
+        Dim result As New List(Of String)
+        For Each r As DataRow In CreateGDBTests.ReadGdb(gdb).Tables(fc).Rows
+            Dim g = reader.Read(CStr(r("Shape")))
+            g.Normalize()
+            Dim s = g.AsText() & "|" & String.Join("|", r.ItemArray.Skip(2).Select(Function(v) CStr(If(IsDBNull(v), "", v))))
+            result.Add(Text.RegularExpressions.Regex.Replace(s, "-?\d+\.\d+(E-?\d+)?", Function(m) Math.Round(Double.Parse(m.Value), 7).ToString()))
+        Next
+        result.Sort()
+        Return result
+    End Function
+
+    '----- readers -----
+
+    <Fact>
+    Public Sub ArcReaderFillsArcsWithASpareSlotAndRefusesAShortFile()
+        Dim dir = Path.Combine(Path.GetTempPath(), "dm-" & Guid.NewGuid().ToString("N"))
+        WriteMeshFolder(dir)
+        Assert.False(fncArcFileRead(Path.Combine(dir, "ksuiiki.arc")))
+        Assert.Equal(3, ptHeadArc.Length)
+        Assert.Equal("00200002|3|3|KL1002", ptHeadArc(1).sOrgNum & "|" & ptHeadArc(1).lRecCnt & "|" & ptHeadArc(1).lPosition & "|" & ptHeadArc(1).sBunruiCd)
+        Assert.Equal(6, ptHeadArc(2).lPosition)
+        Assert.Equal(4000.0, ptPointArc(5).dX)
+
+        ' the header counts more lines than the file holds; a record whose points run past the end
+        Assert.True(fncArcFileRead(Dm(dir, "bad.arc", "FH,533945,bad.arc,5,001", "KL1001,1,2,0", "1,2", "3,4")))
+        Assert.True(fncArcFileRead(Dm(dir, "bad.arc", "FH,533945,bad.arc,3,001", "KL1001,1,2,0", "1,2")))
+        Assert.Equal("00200002", ptHeadArc(1).sOrgNum)
+    End Sub
+
+    <Fact>
+    Public Sub PointReaderReadsIdAndRefusesAnUnreadableCoordinate()
+        Dim dir = Path.Combine(Path.GetTempPath(), "dm-" & Guid.NewGuid().ToString("N"))
+        WriteMeshFolder(dir)
+        Assert.False(fncPntFileRead(Path.Combine(dir, "rkansoku.pnt")))
+        Assert.Equal("00001|7|5000|5000", ptHeadPnt(0).sOrgNum & "|" & ptHeadPnt(0).lID & "|" & ptPointPnt(0).dX & "|" & ptPointPnt(0).dY)
+
+        Assert.True(fncPntFileRead(Dm(dir, "bad.pnt", "FH,533945,bad.pnt,3,004", "RP2001,00001,1,0", "5000.00;5000.00")))
+    End Sub
+
+    <Fact>
+    Public Sub PolygonReaderGivesArcNumbersPerPolygonAndRefusesAnotherHeader()
+        Dim dir = Path.Combine(Path.GetTempPath(), "dm-" & Guid.NewGuid().ToString("N"))
+        WriteMeshFolder(dir)
+        Assert.False(fncPgnFileRead(Path.Combine(dir, "ksuiiki.pgn")))
+        Assert.Equal("00001", ptHeadPgn(0).sOrgNum)
+        Assert.Equal({"00200001", "-00200002"}, ptDictionaryOfPolygonAndArcNo("00001"))
+
+        Assert.True(fncPgnFileRead(Dm(dir, "bad.pgn", "LH,533945,bad.pgn,4,003", "KA1003,00001,2,0", "00200001", "-00200002")))
+        Assert.True(fncPgnFileRead(Path.Combine(dir, "missing.pgn")))
+    End Sub
+
+    <Fact>
+    Public Sub AttributeReaderIndexesRecordsAndRefusesAWrongValueCount()
+        Dim dir = Path.Combine(Path.GetTempPath(), "dm-" & Guid.NewGuid().ToString("N"))
+        WriteMeshFolder(dir)
+        Assert.False(fncAtrFileRead(Path.Combine(dir, "rkansoku.atr")))
+        Dim i = ptHeadAtrIndex("00001")
+        Assert.Equal(2, ptHeadAtr(i).lRecCnt)
+        Assert.Equal({"石原", "8305010001"}, ptAtrMen.Skip(ptHeadAtr(i).lPosition).Take(2))
+
+        Assert.True(fncAtrFileRead(Dm(dir, "bad.atr", "FH,533945,bad.atr,2,004", "RP2001,00001,3,石原,8305010001")))
+    End Sub
+
+    <Fact>
+    Public Sub MeshReaderKeysTheCellValuesByNumberAndRefusesTooFewCells()
+        Dim dir = Path.Combine(Path.GetTempPath(), "dm-" & Guid.NewGuid().ToString("N"))
+        WriteMeshFolder(dir)
+        Assert.False(fncMeshFileRead(Path.Combine(dir, "rsohan.msh"), "533945"))
+        Assert.Equal({"1.5", "2", "B", "8305010001"}, ptAtrMen.Skip(ptHeadAtr(ptHeadAtrIndex("2")).lPosition).Take(4))
+
+        ' 1 column x 2 rows cannot hold 3 cells
+        Assert.True(fncMeshFileRead(Dm(dir, "bad.msh", "MH,533945,bad.msh,4,0,0,0,0,10000,10000,10000,10000,0,1,2,4,a,b,c,d",
+                                       "RA2002,1,0,1,A,x", "RA2002,2,0,2,A,x", "RA2002,3,0,3,A,x"), "533945"))
+    End Sub
+
+    '----- jobs -----
+
+    <Fact>
+    Public Sub ImportReadsTheMeshFolderIntoItsFeatureClassesAtThePlace()
+        Dim tmp = NewRiverGdb()
+        WriteMeshFolder(Path.Combine(tmp, "in", "533945"))
+
+        Dim msgs = ImportThroughForm(Path.Combine(tmp, "in"), {"533945"})
+
+        Assert.Equal({"インポートが終了しました。"}, msgs)
+        Dim reader As New NetTopologySuite.IO.WKTReader()
+        Dim pnt = CreateGDBTests.ReadGdb(GDBNAME).Tables("R_KANSOKU_PNT").Rows.Cast(Of DataRow).Single()
+        Dim p = reader.Read(CStr(pnt("Shape"))).Coordinate
+        Assert.Equal(139.6875, p.X, 9)
+        Assert.Equal(35.708333333, p.Y, 8)
+        Assert.Equal("7|石原|8305010001|533945", pnt("Id") & "|" & pnt("観測所名") & "|" & pnt("河川コード") & "|" & pnt("Mesh_Cd"))
+        Dim arc = CreateGDBTests.ReadGdb(GDBNAME).Tables("K_CHUSIN_ARC").Rows.Cast(Of DataRow).Single()
+        Assert.Equal("多摩川|>|533945", arc("河川名") & "|" & arc("Arrow_Id") & "|" & arc("Mesh_Cd"))
+        Dim pgn = CreateGDBTests.ReadGdb(GDBNAME).Tables("K_SUIIKI_PGN").Rows.Cast(Of DataRow).Single()
+        Dim env = reader.Read(CStr(pgn("Shape"))).EnvelopeInternal
+        Assert.Equal("139.65,35.68333,139.675,35.7|本川水域", String.Join(",", {env.MinX, env.MinY, env.MaxX, env.MaxY}.Select(Function(v) Math.Round(v, 5))) & "|" & pgn("水域名"))
+        Assert.Equal(2, Rows(GDBNAME, "K_SUIIKI_ARC").Count)
+        Dim cells = Rows(GDBNAME, "R_SOHAN_MSH")
+        Assert.Equal(4, cells.Count)
+        Assert.Contains(cells, Function(c) c.StartsWith("POLYGON ((139.6875 35.6666667, 139.6875 35.7083333, 139.75 35.7083333, 139.75 35.6666667, 139.6875 35.6666667))|0|1.5|2|B|8305010001|533945"))
+        Assert.Contains("河川図{河川中心線(KL1001),水域界(KL1002),水域(KA1003)}", CreateGDBTests.MapTree())
+    End Sub
+
+    <Fact>
+    Public Sub ImportOfKankyoCtlFillsLayerKanriAndTheGridThenTheSecondPressEnds()
+        Dim tmp = NewRiverGdb()
+        Dm(Path.Combine(tmp, "in"), "kankyo.ctl", "LH,kankyo.ctl,2", "KL1001,2010,a,b,2500,2011,c,d,2500,x")
+        Dim grid As DataGridView = Nothing, shown = ""
+
+        ' the first press shows the file in the grid; the second one ends
+        Dim msgs = ImportThroughForm(Path.Combine(tmp, "in"), {"kankyo.ctl"},
+            Sub(frm)
+                frm.btnImport.PerformClick()
+                grid = frm.dbgLayerkanri
+                shown = grid.Rows(0).Cells(0).Value & "|" & grid.Rows(0).Cells(9).Value
+            End Sub)
+
+        Assert.Equal({"インポートが終了しました。"}, msgs)
+        Assert.Equal("KL1001|x", shown)
+        Dim row = CreateGDBTests.ReadGdb(GDBNAME).Tables("LAYERKANRI").Rows.Cast(Of DataRow).Single()
+        Assert.Equal("KL1001|2010|x", row("図式分類コード") & "|" & row("原図作成年次") & "|" & row("備考"))
+    End Sub
+
+    <Fact>
+    Public Sub LayerAddMakesEmptyLayersFromTheMasterInTheirGroup()
+        NewRiverGdb()
+        Dim msgs As New List(Of String)
+
+        TestEnv.RunModal(Sub() TestEnv.Host.Click("ImportGDB"),
+            Sub(f)
+                Dim frm = CType(f, frmImportGDB)
+                frm.btnLayerAdd.PerformClick()
+                frm.cboDataset.SelectedItem = "河川図"
+                For i = 0 To frm.lstAddLayerList.Items.Count - 1
+                    frm.lstAddLayerList.SetSelected(i, CStr(frm.lstAddLayerList.Items(i)) = "水域(KA1003)")
+                Next
+                frm.BeginInvoke(Sub() frm.btnImport.PerformClick())
+            End Sub,
+            CreateGDBTests.Ok(msgs))
+
+        Assert.Equal({"インポートが終了しました。"}, msgs)
+        Assert.Contains("河川図{水域(KA1003)}", CreateGDBTests.MapTree())
+        Assert.Equal(0, CreateGDBTests.ReadGdb(GDBNAME).Tables("K_SUIIKI_PGN").Rows.Count)
+    End Sub
+
+    <Fact>
+    Public Sub ImportWithNothingSelectedSaysSo()
+        Dim tmp = NewRiverGdb()
+        WriteMeshFolder(Path.Combine(tmp, "in", "533945"))
+
+        Dim msgs = ImportThroughForm(Path.Combine(tmp, "in"), {}, more:=Sub(f) CType(f, frmImportGDB).btnCancel.PerformClick())
+
+        Assert.Equal({"ファイルまたはフォルダーが選択されていません"}, msgs)
+        Assert.Equal(0, CreateGDBTests.ReadGdb(GDBNAME).Tables("K_CHUSIN_ARC").Rows.Count)
+    End Sub
+
+    <Fact>
+    Public Sub ExportWritesTheMeshFolderAndItsImportGivesBackTheSameFeatures()
+        Dim tmp = NewRiverGdb()
+        WriteMeshFolder(Path.Combine(tmp, "in", "533945"))
+        ImportThroughForm(Path.Combine(tmp, "in"), {"533945"})
+        For Each code In LayerKanriRows
+            InsertGDBTable("LAYERKANRI", "", {"", code, "2010", "a", "b", "2500", "2011", "c", "d", "2500", ""})
+        Next
+        Dim gdbA = GDBNAME, outDir = Path.Combine(tmp, "out")
+        Directory.CreateDirectory(outDir)
+
+        Dim msgs = ExportThroughForm(outDir, "533945")
+
+        Assert.Equal({"エクスポートが終了しました。"}, msgs)
+        Assert.Equal({"LH,kankyo.ctl,6", "KL1001,2010,a,b,2500,2011,c,d,2500,"}, File.ReadAllLines(Path.Combine(outDir, "kankyo.ctl"), SJis).Take(2))
+        Dim mesh = Path.Combine(outDir, "533945")
+        Assert.Equal({"533945.txt", "kchusin.arc", "kchusin.atr", "kchusin.nod", "kchusin.tie", "ksuiiki.arc", "ksuiiki.atr", "ksuiiki.pgn", "rkansoku.atr", "rkansoku.pnt", "rsohan.msh"},
+                     Directory.GetFiles(mesh).Select(Function(f) Path.GetFileName(f)).OrderBy(Function(f) f, StringComparer.Ordinal))
+        Assert.Equal({"FH,533945,rkansoku.pnt,3,004", "RP2001,00001,1,7", "5000.00,5000.00"}, File.ReadAllLines(Path.Combine(mesh, "rkansoku.pnt"), SJis))
+        Assert.Equal({"FH,533945,ksuiiki.pgn,4,003", "KA1003,00001,2,0"}, File.ReadAllLines(Path.Combine(mesh, "ksuiiki.pgn"), SJis).Take(2))
+        Assert.Contains("ksuiiki.pgn", File.ReadAllLines(Path.Combine(mesh, "533945.txt"), SJis))
+
+        Dim tmpB = NewRiverGdb()
+        Dim msgsB = ImportThroughForm(outDir, {"533945"})
+
+        Assert.Equal({"インポートが終了しました。"}, msgsB)
+        For Each fc In {"K_CHUSIN_ARC", "K_SUIIKI_ARC", "K_SUIIKI_PGN", "R_KANSOKU_PNT", "R_SOHAN_MSH"}
+            Assert.Equal(Rows(gdbA, fc), Rows(GDBNAME, fc))
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub ExportRefusesAMeshCodeThatIsNotSixDigits()
+        Dim tmp = NewRiverGdb()
+        InsertGDBTable("LAYERKANRI", "", {"", "KL1001"})
+
+        Dim msgs = ExportThroughForm(tmp, "533945,53394", Sub(f) CType(f, frmExportGDB).btnCancel.PerformClick())
+
+        Assert.Equal({"２次メッシュコードは6桁の数字をカンマで区切って入力してください。"}, msgs)
+        Assert.False(File.Exists(Path.Combine(tmp, "kankyo.ctl")))
+    End Sub
+End Class

@@ -1,0 +1,77 @@
+''' <summary>J8 動作設定 (issue 4): the ConverterSetting command and frmIniSetting; cIni against an ini file.</summary>
+Public Class SettingsTests
+
+    ''' <summary>Clicks the command and runs onForm on the settings form; returns the values it showed.</summary>
+    Private Shared Function OpenSettings(onForm As Action(Of frmIniSetting)) As String
+        Dim shown = ""
+        TestEnv.RunModal(Sub() TestEnv.Host.Click("ConverterSetting"),
+                         Sub(f)
+                             Dim s = CType(f, frmIniSetting)
+                             shown = String.Join(",", s.nudArrowSize.Value, s.nudDMOut.Value, s.chkMeshFolderName.Checked, s.chkMeshBorderCut.Checked, s.chkErrlog.Checked, s.chkEditTipText.Checked)
+                             onForm(s)
+                         End Sub)
+        Return shown
+    End Function
+
+    <Fact>
+    Public Sub SettingsShowTheIniAndOkSavesThemWhileCancelSavesNothing()
+        Dim tmp = TestEnv.NewInstall()
+        Dim ini = Path.Combine(tmp, "appdata", "SoldaDor", "OBVOZOArcGISRiverCensus", "RiverCensus.ini")
+        Try
+            Dim first = OpenSettings(Sub(s)
+                                         s.nudArrowSize.Value = 5
+                                         s.chkErrlog.Checked = True
+                                         s.btnOK.PerformClick()
+                                     End Sub)
+
+            Assert.Equal("3,2,False,False,False,False", first)
+            Assert.Equal({"[View]", "ArrowSize=5", "DMOut=2", "MeshFolderName=False", "MeshBorderCut=False", "Errlog=True", "EditTipText=False"}, File.ReadAllLines(ini))
+            Assert.Equal(5L, gvlArrowHyoujiSize)
+            Dim saved = File.ReadAllText(ini)
+            Dim second = OpenSettings(Sub(s)
+                                          s.nudArrowSize.Value = 9
+                                          s.chkErrlog.Checked = False
+                                          s.btnCancel.PerformClick()
+                                      End Sub)
+            Assert.Equal("5,2,False,False,True,False", second)
+            Assert.Equal(saved, File.ReadAllText(ini))
+            Assert.Equal(5L, gvlArrowHyoujiSize)
+        Finally
+            gLogDMChk = False
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub SettingsWithoutInstallFolderShowTheMessageAndNoForm()
+        TestEnv.NewInstall()
+        Microsoft.Win32.Registry.LocalMachine.DeleteSubKeyTree("SOFTWARE\ESRI\RiverCensus")
+        Dim msgs As New List(Of String)
+
+        TestEnv.RunModal(Sub() TestEnv.Host.Click("ConverterSetting"), Sub(m)
+                                                                         msgs.Add(TestEnv.MessageText(m))
+                                                                         TestEnv.Click(m, "OK")
+                                                                     End Sub)
+
+        Assert.Equal({"ファイルパスが取得できませんでした。"}, msgs)
+        Assert.Equal("", BasePath2)
+        Assert.False(Application.OpenForms.OfType(Of frmIniSetting)().Any())
+    End Sub
+
+    <Fact>
+    Public Sub IniFileGivesDefaultsCreatesTheFileAndReplacesValuesInPlace()
+        Dim dir = Path.Combine(Path.GetTempPath(), "rc-ini-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(dir)
+        Dim ini As New cIni(dir & "\settings.ini")      ' the code's paths end in backslashes
+
+        Assert.Equal("3", ini.GetIniString("View", "ArrowSize", "3"))
+        Assert.False(File.Exists(Path.Combine(dir, "settings.ini")))
+        Assert.True(ini.SetiniString("View", "ArrowSize", "5"))
+        Assert.True(ini.SetiniString("View", "DMOut", "2"))
+        Assert.True(ini.SetiniString("Other", "ArrowSize", "7"))
+        Assert.True(ini.SetiniString("View", "ArrowSize", "6"))
+
+        Assert.Equal({"[View]", "ArrowSize=6", "DMOut=2", "[Other]", "ArrowSize=7"}, File.ReadAllLines(Path.Combine(dir, "settings.ini")))
+        Assert.Equal("6|2|7", ini.GetIniString("view", "arrowsize", "0") & "|" & ini.GetIniString("View", "DMOut", "0") & "|" & ini.GetIniString("Other", "ArrowSize", "0"))
+        Assert.Equal("0|x", ini.GetIniString("View", "Errlog", "0") & "|" & ini.GetIniString("None", "DMOut", "x"))
+    End Sub
+End Class

@@ -1,0 +1,148 @@
+Imports System.Reflection
+Imports OBVOZO.ArcGIS.RiverCensus
+Imports ESRI.ArcGIS.Editor
+Imports ESRI.ArcGIS.esriSystem
+
+' One add-in host per test process and shared globals: the tests run one at a time.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+''' <summary>
+''' Shared test helpers: the ArcMap stand-in host (loaded once; the add-in reads its hook once), a
+''' fresh install per test, and a driver for modal dialogs.
+''' </summary>
+Public Module TestEnv
+    Private mHost As Global.ArcMap.AddInHost
+    Private mRoot As String
+
+    ''' <summary>The repository folder (the one holding src/Config.esaddinx).</summary>
+    Public ReadOnly Property RepoRoot As String
+        Get
+            If mRoot Is Nothing Then
+                Dim d = Path.GetDirectoryName(GetType(TestEnv).Assembly.Location)
+                Do Until d Is Nothing OrElse File.Exists(Path.Combine(d, "src", "Config.esaddinx"))
+                    d = Path.GetDirectoryName(d)
+                Loop
+                mRoot = If(d, throwNoRoot())
+            End If
+            Return mRoot
+        End Get
+    End Property
+
+    Private Function throwNoRoot() As String
+        Throw New InvalidOperationException("src/Config.esaddinx not found above the test assembly")
+    End Function
+
+    ''' <summary>The shared host: application, document and editor with the add-in loaded.</summary>
+    Public ReadOnly Property Host As Global.ArcMap.AddInHost
+        Get
+            If mHost Is Nothing Then
+                ' Mono reads the machine registry folder at its first registry access.
+                If String.IsNullOrEmpty(Environment.GetEnvironmentVariable("MONO_REGISTRY_PATH")) Then
+                    Environment.SetEnvironmentVariable("MONO_REGISTRY_PATH", Path.Combine(Path.GetTempPath(), "rc-registry-" & Process.GetCurrentProcess().Id))
+                End If
+                mHost = Global.ArcMap.AddInHost.Load(Path.Combine(RepoRoot, "src", "Config.esaddinx"), GetType(ExportGDB).Assembly.Location)
+            End If
+            Return mHost
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' A fresh install: a temp folder with a copy of src/SoldaDor under tmp/src/, the registry's
+    ''' InstallDir = tmp/src/, %APPDATA% = tmp/appdata (XDG_CONFIG_HOME), no edit session, an empty
+    ''' map and the add-in's settings globals cleared. Returns tmp.
+    ''' </summary>
+    Public Function NewInstall() As String
+        Dim h = Host
+        Dim tmp = Path.Combine(Path.GetTempPath(), "rc-test-" & Guid.NewGuid().ToString("N").Substring(0, 8))
+        CopyDir(Path.Combine(RepoRoot, "src", "SoldaDor"), Path.Combine(tmp, "src", "SoldaDor"))
+        Using k = Microsoft.Win32.Registry.LocalMachine.CreateSubKey("SOFTWARE\ESRI\RiverCensus")
+            k.SetValue("InstallDir", Path.Combine(tmp, "src") & "/")
+        End Using
+        Directory.CreateDirectory(Path.Combine(tmp, "appdata"))
+        Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", Path.Combine(tmp, "appdata"))
+        Dim app As ESRI.ArcGIS.Framework.IApplication = h.Application, uid As New UIDClass
+        uid.Value = "esriEditor.Editor"
+        Dim ed = TryCast(app.FindExtensionByCLSID(uid), ESRI.ArcGIS.Editor.Editor)
+        If ed IsNot Nothing AndAlso ed.EditState <> esriEditState.esriStateNotEditing Then ed.StopEditing(False)
+        CType(app.Document, ESRI.ArcGIS.ArcMapUI.MxDocument).NewMap()
+        GDBNAME = "" : MASTERMDB = "" : MASTERGDB = "" : BasePath = "" : BasePath2 = "" : gDir = "" : NewOld = ""
+        KUBUN = "" : VER = "" : SOKUCHIKEI = 0
+        EditLayerName = "" : EditFeatureClassName = "" : EditCommand = "" : MeshMakeNumber = ""
+        Return tmp
+    End Function
+
+    Private Sub CopyDir(src As String, dst As String)
+        Directory.CreateDirectory(dst)
+        For Each f In Directory.GetFiles(src)
+            File.Copy(f, Path.Combine(dst, Path.GetFileName(f)), True)
+        Next
+        For Each d In Directory.GetDirectories(src)
+            CopyDir(d, Path.Combine(dst, Path.GetFileName(d)))
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' Runs action (which opens modal dialogs) and drives them: a WinForms timer takes the newest
+    ''' visible form of Application.OpenForms (Mono's MsgBox is one) and runs the next step on it.
+    ''' A step runs only on a form other than the one the previous step ran on, so it waits for the
+    ''' form that step opened: put everything done on one form into one step. A step that throws,
+    ''' or a form left without a step for 30 s, fails the call after closing the open forms; so do
+    ''' steps that never ran.
+    ''' </summary>
+    Public Sub RunModal(action As Action, ParamArray steps() As Action(Of Form))
+        Dim pending As New Queue(Of Action(Of Form))(steps)
+        Dim last As Form = Nothing, failure As Exception = Nothing, since = DateTime.Now
+        Dim t As New System.Windows.Forms.Timer With {.Interval = 50}
+        AddHandler t.Tick,
+            Sub()
+                Dim f = Application.OpenForms.Cast(Of Form)().LastOrDefault(Function(x) x.Visible)
+                If f Is Nothing Then Return
+                If failure IsNot Nothing Then f.Close() : Return
+                If f Is last OrElse pending.Count = 0 Then
+                    If (DateTime.Now - since).TotalSeconds > 30 Then
+                        failure = New TimeoutException("no dialog step for " & f.GetType().Name & " """ & MessageText(f) & """")
+                        f.Close()
+                    End If
+                    Return
+                End If
+                last = f : since = DateTime.Now
+                Try
+                    pending.Dequeue()(f)
+                Catch ex As Exception
+                    failure = ex
+                    f.Close()
+                End Try
+            End Sub
+        t.Start()
+        Try
+            action()
+        Finally
+            t.Stop() : t.Dispose()
+        End Try
+        If failure IsNot Nothing Then Throw New Exception("dialog step failed: " & failure.Message, failure)
+        If pending.Count > 0 Then Throw New Exception(pending.Count & " dialog step(s) never ran")
+    End Sub
+
+    ''' <summary>The message of a MsgBox form (Mono draws it from a private field), else the form's title.</summary>
+    Public Function MessageText(f As Form) As String
+        Dim fi = f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
+        Return If(fi IsNot Nothing, CStr(fi.GetValue(f)), f.Text)
+    End Function
+
+    ''' <summary>The control named name (or, for MsgBox buttons, with that text) anywhere on the form.</summary>
+    Public Function Find(Of T As Control)(parent As Control, name As String) As T
+        For Each c As Control In parent.Controls
+            If TypeOf c Is T AndAlso (c.Name = name OrElse (c.Name = "" AndAlso c.Text = name)) Then Return CType(c, T)
+            Dim r = Find(Of T)(c, name)
+            If r IsNot Nothing Then Return r
+        Next
+        Return Nothing
+    End Function
+
+    ''' <summary>Clicks the button named (or, on a MsgBox, labelled) name: "OK", "Yes", "No", "Cancel".</summary>
+    Public Sub Click(f As Form, name As String)
+        Dim b = Find(Of Button)(f, name)
+        If b Is Nothing Then Throw New InvalidOperationException("no button " & name & " on " & f.GetType().Name)
+        b.PerformClick()
+    End Sub
+End Module
