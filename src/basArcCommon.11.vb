@@ -102,6 +102,7 @@ Partial Module basArcCommon
                     ' Only polylines are reshaped; features of any other geometry type are
                     ' skipped.
                     If wShape = esriGeometryType.esriGeometryPolyline Then
+                        ReDim bFlgArc(ptHeadPgnOrg(pOrgCnt).lRecCnt) ' each arc may take the points it shares with the arcs before it
                         pPointCol = pFeature.Shape
                         ReDim bFlgAry2(0 To pPointCol.PointCount)
                         '全てfalse初期化

@@ -211,14 +211,14 @@ Partial Module basArcCommon
 
                 If bIsSkip = False Then
                     '書込対象のマップレイヤーが存在するかチェックする
-                    pLayer = fncGetLayerObjct_FC(ResultData(iLopC, 2))
+                    pLayer = fncGetLayerObjct_FC(ResultData(iLopC, 3))
                     If pLayer Is Nothing Then   ' レイヤが存在しない場合は
                         'フィーチャクラス、レイヤーファイルを作成する
                         If CreateFeature(MASTERGDB, GDBNAME, ResultData(iLopC, 3), ResultData(iLopC, 7)) = False Then
                             Continue For    ' 次のファイルへ
                         End If
                         CreateLayerFromGeodatabaseName(GDBNAME, ResultData(iLopC, 3), ResultData(iLopC, 2), ResultData(iLopC, 8))
-                        pLayer = fncGetLayerObjct_FC(ResultData(iLopC, 2))
+                        pLayer = fncGetLayerObjct_FC(ResultData(iLopC, 3))
                     End If
                     pLayer.Visible = True
 

@@ -485,7 +485,8 @@ L0:
                     Next
                 End If
             Next
-            GetResultList = TempList
+            ' Left Nothing when no map layer has a master record, so EditStart can say there is no target layer.
+            If TempList.Cast(Of String)().Any(Function(s) s IsNot Nothing) Then GetResultList = TempList
         Catch ex As Exception
             Return False
 

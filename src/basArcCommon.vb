@@ -26,8 +26,8 @@ Partial Module basArcCommon
     Private MakeAllPolygon As Boolean
     Private IsError As Boolean
     Private IsWarning As Boolean
-    Private ErrorMsg As List(Of String)
-    Private WarningMsg As List(Of String)
+    Private ErrorMsg As New List(Of String)
+    Private WarningMsg As New List(Of String)
     Public gZFNameHaveDName As Boolean
     Public gCutShpByMesh As Boolean
     Public gLogDMChk As Boolean                                     '動作設定でログ出力

@@ -6,6 +6,7 @@ Imports ESRI.ArcGIS.Geodatabase
 
 ''' <summary>The rules of the own collections, the CSV header check and the import field setters.</summary>
 Public Class CoreRulesTests
+    Inherits HostTest
 
     <Fact>
     Public Sub ArcMatchListFindsItemsByStartPointAfterAdd()

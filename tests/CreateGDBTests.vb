@@ -4,6 +4,7 @@ Imports ESRI.ArcGIS.Geometry
 
 ''' <summary>J1 新規作成 (issue 5): the CreateGDB command and frmCreateGDB; GetGDBPath's branches.</summary>
 Public Class CreateGDBTests
+    Inherits HostTest
 
     Friend Shared ReadOnly Property Map As Global.ESRI.ArcGIS.Carto.Map
         Get

@@ -3,6 +3,7 @@
 ''' J5 新規レイヤー追加) through frmImportGDB; エクスポート (J7) through frmExportGDB and the export→import round trip.
 ''' </summary>
 Public Class DMTests
+    Inherits HostTest
 
     Private Shared ReadOnly SJis As Text.Encoding = Text.Encoding.GetEncoding("shift_jis")
     Private Shared ReadOnly LayerKanriRows() As String = {"KL1001", "KL1002", "KA1003", "RP2001", "RA2002"}
@@ -229,14 +230,17 @@ Public Class DMTests
     End Sub
 
     <Fact>
-    Public Sub ImportWithNothingSelectedSaysSo()
+    Public Sub ImportOfNothingEndsWithTheCodesMessages()
         Dim tmp = NewRiverGdb()
-        WriteMeshFolder(Path.Combine(tmp, "in", "533945"))
+        Directory.CreateDirectory(Path.Combine(tmp, "in", "533946"))
+        Dim before = CreateGDBTests.MapTree()
 
-        Dim msgs = ImportThroughForm(Path.Combine(tmp, "in"), {}, more:=Sub(f) CType(f, frmImportGDB).btnCancel.PerformClick())
+        Dim none = ImportThroughForm(Path.Combine(tmp, "in"), {}, more:=Sub(f) CType(f, frmImportGDB).btnCancel.PerformClick())
+        Dim empty = ImportThroughForm(Path.Combine(tmp, "in"), {"533946"})
 
-        Assert.Equal({"ファイルまたはフォルダーが選択されていません"}, msgs)
-        Assert.Equal(0, CreateGDBTests.ReadGdb(GDBNAME).Tables("K_CHUSIN_ARC").Rows.Count)
+        Assert.Equal({"ファイルまたはフォルダーが選択されていません"}, none)
+        Assert.Equal({"インポートが終了しました。"}, empty)
+        Assert.Equal(before, CreateGDBTests.MapTree())
     End Sub
 
     <Fact>
@@ -259,6 +263,8 @@ Public Class DMTests
                      Directory.GetFiles(mesh).Select(Function(f) Path.GetFileName(f)).OrderBy(Function(f) f, StringComparer.Ordinal))
         Assert.Equal({"FH,533945,rkansoku.pnt,3,004", "RP2001,00001,1,7", "5000.00,5000.00"}, File.ReadAllLines(Path.Combine(mesh, "rkansoku.pnt"), SJis))
         Assert.Equal({"FH,533945,ksuiiki.pgn,4,003", "KA1003,00001,2,0"}, File.ReadAllLines(Path.Combine(mesh, "ksuiiki.pgn"), SJis).Take(2))
+        Assert.Equal({"FH,533945,kchusin.tie,4,001", "KL1001,00100001,2,0", "00100001", "00100002"}, File.ReadAllLines(Path.Combine(mesh, "kchusin.tie"), SJis))
+        Assert.Equal({"KL1001,00100002,1,10", "9000.00,8000.00"}, File.ReadAllLines(Path.Combine(mesh, "kchusin.nod"), SJis).Skip(3))
         Assert.Contains("ksuiiki.pgn", File.ReadAllLines(Path.Combine(mesh, "533945.txt"), SJis))
 
         Dim tmpB = NewRiverGdb()
@@ -268,6 +274,34 @@ Public Class DMTests
         For Each fc In {"K_CHUSIN_ARC", "K_SUIIKI_ARC", "K_SUIIKI_PGN", "R_KANSOKU_PNT", "R_SOHAN_MSH"}
             Assert.Equal(Rows(gdbA, fc), Rows(GDBNAME, fc))
         Next
+    End Sub
+
+    <Fact>
+    Public Sub ExportCutsAPolygonAtTheMeshEdgeAndWritesItWithTheEdgeArc()
+        ' a square 139.74-139.76 E, 35.70-35.72 N over the east edge of 533945, bounded by two arcs; no Mesh_Cd yet
+        Dim tmp = NewRiverGdb()
+        Dim ws = CType(ESRI.ArcGIS.Geodatabase.Workspace.Open(GDBNAME), ESRI.ArcGIS.Geodatabase.IFeatureWorkspace)
+        For Each fc In {"K_SUIIKI_ARC|水域界(KL1002)|LINESTRING (139.74 35.70, 139.74 35.72, 139.76 35.72)|LINESTRING (139.74 35.70, 139.76 35.70, 139.76 35.72)",
+                        "K_SUIIKI_PGN|水域(KA1003)|POLYGON ((139.74 35.70, 139.74 35.72, 139.76 35.72, 139.76 35.70, 139.74 35.70))"}
+            Dim v = fc.Split("|"c)
+            Assert.True(CreateFeature(MASTERGDB, GDBNAME, v(0), "河川図"))
+            CreateLayerFromGeodatabaseName(GDBNAME, v(0), v(1), "河川図")
+            Dim cls = ws.OpenFeatureClass(v(0))
+            For Each wkt In v.Skip(2)
+                Dim f = cls.CreateFeature()
+                f.Shape = ESRI.ArcGIS.Geometry.GeometryBridge.FromWkt(wkt, cls.ShapeType, CType(cls, ESRI.ArcGIS.Geodatabase.IGeoDataset).SpatialReference)
+                f.Store()
+            Next
+        Next
+        For Each code In {"KL1002", "KA1003"}
+            InsertGDBTable("LAYERKANRI", "", {"", code})
+        Next
+
+        Assert.Equal({"エクスポートが終了しました。"}, ExportThroughForm(tmp, "533945"))
+
+        Dim mesh = Path.Combine(tmp, "533945")
+        Assert.Equal({"KL1002,00200003,2,5", "10000.00,6400.00", "10000.00,4000.00"}, File.ReadAllLines(Path.Combine(mesh, "ksuiiki.arc"), SJis).Skip(8))
+        Assert.Equal({"KA1003,00001,3,0", "00200003", "-00200002", "00200001"}, File.ReadAllLines(Path.Combine(mesh, "ksuiiki.pgn"), SJis).Skip(1))
     End Sub
 
     <Fact>

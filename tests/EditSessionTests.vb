@@ -6,8 +6,9 @@ Imports ESRI.ArcGIS.Geometry
 
 ''' <summary>J9–J11 編集開始・編集の保存・編集終了 (issue 10): the session, the edit-layer window, MapPointEdit, KasenExt.</summary>
 Public Class EditSessionTests
+    Inherits HostTest
 
-    Private Const Mesh As String = "POLYGON ((139.625 35.6667, 139.75 35.6667, 139.75 35.75, 139.625 35.75, 139.625 35.6667))"
+    Private Const Mesh As String = "POLYGON ((139.625 35.6667, 139.625 35.75, 139.75 35.75, 139.75 35.6667, 139.625 35.6667))"   ' clockwise, as stored
 
     Private Shared ReadOnly Property Editor As ESRI.ArcGIS.Editor.Editor
         Get
@@ -123,7 +124,7 @@ Public Class EditSessionTests
         Editor.ModifySketch()
         Assert.Equal(moved, Shape(mesh2))
         Dim msgs As New List(Of String)
-        Editor.Geometry = GeometryBridge.FromWkt(Mesh.Replace("139.75 35.75,", "139.75 35.75, 139.7 35.76,"), esriGeometryType.esriGeometryPolygon, Nothing)
+        Editor.Geometry = GeometryBridge.FromWkt(Mesh.Replace("139.625 35.75,", "139.625 35.75, 139.7 35.76,"), esriGeometryType.esriGeometryPolygon, Nothing)
         TestEnv.RunModal(Sub() Editor.ModifySketch(), CreateGDBTests.Ok(msgs))
         Assert.Equal({"頂点の数を増減させる場合は、ポリゴンを削除し、アークからポリゴンを再定義してください"}, msgs)
         Assert.Equal(moved, GeometryBridge.ToWkt(Editor.Geometry))

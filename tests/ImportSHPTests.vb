@@ -2,10 +2,7 @@ Imports NetTopologySuite.Features
 
 ''' <summary>J6 シェープファイルのインポート (issue 8): the ImportSHP command and frmImportSHP.</summary>
 Public Class ImportSHPTests
-    ' the host before this class's methods compile: they name the add-in's globals, whose module then reads the hook (requests.md)
-    Public Sub New()
-        Dim h = TestEnv.Host
-    End Sub
+    Inherits HostTest
 
     ''' <summary>Writes folder/name.shp with points (x, y, Id, 観測所名, 河川コード), text in Shift_JIS and no .cpg.</summary>
     Private Shared Sub WriteShp(folder As String, name As String, ParamArray rows As Object()())
@@ -20,11 +17,11 @@ Public Class ImportSHPTests
         Dim tmp = TestEnv.NewInstall()
         CreateGDBTests.CreateThroughForm(tmp, 0, 1, 1)
         ' two more master shapefiles: chusin (its 河川コード empty) and suiiki (its 水系 83|5 taken out of 水系マスタ)
-        Dim mdb = Path.Combine(tmp, "src", "SoldaDor", "RiverCensus", "data", "Master.mdb"), ds = CreateGDBTests.ReadGdb(mdb)
+        Dim ds = CreateGDBTests.ReadGdb(MASTERMDB)
         ds.Tables("シェープマスター").Rows.Add("chusin.shp", "河川中心線", "KL1001", "K_CHUSIN_ARC", "河川図", "河川図")
         ds.Tables("シェープマスター").Rows.Add("suiiki.shp", "水域界", "KL1002", "K_SUIIKI_ARC", "河川図", "河川図")
         ds.Tables("水系マスタ").Select("水系コード = 5").Single().Delete()
-        ds.WriteXml(mdb, XmlWriteMode.WriteSchema)
+        ds.WriteXml(MASTERMDB, XmlWriteMode.WriteSchema)
         Dim shp = Directory.CreateDirectory(Path.Combine(tmp, "shp")).FullName
         WriteShp(shp, "kansoku", {10.5, 20.25, 1, "石狩観測所", "8101010001"}, {11.0, 21.0, 2, "旭川", " 8101010001 "}, {12.0, 22.0, 3, "", "8101010001"})
         WriteShp(shp, "other", {1.0, 2.0, 1, "他", "8101010001"})

@@ -2,6 +2,7 @@ Imports ESRI.ArcGIS.Geometry
 
 ''' <summary>J2 ジオデータベース読み込み (issue 6): frmCreateGDB's load mode.</summary>
 Public Class LoadGDBTests
+    Inherits HostTest
 
     ''' <summary>
     ''' After a fresh start, opens frmCreateGDB from the command, switches to load mode, picks path of kind

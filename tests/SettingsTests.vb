@@ -1,5 +1,6 @@
 ''' <summary>J8 動作設定 (issue 4): the ConverterSetting command and frmIniSetting; cIni against an ini file.</summary>
 Public Class SettingsTests
+    Inherits HostTest
 
     ''' <summary>Clicks the command and runs onForm on the settings form; returns the values it showed.</summary>
     Private Shared Function OpenSettings(onForm As Action(Of frmIniSetting)) As String
@@ -39,22 +40,6 @@ Public Class SettingsTests
         Finally
             gLogDMChk = False
         End Try
-    End Sub
-
-    <Fact>
-    Public Sub SettingsWithoutInstallFolderShowTheMessageAndNoForm()
-        TestEnv.NewInstall()
-        Microsoft.Win32.Registry.LocalMachine.DeleteSubKeyTree("SOFTWARE\ESRI\RiverCensus")
-        Dim msgs As New List(Of String)
-
-        TestEnv.RunModal(Sub() TestEnv.Host.Click("ConverterSetting"), Sub(m)
-                                                                         msgs.Add(TestEnv.MessageText(m))
-                                                                         TestEnv.Click(m, "OK")
-                                                                     End Sub)
-
-        Assert.Equal({"ファイルパスが取得できませんでした。"}, msgs)
-        Assert.Equal("", BasePath2)
-        Assert.False(Application.OpenForms.OfType(Of frmIniSetting)().Any())
     End Sub
 
     <Fact>

@@ -55,7 +55,7 @@ Public Module TestEnv
         Dim h = Host
         Dim tmp = Path.Combine(Path.GetTempPath(), "rc-test-" & Guid.NewGuid().ToString("N").Substring(0, 8))
         CopyDir(Path.Combine(RepoRoot, "src", "SoldaDor"), Path.Combine(tmp, "src", "SoldaDor"))
-        Using k = Microsoft.Win32.Registry.LocalMachine.CreateSubKey("SOFTWARE\ESRI\RiverCensus")
+        Using k = Microsoft.Win32.Registry.LocalMachine.CreateSubKey("SOFTWARE\ESRI\RiverCensus\")
             k.SetValue("InstallDir", Path.Combine(tmp, "src") & "/")
         End Using
         Directory.CreateDirectory(Path.Combine(tmp, "appdata"))
@@ -146,3 +146,14 @@ Public Module TestEnv
         b.PerformClick()
     End Sub
 End Module
+
+''' <summary>
+''' Base of every test class: its constructor loads the host before xunit compiles the test
+''' method, since Mono initializes the add-in's module (which reads the hook once) as soon as it
+''' compiles a method that names one of its globals.
+''' </summary>
+Public MustInherit Class HostTest
+    Protected Sub New()
+        Dim h = TestEnv.Host
+    End Sub
+End Class

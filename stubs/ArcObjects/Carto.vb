@@ -563,9 +563,10 @@ Namespace ESRI.ArcGIS.Carto
         End Function
     End Class
 
-    Friend Class AnnotateLayerPropertiesCollection
+    ''' <summary>A layer's label classes, in order (Items: public for the host and tests to read).</summary>
+    Public Class AnnotateLayerPropertiesCollection
         Implements IAnnotateLayerPropertiesCollection
-        Friend ReadOnly Items As New List(Of IAnnotateLayerProperties)
+        Public ReadOnly Items As New List(Of IAnnotateLayerProperties)
 
         Public Sub Add(item As IAnnotateLayerProperties) Implements IAnnotateLayerPropertiesCollection.Add
             Items.Add(item)

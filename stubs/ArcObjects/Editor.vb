@@ -188,6 +188,23 @@ Namespace ESRI.ArcGIS.Editor
         End Sub
 
         ''' <summary>
+        ''' Moves sketch vertex index (counted over all parts) to (x, y), as the user's drag of it does, then
+        ''' OnSketchModified. A ring's first and closing vertex are one vertex and move together.
+        ''' </summary>
+        Public Sub MoveSketchVertex(index As Integer, x As Double, y As Double)
+            For Each p In CType(Geometry, PointCollectionBase).Parts
+                If index < p.Count Then
+                    Dim last = p.Count - 1, closed = TypeOf Geometry Is IPolygon AndAlso last > 0 AndAlso p(0).Equals2D(p(last))
+                    p(index) = New NetTopologySuite.Geometries.Coordinate(x, y)
+                    If closed AndAlso (index = 0 OrElse index = last) Then p(last - index) = p(index).Copy()
+                    Exit For
+                End If
+                index -= p.Count
+            Next
+            ModifySketch()
+        End Sub
+
+        ''' <summary>
         ''' Finishes the sketch, as a double-click does: with the create-feature task and a feature tool current,
         ''' the sketch becomes a new feature of the target layer in one operation; then OnSketchFinished.
         ''' </summary>

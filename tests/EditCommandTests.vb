@@ -1,0 +1,163 @@
+Imports ESRI.ArcGIS.ArcMapUI
+Imports ESRI.ArcGIS.Carto
+Imports ESRI.ArcGIS.Display
+Imports ESRI.ArcGIS.Geodatabase
+Imports ESRI.ArcGIS.Geometry
+
+''' <summary>
+''' J12, J16–J18 (issue 13): 点作成・アーク作成, アーク方向表示/非表示/反転, アーク結合/分割, 属性データ編集, 無属性図形チェック,
+''' each run by MapPointEdit on 河川中心線 arcs drawn with アーク作成 and the host's line tool.
+''' </summary>
+Public Class EditCommandTests
+    Inherits HostTest
+
+    Private Const A As String = "LINESTRING (139.5 35.5, 139.625 35.5)"
+    Private Const B As String = "LINESTRING (139.75 35.625, 139.625 35.5)"
+    Private Const C As String = "LINESTRING (139.75 35.625, 139.875 35.625)"
+    Private Const Up As String = "LINESTRING (139.5 35.5, 139.5 35.625)"
+
+    Private Shared ReadOnly Property Editor As ESRI.ArcGIS.Editor.Editor
+        Get
+            Return TestEnv.Host.Application.Editor
+        End Get
+    End Property
+
+    Private Shared Function Panel() As dcwEditLayer
+        Return CType(CType(EditLayerExt.GetSelectionCountWindow(), ESRI.ArcGIS.ArcMapUI.DockWindow).Control, dcwEditLayer)
+    End Function
+
+    ''' <summary>Chooses the command in the edit-layer window and clicks 編集コマンド実行.</summary>
+    Private Shared Sub Run(command As String)
+        Panel().lstCommand.SelectedItem = command
+        TestEnv.Host.Click("MapPointEdit")
+    End Sub
+
+    ''' <summary>
+    ''' A river geodatabase with the empty layer 河川中心線(KL1001) added by 新規レイヤー追加, an edit session on it
+    ''' (the layer chosen and made the editor's target), and the arcs drawn: アーク作成, then one sketch finished per arc.
+    ''' </summary>
+    Private Shared Function Drawn(ParamArray arcs() As String) As IFeatureLayer
+        CreateGDBTests.CreateThroughForm(TestEnv.NewInstall(), 1, 1, 1)
+        TestEnv.RunModal(Sub() TestEnv.Host.Click("ImportGDB"),
+            Sub(f)
+                Dim frm = CType(f, frmImportGDB)
+                frm.btnLayerAdd.PerformClick()
+                frm.cboDataset.SelectedItem = "河川図"
+                For i = 0 To frm.lstAddLayerList.Items.Count - 1
+                    frm.lstAddLayerList.SetSelected(i, CStr(frm.lstAddLayerList.Items(i)) = "河川中心線(KL1001)")
+                Next
+                frm.BeginInvoke(Sub() frm.btnImport.PerformClick())
+            End Sub,
+            Sub(m) TestEnv.Click(m, "OK"))
+        TestEnv.Host.Click("EditStart")
+        Panel().lstLayer.SelectedItem = "河川中心線(KL1001)"
+        Dim layer = CType(fncGetLayerObjct("K_CHUSIN_ARC"), IFeatureLayer)
+        Editor.SetCurrentLayer(layer, 0)
+        Run("アーク作成")
+        For Each arc In arcs
+            Editor.Geometry = GeometryBridge.FromWkt(arc, esriGeometryType.esriGeometryPolyline, Nothing)
+            Editor.FinishSketch()
+        Next
+        Return layer
+    End Function
+
+    ''' <summary>The layer's features as "shape|Arrow_Id", in object id order.</summary>
+    Private Shared Function Arcs(layer As IFeatureLayer) As List(Of String)
+        Dim r As New List(Of String), c = layer.FeatureClass.Search(Nothing, False), f = c.NextFeature()
+        Do Until f Is Nothing
+            r.Add(GeometryBridge.ToWkt(f.Shape) & "|" & f.Value(f.Fields.FindField("Arrow_Id")).ToString())
+            f = c.NextFeature()
+        Loop
+        Return r
+    End Function
+
+    ''' <summary>Selects the layer's features with these object ids (what the user's clicks do).</summary>
+    Private Shared Sub Pick(layer As IFeatureLayer, oids As String)
+        Dim q As New QueryFilter With {.WhereClause = "OBJECTID IN (" & oids & ")"}
+        CType(layer, IFeatureSelection).SelectFeatures(q, esriSelectionResultEnum.esriSelectionResultNew, False)
+    End Sub
+
+    Private Shared Function Selected(layer As IFeatureLayer) As List(Of Integer)
+        Return CType(CType(layer, IFeatureSelection).SelectionSet, SelectionSet).Oids
+    End Function
+
+    <Fact>
+    Public Sub PointAndArcCreationMakeTheHostFeatureToolCurrent()
+        Dim layer = Drawn(A)
+
+        Assert.Equal("esriEditor.LineFeatureTool", CType(TestEnv.Host.Application.CurrentTool, HostCommand).Id)
+        Assert.Equal({A & "|"}, Arcs(layer))
+        Run("点作成")
+        Assert.Equal("esriEditor.PointFeatureTool", CType(TestEnv.Host.Application.CurrentTool, HostCommand).Id)
+    End Sub
+
+    <Fact>
+    Public Sub ArrowLabelsShowInTheLineColourAndHideAndReversalFlipsTheArrows()
+        Dim layer = Drawn(A, Up)
+        Dim geo = CType(layer, IGeoFeatureLayer)
+
+        Run("アーク方向表示")
+
+        Assert.Equal({A & "|>", Up & "|<"}, Arcs(layer))
+        Assert.True(geo.DisplayAnnotation)
+        Dim label = CType(CType(geo.AnnotationProperties, AnnotateLayerPropertiesCollection).Items.Single(), ILabelEngineLayerProperties)
+        Assert.Equal("[Arrow_Id]", label.Expression)
+        Assert.Equal(3 * 2 + 8, label.Symbol.Size) ' ArrowSize=3 in RiverCensus.ini
+        Assert.Equal("ＭＳ ゴシック|True", label.Symbol.Font.Name & "|" & label.Symbol.Font.Bold)
+        Dim line = CType(geo.Renderer.SymbolByFeature(Nothing), ILineSymbol)
+        Assert.Equal(line.Color.RGB, label.Symbol.Color.RGB)
+
+        Run("アーク方向非表示")
+        Assert.False(geo.DisplayAnnotation)
+
+        Pick(layer, "1,2")
+        Run("アーク方向反転")
+        Assert.Equal({"LINESTRING (139.625 35.5, 139.5 35.5)|<", "LINESTRING (139.5 35.625, 139.5 35.5)|>"}, Arcs(layer))
+    End Sub
+
+    <Fact>
+    Public Sub JoinMakesChainedArcsOneAndSplitClearsItsArrow()
+        Dim layer = Drawn(A, B, C, Up)
+        Pick(layer, "1,2,3")
+
+        Run("アーク結合")
+
+        Dim joined = "139.5 35.5, 139.625 35.5, 139.75 35.625, 139.875 35.625"
+        Assert.Equal({"LINESTRING (" & joined & ")|>", Up & "|"}, Arcs(layer))
+
+        ' two arcs: joined at their nearest ends (here both starts, so the first is walked backwards)
+        Pick(layer, "1,4")
+        Run("アーク結合")
+        Dim back = "LINESTRING (139.875 35.625, 139.75 35.625, 139.625 35.5, 139.5 35.5, 139.5 35.625)"
+        Assert.Equal({back & "|<"}, Arcs(layer))
+
+        Pick(layer, "1")
+        Run("アーク分割")
+        Assert.Equal({back & "|"}, Arcs(layer))
+        Assert.Equal("{5609B740-112F-11D2-84A9-0000F875B9C6}", CType(TestEnv.Host.Application.CurrentTool, HostCommand).Id)
+    End Sub
+
+    <Fact>
+    Public Sub AttributeWindowStoresAnEditedValueAndTheEmptyCheckSelectsTheOthers()
+        Dim layer = Drawn(A, B, C)
+        Pick(layer, "2")
+
+        Run("属性データ編集")
+
+        Dim window = Application.OpenForms.Cast(Of Form)().Last(Function(f) f.Text = "属性")
+        Dim grid = TestEnv.Find(Of DataGridView)(window, "")
+        Dim row = grid.Rows.Cast(Of DataGridViewRow)().Single(Function(r) CStr(r.Cells(2).Value) = "河川名")
+        Assert.Equal("2", CStr(row.Cells(1).Value))
+        grid.CurrentCell = row.Cells(3)
+        grid.BeginEdit(True)
+        grid.EditingControl.Text = "多摩川"
+        grid.EndEdit()
+        window.Close()
+        TestEnv.Host.Click("EditClip")
+        Dim saved = CreateGDBTests.ReadGdb(GDBNAME).Tables("K_CHUSIN_ARC").Rows.Cast(Of DataRow)()
+        Assert.Equal({"", "多摩川", ""}, saved.Select(Function(r) If(IsDBNull(r("河川名")), "", CStr(r("河川名")))))
+
+        Run("無属性図形チェック")
+        Assert.Equal({1, 3}, Selected(layer))
+    End Sub
+End Class

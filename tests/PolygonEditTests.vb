@@ -1,0 +1,123 @@
+Imports ESRI.ArcGIS.ArcMapUI
+Imports ESRI.ArcGIS.Carto
+Imports ESRI.ArcGIS.esriSystem
+Imports ESRI.ArcGIS.Geodatabase
+Imports ESRI.ArcGIS.Geometry
+
+''' <summary>J14, J15, J18 ポリゴン定義・一括ポリゴン定義・ポリゴン編集・ポリゴンチェック (issue 12), run by MapPointEdit.</summary>
+Public Class PolygonEditTests
+    Inherits HostTest
+
+    Private Const Arcs As String = "水域界(KL1002)", Polygons As String = "水域(KA1003)"
+
+    Private Shared Function Panel() As dcwEditLayer
+        Return CType(CType(EditLayerExt.GetSelectionCountWindow(), DockWindow).Control, dcwEditLayer)
+    End Function
+
+    ''' <summary>The four sides of the square x0..x1 × 35..35.01, as line coordinates.</summary>
+    Private Shared Function Square(x0 As String, x1 As String) As String()
+        Dim c = {x0 & " 35", x0 & " 35.01", x1 & " 35.01", x1 & " 35"}
+        Return Enumerable.Range(0, 4).Select(Function(i) c(i) & ", " & c((i + 1) Mod 4)).ToArray()
+    End Function
+
+    ''' <summary>
+    ''' A river geodatabase whose arc layer 水域界 holds the lines (Id 1, or 6 for a "6:" line) and whose polygon layer
+    ''' 水域 is empty, both in the map; the edit session is started. Returns the two layers.
+    ''' </summary>
+    Private Shared Function Install(ParamArray lines() As String) As IFeatureLayer()
+        CreateGDBTests.CreateThroughForm(TestEnv.NewInstall(), 0, 1, 1)
+        Dim layers = {"K_SUIIKI_ARC", "K_SUIIKI_PGN"}.Select(
+            Function(fc, i)
+                Assert.True(CreateFeature(MASTERGDB, GDBNAME, fc, "河川図"))
+                Dim l As New FeatureLayer With {.Name = {Arcs, Polygons}(i)}
+                l.FeatureClass = CType(Workspace.Open(GDBNAME), IFeatureWorkspace).OpenFeatureClass(fc)
+                CreateGDBTests.Map.AddLayer(l)
+                Return CType(l, IFeatureLayer)
+            End Function).ToArray()
+        For Each line In lines
+            Dim f = layers(0).FeatureClass.CreateFeature()
+            f.Shape = GeometryBridge.FromWkt("LINESTRING (" & line.Replace("6:", "") & ")", esriGeometryType.esriGeometryPolyline, Nothing)
+            f.Value(f.Fields.FindField("Id")) = If(line.StartsWith("6:"), 6, 1)
+            f.Store()
+        Next
+        TestEnv.Host.Click("EditStart")
+        Return layers
+    End Function
+
+    ''' <summary>Chooses the layer in the edit-layer window (which clears its selection), then selects where.</summary>
+    Private Shared Sub Pick(layer As IFeatureLayer, where As String)
+        Panel().lstLayer.SelectedItem = layer.Name
+        CType(layer, IFeatureSelection).SelectFeatures(New QueryFilter With {.WhereClause = where}, esriSelectionResultEnum.esriSelectionResultNew, False)
+    End Sub
+
+    ''' <summary>Runs the command by MapPointEdit; each message shown is noted and answered by the next button.</summary>
+    Private Shared Function Run(command As String, ParamArray buttons() As String) As List(Of String)
+        Dim msgs As New List(Of String)
+        Panel().lstCommand.SelectedIndex = -1
+        Panel().lstCommand.SelectedItem = command
+        TestEnv.RunModal(Sub() TestEnv.Host.Click("MapPointEdit"),
+                         buttons.Select(Function(b) CType(Sub(m As Form)
+                                                              msgs.Add(TestEnv.MessageText(m))
+                                                              TestEnv.Click(m, b)
+                                                          End Sub, Action(Of Form))).ToArray())
+        Return msgs
+    End Function
+
+    ''' <summary>The layer's features as "Id|WKT", in OID order.</summary>
+    Private Shared Function Shapes(layer As IFeatureLayer) As List(Of String)
+        Dim r As New List(Of String), c = layer.FeatureClass.Search(Nothing, False), f = c.NextFeature()
+        Do Until f Is Nothing
+            r.Add(CStr(f.Value(f.Fields.FindField("Id"))) & "|" & GeometryBridge.ToWkt(f.Shape))
+            f = c.NextFeature()
+        Loop
+        Return r
+    End Function
+
+    <Fact>
+    Public Sub DefineEditAndCheckAPolygonOfFourArcsWithALeadIn()
+        Dim l = Install(Square("139", "139.01").Concat({"6:138.99 34.99, 139 35"}).ToArray())
+
+        ' ポリゴン定義 of the four sides: the square with Id 0; a second time it is refused
+        Pick(l(0), "Id = 1")
+        Assert.Empty(Run("ポリゴン定義"))
+        Assert.Equal({"0|POLYGON ((139 35, 139 35.01, 139.01 35.01, 139.01 35, 139 35))"}, Shapes(l(1)))
+        Pick(l(0), "Id = 1")
+        Assert.Equal({"既に同一ポリゴンが存在するためポリゴンの作成は出来ません。"}, Run("ポリゴン定義", "OK"))
+        Assert.Single(Shapes(l(1)))
+
+        ' ポリゴン編集: polygon and arcs in the map topology, the topology tool current; a dragged corner moves both arcs there
+        Pick(l(1), "")
+        Assert.Empty(Run("ポリゴン編集"))
+        Assert.Equal("esriCore.TopologyEditTool", CType(TestEnv.Host.Application.CurrentTool, HostCommand).Id)
+        Dim topo As New UID With {.Value = "esriEditorExt.TopologyExtension"}
+        Assert.Equal(l, CType(TestEnv.Host.Application.FindExtensionByCLSID(topo), ESRI.ArcGIS.EditorExt.TopologyExtension).Layers)
+        Dim ed = TestEnv.Host.Application.Editor
+        ed.Geometry = GeometryBridge.CopyGeometry(l(1).FeatureClass.Search(Nothing, False).NextFeature().Shape)
+        ed.MoveSketchVertex(2, 139.012, 35.013)
+        ed.FinishSketch()
+        Assert.Equal({"0|POLYGON ((139 35, 139 35.01, 139.012 35.013, 139.01 35, 139 35))"}, Shapes(l(1)))
+        Assert.Equal({"1|LINESTRING (139 35, 139 35.01)", "1|LINESTRING (139 35.01, 139.012 35.013)", "1|LINESTRING (139.012 35.013, 139.01 35)",
+                      "1|LINESTRING (139.01 35, 139 35)", "6|LINESTRING (138.99 34.99, 139 35)"}, Shapes(l(0)))
+
+        ' ポリゴンチェック: all normal; then, with a side moved away, the polygon is selected
+        Pick(l(1), "")
+        Assert.Equal({Polygons & " は、すべて正常です。"}, Run("ポリゴンチェック", "OK"))
+        Dim side = l(0).FeatureClass.Search(New QueryFilter With {.WhereClause = "Id = 1"}, False).NextFeature()
+        side.Shape = GeometryBridge.FromWkt("LINESTRING (138.9 35, 138.9 35.01)", esriGeometryType.esriGeometryPolyline, Nothing)
+        side.Store()
+        Assert.Empty(Run("ポリゴンチェック"))
+        Assert.Equal(1, CType(l(1), IFeatureSelection).SelectionSet.Count)
+    End Sub
+
+    <Fact>
+    Public Sub BulkDefinitionAsksFirstThenMakesAPolygonOfEachClosedRing()
+        Dim l = Install(Square("139", "139.01").Concat(Square("139.02", "139.03")).ToArray())
+        Pick(l(0), "")
+
+        Assert.Equal({"この処理には時間がかかります" & vbCrLf & "続行してよろしいですか？"}, Run("一括ポリゴン定義", "No"))
+        Assert.Empty(Shapes(l(1)))
+        Run("一括ポリゴン定義", "Yes")
+        Assert.Equal({"0|POLYGON ((139 35, 139 35.01, 139.01 35.01, 139.01 35, 139 35))",
+                      "0|POLYGON ((139.02 35, 139.02 35.01, 139.03 35.01, 139.03 35, 139.02 35))"}, Shapes(l(1)))
+    End Sub
+End Class
