@@ -1,6 +1,3 @@
-Imports System.Data
-Imports System.Text
-Imports OBVOZO.ArcGIS.RiverCensus
 Imports ESRI.ArcGIS.Geometry
 Imports ESRI.ArcGIS.Geodatabase
 

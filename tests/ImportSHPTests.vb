@@ -1,4 +1,3 @@
-Imports NetTopologySuite.Features
 
 ''' <summary>J6 シェープファイルのインポート (issue 8): the ImportSHP command and frmImportSHP.</summary>
 Public Class ImportSHPTests

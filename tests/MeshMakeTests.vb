@@ -5,10 +5,6 @@ Imports ESRI.ArcGIS.Geometry
 ''' <summary>J13 メッシュ作成 (issue 11): MapPointEdit on ２次メッシュ (frmMeshmake), ３次メッシュ and R_SOHAN_MSH (frmSplitInput).</summary>
 Public Class MeshMakeTests
     Inherits HostTest
-    ' The host is loaded before a test method naming the add-in's globals is compiled (gApp is read once; see requests.md).
-    Public Sub New()
-        Dim h = TestEnv.Host
-    End Sub
 
     Private Shared Function Panel() As dcwEditLayer
         Return CType(CType(EditLayerExt.GetSelectionCountWindow(), ESRI.ArcGIS.ArcMapUI.DockWindow).Control, dcwEditLayer)
@@ -57,7 +53,6 @@ Public Class MeshMakeTests
                          Sub(f) TestEnv.Click(f, "btnCancel"))
         Assert.Equal({"２次メッシュコードは６桁の数字をカンマ区切りで入力してください。"}, msgs)
         Assert.Empty(Features("Mesh2"))
-        GC.Collect() : GC.WaitForPendingFinalizers() : GC.Collect() : GC.WaitForPendingFinalizers()
 
         TestEnv.RunModal(Sub() TestEnv.Host.Click("MapPointEdit"),
                          Sub(f)

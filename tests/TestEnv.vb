@@ -1,5 +1,3 @@
-Imports System.Reflection
-Imports OBVOZO.ArcGIS.RiverCensus
 Imports ESRI.ArcGIS.Editor
 Imports ESRI.ArcGIS.esriSystem
 

@@ -1,7 +1,5 @@
 ' Stand-in for ArcMap's add-in loader: reads the add-in's Config.esaddinx, loads its assembly, initializes its
 ' startup object with the application as hook, and creates its extensions, dockable windows and commands.
-Imports System.Reflection
-Imports System.Xml.Linq
 Imports ESRI.ArcGIS.ArcMapUI
 Imports ESRI.ArcGIS.Desktop.AddIns
 Imports ESRI.ArcGIS.esriSystem

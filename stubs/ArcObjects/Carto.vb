@@ -4,7 +4,6 @@ Imports ESRI.ArcGIS.Display
 Imports ESRI.ArcGIS.esriSystem
 Imports ESRI.ArcGIS.Geodatabase
 Imports ESRI.ArcGIS.Geometry
-Imports NtsEnvelope = NetTopologySuite.Geometries.Envelope
 
 Namespace ESRI.ArcGIS.Carto
 

@@ -4,7 +4,6 @@
 ' ESRI.ArcGIS.ArcCatalog is imported by the add-in but nothing of it is used: it holds only a Friend placeholder,
 ' which keeps the namespace in existence (an Imports of a missing namespace warns BC40056).
 Imports ESRI.ArcGIS.Carto
-Imports System.Windows.Forms
 
 Namespace ESRI.ArcGIS.Catalog
 

@@ -2,7 +2,6 @@
 ' ESRI.ArcGIS.DataSourcesGDB) and the DataSourcesFile library (shapefile workspace factory,
 ' ESRI.ArcGIS.DataSourcesFile). Geodatabases are the DataSet XML files of Geodatabase.vb; shapefiles are
 ' read with NetTopologySuite.IO.Esri.Shapefile (text in Shift_JIS unless a .cpg file names the code page).
-Imports System.Data
 Imports ESRI.ArcGIS.Geodatabase
 
 Namespace ESRI.ArcGIS.DataSourcesGDB

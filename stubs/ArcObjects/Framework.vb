@@ -1,6 +1,5 @@
 ' Stand-in for ArcObjects' Framework and ArcMapUI libraries: the ArcMap application (MxApplication), its document
 ' (MxDocument), status bar, dockable windows and the host commands the add-in finds in the command bars by UID.
-Imports System.Windows.Forms
 Imports ESRI.ArcGIS.Carto
 Imports ESRI.ArcGIS.esriSystem
 Imports ESRI.ArcGIS.Geodatabase

@@ -3,7 +3,6 @@
 ' name objects, the field checker and the feature data converter. A geodatabase is a System.Data.DataSet
 ' kept as XML (X.mdb: one file; X.gdb: a folder holding gdb.xml); a shape is WKT text; a shapefile folder
 ' is read into the same form (DataSources.vb). Where clauses run with DataTable.Select.
-Imports System.Data
 Imports ESRI.ArcGIS.Geometry
 Imports ESRI.ArcGIS.esriSystem
 
