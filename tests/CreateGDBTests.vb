@@ -6,69 +6,16 @@ Imports ESRI.ArcGIS.Geometry
 Public Class CreateGDBTests
     Inherits HostTest
 
-    Friend Shared ReadOnly Property Map As Global.ESRI.ArcGIS.Carto.Map
-        Get
-            Return CType(CType(TestEnv.Host.Application.Document, ESRI.ArcGIS.ArcMapUI.IMxDocument).FocusMap, Global.ESRI.ArcGIS.Carto.Map)
-        End Get
-    End Property
-
-    ''' <summary>The map's layers as text: groups as name{children}.</summary>
-    Friend Shared Function MapTree() As String
-        Return String.Join(",", Enumerable.Range(0, Map.LayerCount).Select(Function(i) Tree(Map.Layer(i))))
-    End Function
-
-    Private Shared Function Tree(l As ILayer) As String
-        Dim g = TryCast(l, ICompositeLayer)
-        If g Is Nothing Then Return l.Name
-        Return l.Name & "{" & String.Join(",", Enumerable.Range(0, g.Count).Select(Function(i) Tree(g.Layer(i)))) & "}"
-    End Function
-
-    ''' <summary>A step that notes a MsgBox's text and presses OK.</summary>
-    Friend Shared Function Ok(msgs As List(Of String)) As Action(Of Form)
-        Return Sub(m)
-                   msgs.Add(TestEnv.MessageText(m))
-                   TestEnv.Click(m, "OK")
-               End Sub
-    End Function
-
-    ''' <summary>
-    ''' Clicks the command and, on frmCreateGDB, picks 編集対象 row type, the folder, the kind (0 .mdb, 1 .gdb)
-    ''' and 水系 row suikei (which shows the zone message), then 作成; returns the messages shown.
-    ''' </summary>
-    Friend Shared Function CreateThroughForm(folder As String, type As Integer, suikei As Integer, kind As Integer, ParamArray more() As Action(Of Form)) As List(Of String)
-        Dim msgs As New List(Of String)
-        Dim steps As New List(Of Action(Of Form)) From {
-            Sub(f)
-                Dim frm = CType(f, frmCreateGDB)
-                frm.cboTypeSetting.SelectedIndex = type
-                frm.cboGDBSetting.SelectedIndex = kind
-                frm.labGDBFolder.Text = folder
-                frm.BeginInvoke(Sub() frm.cboSuikeiSetting.SelectedIndex = suikei)
-            End Sub,
-            Ok(msgs),
-            Sub(f) f.BeginInvoke(Sub() CType(f, frmCreateGDB).btnCreateGDB.PerformClick()),
-            Ok(msgs)}
-        steps.AddRange(more)
-        TestEnv.RunModal(Sub() TestEnv.Host.Click("CreateGDB"), steps.ToArray())
-        Return msgs
-    End Function
-
-    Friend Shared Function ReadGdb(path As String) As DataSet
-        Dim ds As New DataSet
-        ds.ReadXml(If(Directory.Exists(path), IO.Path.Combine(path, "gdb.xml"), path), XmlReadMode.ReadSchema)
-        Return ds
-    End Function
-
     <Theory>
     <InlineData(0, 1, 1, "RiverCensusDB.gdb", "4612", "基盤図|9", 2451, "")>
     <InlineData(2, 0, 0, "RiverCensusDB.mdb", "4301", "ダム|12", 30172, ",ダム環境{動植物プランクトン{}}")>
     Public Sub CreateMakesRiverGeodatabaseAndAddsItsLayers(type As Integer, suikei As Integer, kind As Integer, gdbFile As String, datum As String, setting As String, srCode As Integer, more As String)
         Dim tmp = TestEnv.NewInstall()
-        Dim msgs = CreateThroughForm(tmp, type, suikei, kind)
+        Dim msgs = TestEnv.CreateThroughForm(tmp, type, suikei, kind)
 
         Assert.Equal("新規作成が完了しました", msgs.Last())
         Assert.Equal(IO.Path.Combine(tmp, gdbFile), GDBNAME.Replace("\", "/"))
-        Dim ds = ReadGdb(IO.Path.Combine(tmp, gdbFile))
+        Dim ds = TestEnv.ReadGdb(IO.Path.Combine(tmp, gdbFile))
         Assert.Equal("河川図|流域図|ダム環境|メッシュ|河川環境", ds.ExtendedProperties("FeatureDatasets"))
         Assert.Equal(datum, ds.ExtendedProperties("SR:メッシュ"))
         Assert.Equal(7, ds.Tables("ZUSIKIBUNRUI").Rows.Count)
@@ -77,30 +24,30 @@ Public Class CreateGDBTests
         Assert.Equal(setting & "|H18-8", def(1) & "|" & def(2) & "|" & def(3))
         Assert.Equal("メッシュ|メッシュ", ds.Tables("Mesh2").ExtendedProperties("FeatureDataset") & "|" & ds.Tables("Mesh3").ExtendedProperties("FeatureDataset"))
 
-        Assert.Equal("メッシュ{２次メッシュ,３次メッシュ},基盤{河川図{},流域図{}}" & more, MapTree())
-        Assert.Equal(srCode, GeometryBridge.SpatialReferenceCode(Map.SpatialReference))
+        Assert.Equal("メッシュ{２次メッシュ,３次メッシュ},基盤{河川図{},流域図{}}" & more, TestEnv.MapTree())
+        Assert.Equal(srCode, GeometryBridge.SpatialReferenceCode(TestEnv.Map.SpatialReference))
     End Sub
 
     <Fact>
     Public Sub SecondCreateIntoTheSameFolderIsRefused()
         Dim tmp = TestEnv.NewInstall()
-        CreateThroughForm(tmp, 0, 1, 1)
+        TestEnv.CreateThroughForm(tmp, 0, 1, 1)
         Dim made = File.GetLastWriteTimeUtc(IO.Path.Combine(tmp, "RiverCensusDB.gdb", "gdb.xml"))
         CType(TestEnv.Host.Application.Document, ESRI.ArcGIS.ArcMapUI.MxDocument).NewMap()
         GDBNAME = ""
 
-        Dim msgs = CreateThroughForm(tmp, 0, 1, 1, Sub(f) CType(f, frmCreateGDB).btnCancel.PerformClick())
+        Dim msgs = TestEnv.CreateThroughForm(tmp, 0, 1, 1, Sub(f) CType(f, frmCreateGDB).btnCancel.PerformClick())
 
         Assert.Equal("すでにジオデータベースが存在します。" & vbNewLine & "別のフォルダーを指定して下さい。", msgs.Last())
         Assert.Equal(made, File.GetLastWriteTimeUtc(IO.Path.Combine(tmp, "RiverCensusDB.gdb", "gdb.xml")))
-        Assert.Equal(0, Map.LayerCount)
+        Assert.Equal(0, TestEnv.Map.LayerCount)
     End Sub
 
     <Fact>
     Public Sub EmptyMasterShowsMasterNotFound()
         Dim tmp = TestEnv.NewInstall()
         Dim mdb = IO.Path.Combine(tmp, "src", "SoldaDor", "RiverCensus", "data", "Master.mdb")
-        Dim ds = ReadGdb(mdb), kept = File.ReadAllBytes(mdb)
+        Dim ds = TestEnv.ReadGdb(mdb), kept = File.ReadAllBytes(mdb)
         ds.Tables("編集対象マスター").Rows.Clear()
         ds.WriteXml(mdb, XmlWriteMode.WriteSchema)
         Dim msgs As New List(Of String)
@@ -108,7 +55,7 @@ Public Class CreateGDBTests
         ' the form closes and disposes itself in its constructor, so the command's ShowDialog then throws
         ' ObjectDisposedException (as on Windows, where ArcMap catches it)
         Try
-            Record.Exception(Sub() TestEnv.RunModal(Sub() TestEnv.Host.Click("CreateGDB"), Ok(msgs)))
+            Record.Exception(Sub() TestEnv.RunModal(Sub() TestEnv.Host.Click("CreateGDB"), TestEnv.Ok(msgs)))
         Finally
             File.WriteAllBytes(mdb, kept)
         End Try
@@ -124,18 +71,18 @@ Public Class CreateGDBTests
         ' none: create mode goes on; import mode says the layers are not ready
         Assert.True(InitLoadBaseSetting(0))
         Assert.True(GetGDBPath(p, 0))
-        TestEnv.RunModal(Sub() found = GetGDBPath(p, 1), Ok(msgs))
+        TestEnv.RunModal(Sub() found = GetGDBPath(p, 1), TestEnv.Ok(msgs))
         Assert.False(found)
         Assert.Equal("レイヤーの準備ができていません" & vbCrLf & "新規作成から新たにジオデータベースを作成して下さい。", msgs.Single())
 
         ' a mesh layer in the map: its geodatabase, and the create command refuses to start
-        CreateThroughForm(tmp, 0, 1, 1)
+        TestEnv.CreateThroughForm(tmp, 0, 1, 1)
         Dim gdb = GDBNAME
         p = ""
         Assert.True(GetGDBPath(p, 1))
         Assert.Equal(gdb.Replace("\", "/"), p.Replace("\", "/"))
         msgs.Clear()
-        TestEnv.RunModal(Sub() TestEnv.Host.Click("CreateGDB"), Ok(msgs))
+        TestEnv.RunModal(Sub() TestEnv.Host.Click("CreateGDB"), TestEnv.Ok(msgs))
         Assert.StartsWith("すでに河川ツールの対象レイヤーが ArcMap に追加されているようです。", msgs.Single())
 
         ' a layer named by a レイヤマスター FileName: False without a message, so the command does nothing
@@ -143,10 +90,10 @@ Public Class CreateGDBTests
         CType(TestEnv.Host.Application.Document, ESRI.ArcGIS.ArcMapUI.MxDocument).NewMap()
         Dim fl As New FeatureLayer With {.Name = "ksuiiki.pgn"}
         fl.FeatureClass = CType(Workspace.Open(gdb), IFeatureWorkspace).OpenFeatureClass("K_SUIIKI_PGN")
-        Map.AddLayer(fl)
+        TestEnv.Map.AddLayer(fl)
         p = ""
         Assert.False(GetGDBPath(p, 1))
         TestEnv.RunModal(Sub() TestEnv.Host.Click("CreateGDB"))
-        Assert.Equal("ksuiiki.pgn", MapTree())
+        Assert.Equal("ksuiiki.pgn", TestEnv.MapTree())
     End Sub
 End Class

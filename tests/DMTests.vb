@@ -15,8 +15,12 @@ Public Class DMTests
         Return Path.Combine(dir, name)
     End Function
 
-    ''' <summary>The input mesh folder 533945: a line, a polygon from two arcs, a point, a 2x2 flood mesh, their attributes.</summary>
-    Private Shared Sub WriteMeshFolder(dir As String)
+    ''' <summary>
+    ''' Writes the input mesh folder 533945 (a new temp folder when dir is not given): a line, a polygon from two arcs,
+    ''' a point, a 2x2 flood mesh, their attributes. Returns the folder.
+    ''' </summary>
+    Private Shared Function WriteMeshFolder(Optional dir As String = Nothing) As String
+        dir = If(dir, Path.Combine(Path.GetTempPath(), "dm-" & Guid.NewGuid().ToString("N")))
         Dm(dir, "kchusin.arc", "FH,533945,kchusin.arc,4,001", "KL1001,00100001,2,0", "1000.00,2000.00", "9000.00,8000.00")
         Dm(dir, "kchusin.atr", "FH,533945,kchusin.atr,2,001", "KL1001,00100001,1,多摩川")
         Dm(dir, "ksuiiki.arc", "FH,533945,ksuiiki.arc,9,002", "KL1002,00200001,3,0", "2000.00,2000.00", "2000.00,4000.00", "4000.00,4000.00",
@@ -27,12 +31,13 @@ Public Class DMTests
         Dm(dir, "rkansoku.atr", "FH,533945,rkansoku.atr,2,004", "RP2001,00001,2,石原,8305010001")
         Dm(dir, "rsohan.msh", "MH,533945,rsohan.msh,5,0,0,0,0,10000,10000,10000,10000,0,2,2,4,湛水深,メッシュ番号,氾濫条件,河川コード",
            "RA2002,1,0.5,1,A,8305010001", "RA2002,2,1.5,2,B,8305010001", "RA2002,3,0,3,A,8305010001", "RA2002,4,2,4,C,8305010001")
-    End Sub
+        Return dir
+    End Function
 
     ''' <summary>A fresh install with a river geodatabase made by the create command (河川, 多摩川, .gdb); returns tmp.</summary>
     Private Shared Function NewRiverGdb() As String
         Dim tmp = TestEnv.NewInstall()
-        CreateGDBTests.CreateThroughForm(tmp, 1, 1, 1)
+        TestEnv.CreateThroughForm(tmp, 1, 1, 1)
         Return tmp
     End Function
 
@@ -59,7 +64,7 @@ Public Class DMTests
                 If onForm IsNot Nothing Then onForm(frm)
                 frm.BeginInvoke(Sub() frm.btnImport.PerformClick())
             End Sub,
-            CreateGDBTests.Ok(msgs)}
+            TestEnv.Ok(msgs)}
         If more IsNot Nothing Then steps.Add(more)
         TestEnv.RunModal(Sub() TestEnv.Host.Click("ImportGDB"), steps.ToArray())
         Return msgs
@@ -75,7 +80,7 @@ Public Class DMTests
                 frm.txtMeshCd.Text = meshes
                 frm.BeginInvoke(Sub() frm.btnExport.PerformClick())
             End Sub,
-            CreateGDBTests.Ok(msgs)}
+            TestEnv.Ok(msgs)}
         steps.AddRange(more)
         TestEnv.RunModal(Sub() TestEnv.Host.Click("ExportGDB"), steps.ToArray())
         Return msgs
@@ -85,7 +90,7 @@ Public Class DMTests
     Private Shared Function Rows(gdb As String, fc As String) As List(Of String)
         Dim reader As New NetTopologySuite.IO.WKTReader()
         Dim result As New List(Of String)
-        For Each r As DataRow In CreateGDBTests.ReadGdb(gdb).Tables(fc).Rows
+        For Each r As DataRow In TestEnv.ReadGdb(gdb).Tables(fc).Rows
             Dim g = reader.Read(CStr(r("Shape")))
             g.Normalize()
             Dim s = g.AsText() & "|" & String.Join("|", r.ItemArray.Skip(2).Select(Function(v) CStr(If(IsDBNull(v), "", v))))
@@ -99,8 +104,7 @@ Public Class DMTests
 
     <Fact>
     Public Sub ArcReaderFillsArcsWithASpareSlotAndRefusesAShortFile()
-        Dim dir = Path.Combine(Path.GetTempPath(), "dm-" & Guid.NewGuid().ToString("N"))
-        WriteMeshFolder(dir)
+        Dim dir = WriteMeshFolder()
         Assert.False(fncArcFileRead(Path.Combine(dir, "ksuiiki.arc")))
         Assert.Equal(3, ptHeadArc.Length)
         Assert.Equal("00200002|3|3|KL1002", ptHeadArc(1).sOrgNum & "|" & ptHeadArc(1).lRecCnt & "|" & ptHeadArc(1).lPosition & "|" & ptHeadArc(1).sBunruiCd)
@@ -115,8 +119,7 @@ Public Class DMTests
 
     <Fact>
     Public Sub PointReaderReadsIdAndRefusesAnUnreadableCoordinate()
-        Dim dir = Path.Combine(Path.GetTempPath(), "dm-" & Guid.NewGuid().ToString("N"))
-        WriteMeshFolder(dir)
+        Dim dir = WriteMeshFolder()
         Assert.False(fncPntFileRead(Path.Combine(dir, "rkansoku.pnt")))
         Assert.Equal("00001|7|5000|5000", ptHeadPnt(0).sOrgNum & "|" & ptHeadPnt(0).lID & "|" & ptPointPnt(0).dX & "|" & ptPointPnt(0).dY)
 
@@ -125,8 +128,7 @@ Public Class DMTests
 
     <Fact>
     Public Sub PolygonReaderGivesArcNumbersPerPolygonAndRefusesAnotherHeader()
-        Dim dir = Path.Combine(Path.GetTempPath(), "dm-" & Guid.NewGuid().ToString("N"))
-        WriteMeshFolder(dir)
+        Dim dir = WriteMeshFolder()
         Assert.False(fncPgnFileRead(Path.Combine(dir, "ksuiiki.pgn")))
         Assert.Equal("00001", ptHeadPgn(0).sOrgNum)
         Assert.Equal({"00200001", "-00200002"}, ptDictionaryOfPolygonAndArcNo("00001"))
@@ -137,8 +139,7 @@ Public Class DMTests
 
     <Fact>
     Public Sub AttributeReaderIndexesRecordsAndRefusesAWrongValueCount()
-        Dim dir = Path.Combine(Path.GetTempPath(), "dm-" & Guid.NewGuid().ToString("N"))
-        WriteMeshFolder(dir)
+        Dim dir = WriteMeshFolder()
         Assert.False(fncAtrFileRead(Path.Combine(dir, "rkansoku.atr")))
         Dim i = ptHeadAtrIndex("00001")
         Assert.Equal(2, ptHeadAtr(i).lRecCnt)
@@ -149,8 +150,7 @@ Public Class DMTests
 
     <Fact>
     Public Sub MeshReaderKeysTheCellValuesByNumberAndRefusesTooFewCells()
-        Dim dir = Path.Combine(Path.GetTempPath(), "dm-" & Guid.NewGuid().ToString("N"))
-        WriteMeshFolder(dir)
+        Dim dir = WriteMeshFolder()
         Assert.False(fncMeshFileRead(Path.Combine(dir, "rsohan.msh"), "533945"))
         Assert.Equal({"1.5", "2", "B", "8305010001"}, ptAtrMen.Skip(ptHeadAtr(ptHeadAtrIndex("2")).lPosition).Take(4))
 
@@ -170,21 +170,21 @@ Public Class DMTests
 
         Assert.Equal({"インポートが終了しました。"}, msgs)
         Dim reader As New NetTopologySuite.IO.WKTReader()
-        Dim pnt = CreateGDBTests.ReadGdb(GDBNAME).Tables("R_KANSOKU_PNT").Rows.Cast(Of DataRow).Single()
+        Dim pnt = TestEnv.ReadGdb(GDBNAME).Tables("R_KANSOKU_PNT").Rows.Cast(Of DataRow).Single()
         Dim p = reader.Read(CStr(pnt("Shape"))).Coordinate
         Assert.Equal(139.6875, p.X, 9)
         Assert.Equal(35.708333333, p.Y, 8)
         Assert.Equal("7|石原|8305010001|533945", pnt("Id") & "|" & pnt("観測所名") & "|" & pnt("河川コード") & "|" & pnt("Mesh_Cd"))
-        Dim arc = CreateGDBTests.ReadGdb(GDBNAME).Tables("K_CHUSIN_ARC").Rows.Cast(Of DataRow).Single()
+        Dim arc = TestEnv.ReadGdb(GDBNAME).Tables("K_CHUSIN_ARC").Rows.Cast(Of DataRow).Single()
         Assert.Equal("多摩川|>|533945", arc("河川名") & "|" & arc("Arrow_Id") & "|" & arc("Mesh_Cd"))
-        Dim pgn = CreateGDBTests.ReadGdb(GDBNAME).Tables("K_SUIIKI_PGN").Rows.Cast(Of DataRow).Single()
+        Dim pgn = TestEnv.ReadGdb(GDBNAME).Tables("K_SUIIKI_PGN").Rows.Cast(Of DataRow).Single()
         Dim env = reader.Read(CStr(pgn("Shape"))).EnvelopeInternal
         Assert.Equal("139.65,35.68333,139.675,35.7|本川水域", String.Join(",", {env.MinX, env.MinY, env.MaxX, env.MaxY}.Select(Function(v) Math.Round(v, 5))) & "|" & pgn("水域名"))
         Assert.Equal(2, Rows(GDBNAME, "K_SUIIKI_ARC").Count)
         Dim cells = Rows(GDBNAME, "R_SOHAN_MSH")
         Assert.Equal(4, cells.Count)
         Assert.Contains(cells, Function(c) c.StartsWith("POLYGON ((139.6875 35.6666667, 139.6875 35.7083333, 139.75 35.7083333, 139.75 35.6666667, 139.6875 35.6666667))|0|1.5|2|B|8305010001|533945"))
-        Assert.Contains("河川図{河川中心線(KL1001),水域界(KL1002),水域(KA1003)}", CreateGDBTests.MapTree())
+        Assert.Contains("河川図{河川中心線(KL1001),水域界(KL1002),水域(KA1003)}", TestEnv.MapTree())
     End Sub
 
     <Fact>
@@ -203,44 +203,33 @@ Public Class DMTests
 
         Assert.Equal({"インポートが終了しました。"}, msgs)
         Assert.Equal("KL1001|x", shown)
-        Dim row = CreateGDBTests.ReadGdb(GDBNAME).Tables("LAYERKANRI").Rows.Cast(Of DataRow).Single()
+        Dim row = TestEnv.ReadGdb(GDBNAME).Tables("LAYERKANRI").Rows.Cast(Of DataRow).Single()
         Assert.Equal("KL1001|2010|x", row("図式分類コード") & "|" & row("原図作成年次") & "|" & row("備考"))
     End Sub
 
     <Fact>
     Public Sub LayerAddMakesEmptyLayersFromTheMasterInTheirGroup()
         NewRiverGdb()
-        Dim msgs As New List(Of String)
 
-        TestEnv.RunModal(Sub() TestEnv.Host.Click("ImportGDB"),
-            Sub(f)
-                Dim frm = CType(f, frmImportGDB)
-                frm.btnLayerAdd.PerformClick()
-                frm.cboDataset.SelectedItem = "河川図"
-                For i = 0 To frm.lstAddLayerList.Items.Count - 1
-                    frm.lstAddLayerList.SetSelected(i, CStr(frm.lstAddLayerList.Items(i)) = "水域(KA1003)")
-                Next
-                frm.BeginInvoke(Sub() frm.btnImport.PerformClick())
-            End Sub,
-            CreateGDBTests.Ok(msgs))
+        Dim msgs = TestEnv.LayerAddThroughForm("水域(KA1003)")
 
         Assert.Equal({"インポートが終了しました。"}, msgs)
-        Assert.Contains("河川図{水域(KA1003)}", CreateGDBTests.MapTree())
-        Assert.Equal(0, CreateGDBTests.ReadGdb(GDBNAME).Tables("K_SUIIKI_PGN").Rows.Count)
+        Assert.Contains("河川図{水域(KA1003)}", TestEnv.MapTree())
+        Assert.Equal(0, TestEnv.ReadGdb(GDBNAME).Tables("K_SUIIKI_PGN").Rows.Count)
     End Sub
 
     <Fact>
     Public Sub ImportOfNothingEndsWithTheCodesMessages()
         Dim tmp = NewRiverGdb()
         Directory.CreateDirectory(Path.Combine(tmp, "in", "533946"))
-        Dim before = CreateGDBTests.MapTree()
+        Dim before = TestEnv.MapTree()
 
         Dim none = ImportThroughForm(Path.Combine(tmp, "in"), {}, more:=Sub(f) CType(f, frmImportGDB).btnCancel.PerformClick())
         Dim empty = ImportThroughForm(Path.Combine(tmp, "in"), {"533946"})
 
         Assert.Equal({"ファイルまたはフォルダーが選択されていません"}, none)
         Assert.Equal({"インポートが終了しました。"}, empty)
-        Assert.Equal(before, CreateGDBTests.MapTree())
+        Assert.Equal(before, TestEnv.MapTree())
     End Sub
 
     <Fact>

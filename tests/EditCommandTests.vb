@@ -16,59 +16,28 @@ Public Class EditCommandTests
     Private Const C As String = "LINESTRING (139.75 35.625, 139.875 35.625)"
     Private Const Up As String = "LINESTRING (139.5 35.5, 139.5 35.625)"
 
-    Private Shared ReadOnly Property Editor As ESRI.ArcGIS.Editor.Editor
-        Get
-            Return TestEnv.Host.Application.Editor
-        End Get
-    End Property
-
-    Private Shared Function Panel() As dcwEditLayer
-        Return CType(CType(EditLayerExt.GetSelectionCountWindow(), ESRI.ArcGIS.ArcMapUI.DockWindow).Control, dcwEditLayer)
-    End Function
-
-    ''' <summary>Chooses the command in the edit-layer window and clicks 編集コマンド実行.</summary>
-    Private Shared Sub Run(command As String)
-        Panel().lstCommand.SelectedItem = command
-        TestEnv.Host.Click("MapPointEdit")
-    End Sub
-
     ''' <summary>
     ''' A river geodatabase with the empty layer 河川中心線(KL1001) added by 新規レイヤー追加, an edit session on it
     ''' (the layer chosen and made the editor's target), and the arcs drawn: アーク作成, then one sketch finished per arc.
     ''' </summary>
     Private Shared Function Drawn(ParamArray arcs() As String) As IFeatureLayer
-        CreateGDBTests.CreateThroughForm(TestEnv.NewInstall(), 1, 1, 1)
-        TestEnv.RunModal(Sub() TestEnv.Host.Click("ImportGDB"),
-            Sub(f)
-                Dim frm = CType(f, frmImportGDB)
-                frm.btnLayerAdd.PerformClick()
-                frm.cboDataset.SelectedItem = "河川図"
-                For i = 0 To frm.lstAddLayerList.Items.Count - 1
-                    frm.lstAddLayerList.SetSelected(i, CStr(frm.lstAddLayerList.Items(i)) = "河川中心線(KL1001)")
-                Next
-                frm.BeginInvoke(Sub() frm.btnImport.PerformClick())
-            End Sub,
-            Sub(m) TestEnv.Click(m, "OK"))
+        TestEnv.CreateThroughForm(TestEnv.NewInstall(), 1, 1, 1)
+        TestEnv.LayerAddThroughForm("河川中心線(KL1001)")
         TestEnv.Host.Click("EditStart")
-        Panel().lstLayer.SelectedItem = "河川中心線(KL1001)"
+        TestEnv.Panel().lstLayer.SelectedItem = "河川中心線(KL1001)"
         Dim layer = CType(fncGetLayerObjct("K_CHUSIN_ARC"), IFeatureLayer)
-        Editor.SetCurrentLayer(layer, 0)
-        Run("アーク作成")
+        TestEnv.Editor.SetCurrentLayer(layer, 0)
+        TestEnv.RunEditCommand("アーク作成")
         For Each arc In arcs
-            Editor.Geometry = GeometryBridge.FromWkt(arc, esriGeometryType.esriGeometryPolyline, Nothing)
-            Editor.FinishSketch()
+            TestEnv.Editor.Geometry = GeometryBridge.FromWkt(arc, esriGeometryType.esriGeometryPolyline, Nothing)
+            TestEnv.Editor.FinishSketch()
         Next
         Return layer
     End Function
 
     ''' <summary>The layer's features as "shape|Arrow_Id", in object id order.</summary>
     Private Shared Function Arcs(layer As IFeatureLayer) As List(Of String)
-        Dim r As New List(Of String), c = layer.FeatureClass.Search(Nothing, False), f = c.NextFeature()
-        Do Until f Is Nothing
-            r.Add(GeometryBridge.ToWkt(f.Shape) & "|" & f.Value(f.Fields.FindField("Arrow_Id")).ToString())
-            f = c.NextFeature()
-        Loop
-        Return r
+        Return TestEnv.Features(layer).Select(Function(f) GeometryBridge.ToWkt(f.Shape) & "|" & TestEnv.Value(f, "Arrow_Id")).ToList()
     End Function
 
     ''' <summary>Selects the layer's features with these object ids (what the user's clicks do).</summary>
@@ -87,7 +56,7 @@ Public Class EditCommandTests
 
         Assert.Equal("esriEditor.LineFeatureTool", CType(TestEnv.Host.Application.CurrentTool, HostCommand).Id)
         Assert.Equal({A & "|"}, Arcs(layer))
-        Run("点作成")
+        TestEnv.RunEditCommand("点作成")
         Assert.Equal("esriEditor.PointFeatureTool", CType(TestEnv.Host.Application.CurrentTool, HostCommand).Id)
     End Sub
 
@@ -96,7 +65,7 @@ Public Class EditCommandTests
         Dim layer = Drawn(A, Up)
         Dim geo = CType(layer, IGeoFeatureLayer)
 
-        Run("アーク方向表示")
+        TestEnv.RunEditCommand("アーク方向表示")
 
         Assert.Equal({A & "|>", Up & "|<"}, Arcs(layer))
         Assert.True(geo.DisplayAnnotation)
@@ -107,11 +76,11 @@ Public Class EditCommandTests
         Dim line = CType(geo.Renderer.SymbolByFeature(Nothing), ILineSymbol)
         Assert.Equal(line.Color.RGB, label.Symbol.Color.RGB)
 
-        Run("アーク方向非表示")
+        TestEnv.RunEditCommand("アーク方向非表示")
         Assert.False(geo.DisplayAnnotation)
 
         Pick(layer, "1,2")
-        Run("アーク方向反転")
+        TestEnv.RunEditCommand("アーク方向反転")
         Assert.Equal({"LINESTRING (139.625 35.5, 139.5 35.5)|<", "LINESTRING (139.5 35.625, 139.5 35.5)|>"}, Arcs(layer))
     End Sub
 
@@ -120,19 +89,19 @@ Public Class EditCommandTests
         Dim layer = Drawn(A, B, C, Up)
         Pick(layer, "1,2,3")
 
-        Run("アーク結合")
+        TestEnv.RunEditCommand("アーク結合")
 
         Dim joined = "139.5 35.5, 139.625 35.5, 139.75 35.625, 139.875 35.625"
         Assert.Equal({"LINESTRING (" & joined & ")|>", Up & "|"}, Arcs(layer))
 
         ' two arcs: joined at their nearest ends (here both starts, so the first is walked backwards)
         Pick(layer, "1,4")
-        Run("アーク結合")
+        TestEnv.RunEditCommand("アーク結合")
         Dim back = "LINESTRING (139.875 35.625, 139.75 35.625, 139.625 35.5, 139.5 35.5, 139.5 35.625)"
         Assert.Equal({back & "|<"}, Arcs(layer))
 
         Pick(layer, "1")
-        Run("アーク分割")
+        TestEnv.RunEditCommand("アーク分割")
         Assert.Equal({back & "|"}, Arcs(layer))
         Assert.Equal("{5609B740-112F-11D2-84A9-0000F875B9C6}", CType(TestEnv.Host.Application.CurrentTool, HostCommand).Id)
     End Sub
@@ -142,7 +111,7 @@ Public Class EditCommandTests
         Dim layer = Drawn(A, B, C)
         Pick(layer, "2")
 
-        Run("属性データ編集")
+        TestEnv.RunEditCommand("属性データ編集")
 
         Dim window = Application.OpenForms.Cast(Of Form)().Last(Function(f) f.Text = "属性")
         Dim grid = TestEnv.Find(Of DataGridView)(window, "")
@@ -154,10 +123,10 @@ Public Class EditCommandTests
         grid.EndEdit()
         window.Close()
         TestEnv.Host.Click("EditClip")
-        Dim saved = CreateGDBTests.ReadGdb(GDBNAME).Tables("K_CHUSIN_ARC").Rows.Cast(Of DataRow)()
+        Dim saved = TestEnv.ReadGdb(GDBNAME).Tables("K_CHUSIN_ARC").Rows.Cast(Of DataRow)()
         Assert.Equal({"", "多摩川", ""}, saved.Select(Function(r) If(IsDBNull(r("河川名")), "", CStr(r("河川名")))))
 
-        Run("無属性図形チェック")
+        TestEnv.RunEditCommand("無属性図形チェック")
         Assert.Equal({1, 3}, Selected(layer))
     End Sub
 End Class

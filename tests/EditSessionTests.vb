@@ -10,24 +10,14 @@ Public Class EditSessionTests
 
     Private Const Mesh As String = "POLYGON ((139.625 35.6667, 139.625 35.75, 139.75 35.75, 139.75 35.6667, 139.625 35.6667))"   ' clockwise, as stored
 
-    Private Shared ReadOnly Property Editor As ESRI.ArcGIS.Editor.Editor
-        Get
-            Return TestEnv.Host.Application.Editor
-        End Get
-    End Property
-
     Private Shared Function Window() As DockWindow
         Return CType(EditLayerExt.GetSelectionCountWindow(), DockWindow)
-    End Function
-
-    Private Shared Function Panel() As dcwEditLayer
-        Return CType(Window().Control, dcwEditLayer)
     End Function
 
     Private Shared Function Layer(name As String) As IFeatureLayer
         Dim id As New UID
         id.Value = "{E156D7E5-22AF-11D3-9F99-00C04F6BC78E}"
-        Dim e = CreateGDBTests.Map.Layers(id, True)
+        Dim e = TestEnv.Map.Layers(id, True)
         e.Reset()
         Dim l = e.Next()
         Do Until l Is Nothing OrElse l.Name = name
@@ -37,7 +27,7 @@ Public Class EditSessionTests
     End Function
 
     Private Shared Function SavedMeshes() As Integer
-        Return CreateGDBTests.ReadGdb(GDBNAME.Replace("\", "/")).Tables("Mesh2").Rows.Count
+        Return TestEnv.ReadGdb(GDBNAME.Replace("\", "/")).Tables("Mesh2").Rows.Count
     End Function
 
     Private Shared Function Shape(l As IFeatureLayer) As String
@@ -53,7 +43,7 @@ Public Class EditSessionTests
     ''' <summary>A new river geodatabase with one 2nd mesh, stored outside an edit session.</summary>
     Private Shared Function GdbWithOneMesh() As IFeatureLayer
         Dim tmp = TestEnv.NewInstall()
-        CreateGDBTests.CreateThroughForm(tmp, 0, 1, 1)
+        TestEnv.CreateThroughForm(tmp, 0, 1, 1)
         Dim mesh2 = Layer("２次メッシュ")
         Dim f = mesh2.FeatureClass.CreateFeature()
         f.Shape = GeometryBridge.FromWkt(Mesh, esriGeometryType.esriGeometryPolygon, Nothing)
@@ -68,31 +58,31 @@ Public Class EditSessionTests
 
         TestEnv.Host.Click("EditStart")
 
-        Assert.Equal(esriEditState.esriStateEditing, Editor.EditState)
+        Assert.Equal(esriEditState.esriStateEditing, TestEnv.Editor.EditState)
         Assert.True(Window().IsVisible())
-        Assert.Equal({"２次メッシュ", "３次メッシュ"}, Panel().lstLayer.Items.Cast(Of String)())
+        Assert.Equal({"２次メッシュ", "３次メッシュ"}, TestEnv.Panel().lstLayer.Items.Cast(Of String)())
         Assert.Equal({False, True, True, True}, {Enabled("EditStart"), Enabled("EditClip"), Enabled("EditEnd"), Enabled("MapPointEdit")})
 
         ' the layer choice: only it selectable; 全件選択 and 削除 act on it; 編集の保存 writes the file
-        Panel().lstLayer.SelectedIndex = 0
+        TestEnv.Panel().lstLayer.SelectedIndex = 0
         Assert.Equal("２次メッシュ|Mesh2", EditLayerName & "|" & EditFeatureClassName)
         Assert.Equal({True, False}, {mesh2.Selectable, Layer("３次メッシュ").Selectable})
-        Panel().btnSelectAll.PerformClick()
+        TestEnv.Panel().btnSelectAll.PerformClick()
         Assert.Equal(1, CType(mesh2, IFeatureSelection).SelectionSet.Count)
-        Panel().btnDelete.PerformClick()
+        TestEnv.Panel().btnDelete.PerformClick()
         Assert.Equal(1, SavedMeshes())
         TestEnv.Host.Click("EditClip")
         Assert.Equal(0, SavedMeshes())
 
         ' the command choice, run by MapPointEdit
-        Panel().lstCommand.SelectedItem = "点作成"
+        TestEnv.Panel().lstCommand.SelectedItem = "点作成"
         Assert.Equal("点作成", EditCommand)
         TestEnv.Host.Click("MapPointEdit")
         Assert.Equal("esriEditor.PointFeatureTool", CType(TestEnv.Host.Application.CurrentTool, HostCommand).Id)
 
         TestEnv.Host.Click("EditEnd")
 
-        Assert.Equal(esriEditState.esriStateNotEditing, Editor.EditState)
+        Assert.Equal(esriEditState.esriStateNotEditing, TestEnv.Editor.EditState)
         Assert.False(Window().IsVisible())
         Assert.Null(TestEnv.Host.Application.CurrentTool)
         Assert.Equal({True, False, False, False}, {Enabled("EditStart"), Enabled("EditClip"), Enabled("EditEnd"), Enabled("MapPointEdit")})
@@ -100,9 +90,9 @@ Public Class EditSessionTests
         ' a map without target layers
         CType(TestEnv.Host.Application.Document, MxDocument).NewMap()
         Dim msgs As New List(Of String)
-        TestEnv.RunModal(Sub() TestEnv.Host.Click("EditStart"), CreateGDBTests.Ok(msgs))
+        TestEnv.RunModal(Sub() TestEnv.Host.Click("EditStart"), TestEnv.Ok(msgs))
         Assert.Equal({"編集対象のレイヤーがありません"}, msgs)
-        Assert.Equal(esriEditState.esriStateNotEditing, Editor.EditState)
+        Assert.Equal(esriEditState.esriStateNotEditing, TestEnv.Editor.EditState)
     End Sub
 
     <Fact>
@@ -110,29 +100,29 @@ Public Class EditSessionTests
         Dim mesh2 = GdbWithOneMesh()
         Dim moved = Mesh.Replace("139.75 35.75", "139.76 35.76")
         TestEnv.Host.Click("EditStart")
-        Panel().lstLayer.SelectedIndex = 0
-        Panel().btnSelectAll.PerformClick()
+        TestEnv.Panel().lstLayer.SelectedIndex = 0
+        TestEnv.Panel().btnSelectAll.PerformClick()
 
         ' another command: the sketch is not written
-        Panel().lstCommand.SelectedItem = "アーク作成"
-        Editor.Geometry = GeometryBridge.FromWkt(moved, esriGeometryType.esriGeometryPolygon, Nothing)
-        Editor.ModifySketch()
+        TestEnv.Panel().lstCommand.SelectedItem = "アーク作成"
+        TestEnv.Editor.Geometry = GeometryBridge.FromWkt(moved, esriGeometryType.esriGeometryPolygon, Nothing)
+        TestEnv.Editor.ModifySketch()
         Assert.Equal(Mesh, Shape(mesh2))
 
         ' ポリゴン編集: a moved vertex is written; an added one is refused and the sketch reset
-        Panel().lstCommand.SelectedItem = "ポリゴン編集"
-        Editor.ModifySketch()
+        TestEnv.Panel().lstCommand.SelectedItem = "ポリゴン編集"
+        TestEnv.Editor.ModifySketch()
         Assert.Equal(moved, Shape(mesh2))
         Dim msgs As New List(Of String)
-        Editor.Geometry = GeometryBridge.FromWkt(Mesh.Replace("139.625 35.75,", "139.625 35.75, 139.7 35.76,"), esriGeometryType.esriGeometryPolygon, Nothing)
-        TestEnv.RunModal(Sub() Editor.ModifySketch(), CreateGDBTests.Ok(msgs))
+        TestEnv.Editor.Geometry = GeometryBridge.FromWkt(Mesh.Replace("139.625 35.75,", "139.625 35.75, 139.7 35.76,"), esriGeometryType.esriGeometryPolygon, Nothing)
+        TestEnv.RunModal(Sub() TestEnv.Editor.ModifySketch(), TestEnv.Ok(msgs))
         Assert.Equal({"頂点の数を増減させる場合は、ポリゴンを削除し、アークからポリゴンを再定義してください"}, msgs)
-        Assert.Equal(moved, GeometryBridge.ToWkt(Editor.Geometry))
+        Assert.Equal(moved, GeometryBridge.ToWkt(TestEnv.Editor.Geometry))
 
         ' after the session the editor's events are no longer handled (no message about the cleared selection)
         TestEnv.Host.Click("EditEnd")
-        Editor.Geometry = GeometryBridge.FromWkt(Mesh, esriGeometryType.esriGeometryPolygon, Nothing)
-        TestEnv.RunModal(Sub() Editor.ModifySketch())
+        TestEnv.Editor.Geometry = GeometryBridge.FromWkt(Mesh, esriGeometryType.esriGeometryPolygon, Nothing)
+        TestEnv.RunModal(Sub() TestEnv.Editor.ModifySketch())
         Assert.Equal(moved, Shape(mesh2))
     End Sub
 End Class

@@ -14,9 +14,9 @@ Public Class ImportSHPTests
     <Fact>
     Public Sub ImportAppendsTheMasterShapefileAndLogsTheSkippedOnes()
         Dim tmp = TestEnv.NewInstall()
-        CreateGDBTests.CreateThroughForm(tmp, 0, 1, 1)
+        TestEnv.CreateThroughForm(tmp, 0, 1, 1)
         ' two more master shapefiles: chusin (its 河川コード empty) and suiiki (its 水系 83|5 taken out of 水系マスタ)
-        Dim ds = CreateGDBTests.ReadGdb(MASTERMDB)
+        Dim ds = TestEnv.ReadGdb(MASTERMDB)
         ds.Tables("シェープマスター").Rows.Add("chusin.shp", "河川中心線", "KL1001", "K_CHUSIN_ARC", "河川図", "河川図")
         ds.Tables("シェープマスター").Rows.Add("suiiki.shp", "水域界", "KL1002", "K_SUIIKI_ARC", "河川図", "河川図")
         ds.Tables("水系マスタ").Select("水系コード = 5").Single().Delete()
@@ -41,14 +41,14 @@ Public Class ImportSHPTests
                 frm.btnLoadFile_AllSel.PerformClick()
                 frm.BeginInvoke(Sub() frm.btnImport.PerformClick())
             End Sub,
-            CreateGDBTests.Ok(msgs))
+            TestEnv.Ok(msgs))
 
         Assert.Equal({"シェープファイルのインポートが完了しました"}, msgs)
-        Dim gdb = CreateGDBTests.ReadGdb(GDBNAME)
+        Dim gdb = TestEnv.ReadGdb(GDBNAME)
         Assert.Equal({"POINT (10.5 20.25)|1|石狩観測所|8101010001", "POINT (11 21)|2|旭川|8101010001", "POINT (12 22)|3||8101010001"},
                      gdb.Tables("R_KANSOKU_PNT").Rows.Cast(Of DataRow).Select(Function(r) String.Join("|", r.ItemArray.Skip(1).Take(4))))
         Assert.False(gdb.Tables.Contains("K_CHUSIN_ARC") OrElse gdb.Tables.Contains("K_SUIIKI_ARC"))
-        Assert.Equal("メッシュ{２次メッシュ,３次メッシュ},基盤{河川図{},流域図{観測所(RP2001)}}", CreateGDBTests.MapTree())
+        Assert.Equal("メッシュ{２次メッシュ,３次メッシュ},基盤{河川図{},流域図{観測所(RP2001)}}", TestEnv.MapTree())
         Dim log = File.ReadAllText(ERRLOGFaileName, Text.Encoding.GetEncoding(932))
         Assert.Contains("other.shp は河川ツール対象レイヤーではありません。" & vbCrLf, log)
         Assert.Contains("chusin.shp は河川ツール対象レイヤーではありません。属性項目「河川コード」が存在しません。", log)

@@ -23,7 +23,7 @@ Public Class LoadGDBTests
                 TestEnv.Click(g, "btnOK")
             End Sub,
             Sub(f) f.BeginInvoke(Sub() CType(f, frmCreateGDB).btnCreateGDB.PerformClick()),
-            CreateGDBTests.Ok(msgs)}
+            TestEnv.Ok(msgs)}
         steps.AddRange(more)
         TestEnv.RunModal(Sub() TestEnv.Host.Click("CreateGDB"), steps.ToArray())
         Return msgs
@@ -34,7 +34,7 @@ Public Class LoadGDBTests
         ' made by the create command (基盤図, zone 9); K_CHUSIN_ARC in 河川図 is a master layer of 基盤図, while
         ' R_KANSOKU_PNT belongs to 流域図 and E_FISH_PNT (河川環境) is not for 基盤図
         Dim tmp = TestEnv.NewInstall()
-        CreateGDBTests.CreateThroughForm(tmp, 0, 1, 1)
+        TestEnv.CreateThroughForm(tmp, 0, 1, 1)
         Dim gdb = GDBNAME
         For Each fc In {"K_CHUSIN_ARC|河川図", "R_KANSOKU_PNT|河川図", "E_FISH_PNT|河川環境", "R_SOHAN_MSH|流域図"}
             Assert.True(CreateFeature(MASTERGDB, gdb, fc.Split("|"c)(0), fc.Split("|"c)(1)), fc)
@@ -45,9 +45,9 @@ Public Class LoadGDBTests
         Dim msgs = LoadThroughForm(gdb, 1)
 
         Assert.Equal({"読み込みが完了しました"}, msgs)
-        Assert.Equal("メッシュ{２次メッシュ,３次メッシュ},基盤{河川図{河川中心線(KL1001)},流域図{想定氾濫区域メッシュ(RA2002)}}", CreateGDBTests.MapTree())
+        Assert.Equal("メッシュ{２次メッシュ,３次メッシュ},基盤{河川図{河川中心線(KL1001)},流域図{想定氾濫区域メッシュ(RA2002)}}", TestEnv.MapTree())
         ' NewOld is set only by the create job, so after a fresh start the Tokyo-datum zone 9 is used
-        Assert.Equal(30169, GeometryBridge.SpatialReferenceCode(CreateGDBTests.Map.SpatialReference))
+        Assert.Equal(30169, GeometryBridge.SpatialReferenceCode(TestEnv.Map.SpatialReference))
         Dim log = File.ReadAllText(ERRLOGFaileName, Text.Encoding.GetEncoding("shift_jis"))
         Assert.Contains("[R_KANSOKU_PNT]は河川ツールの対象レイヤーではありません。", log)
         Assert.Contains("[E_FISH_PNT]は河川ツールの対象レイヤーではありません。", log)
@@ -68,6 +68,6 @@ Public Class LoadGDBTests
         Dim msgs = LoadThroughForm(other, 1, Sub(f) CType(f, frmCreateGDB).btnCancel.PerformClick())
 
         Assert.Equal({"ジオデータベースのファイル形式が異なります。"}, msgs)
-        Assert.Equal(0, CreateGDBTests.Map.LayerCount)
+        Assert.Equal(0, TestEnv.Map.LayerCount)
     End Sub
 End Class

@@ -10,10 +10,6 @@ Public Class PolygonEditTests
 
     Private Const Arcs As String = "水域界(KL1002)", Polygons As String = "水域(KA1003)"
 
-    Private Shared Function Panel() As dcwEditLayer
-        Return CType(CType(EditLayerExt.GetSelectionCountWindow(), DockWindow).Control, dcwEditLayer)
-    End Function
-
     ''' <summary>The four sides of the square x0..x1 × 35..35.01, as line coordinates.</summary>
     Private Shared Function Square(x0 As String, x1 As String) As String()
         Dim c = {x0 & " 35", x0 & " 35.01", x1 & " 35.01", x1 & " 35"}
@@ -25,15 +21,8 @@ Public Class PolygonEditTests
     ''' 水域 is empty, both in the map; the edit session is started. Returns the two layers.
     ''' </summary>
     Private Shared Function Install(ParamArray lines() As String) As IFeatureLayer()
-        CreateGDBTests.CreateThroughForm(TestEnv.NewInstall(), 0, 1, 1)
-        Dim layers = {"K_SUIIKI_ARC", "K_SUIIKI_PGN"}.Select(
-            Function(fc, i)
-                Assert.True(CreateFeature(MASTERGDB, GDBNAME, fc, "河川図"))
-                Dim l As New FeatureLayer With {.Name = {Arcs, Polygons}(i)}
-                l.FeatureClass = CType(Workspace.Open(GDBNAME), IFeatureWorkspace).OpenFeatureClass(fc)
-                CreateGDBTests.Map.AddLayer(l)
-                Return CType(l, IFeatureLayer)
-            End Function).ToArray()
+        TestEnv.CreateThroughForm(TestEnv.NewInstall(), 0, 1, 1)
+        Dim layers = {TestEnv.AddMasterLayer("K_SUIIKI_ARC", "河川図", Arcs), TestEnv.AddMasterLayer("K_SUIIKI_PGN", "河川図", Polygons)}
         For Each line In lines
             Dim f = layers(0).FeatureClass.CreateFeature()
             f.Shape = GeometryBridge.FromWkt("LINESTRING (" & line.Replace("6:", "") & ")", esriGeometryType.esriGeometryPolyline, Nothing)
@@ -46,16 +35,15 @@ Public Class PolygonEditTests
 
     ''' <summary>Chooses the layer in the edit-layer window (which clears its selection), then selects where.</summary>
     Private Shared Sub Pick(layer As IFeatureLayer, where As String)
-        Panel().lstLayer.SelectedItem = layer.Name
+        TestEnv.Panel().lstLayer.SelectedItem = layer.Name
         CType(layer, IFeatureSelection).SelectFeatures(New QueryFilter With {.WhereClause = where}, esriSelectionResultEnum.esriSelectionResultNew, False)
     End Sub
 
     ''' <summary>Runs the command by MapPointEdit; each message shown is noted and answered by the next button.</summary>
     Private Shared Function Run(command As String, ParamArray buttons() As String) As List(Of String)
         Dim msgs As New List(Of String)
-        Panel().lstCommand.SelectedIndex = -1
-        Panel().lstCommand.SelectedItem = command
-        TestEnv.RunModal(Sub() TestEnv.Host.Click("MapPointEdit"),
+        TestEnv.Panel().lstCommand.SelectedIndex = -1
+        TestEnv.RunModal(Sub() TestEnv.RunEditCommand(command),
                          buttons.Select(Function(b) CType(Sub(m As Form)
                                                               msgs.Add(TestEnv.MessageText(m))
                                                               TestEnv.Click(m, b)
@@ -65,12 +53,7 @@ Public Class PolygonEditTests
 
     ''' <summary>The layer's features as "Id|WKT", in OID order.</summary>
     Private Shared Function Shapes(layer As IFeatureLayer) As List(Of String)
-        Dim r As New List(Of String), c = layer.FeatureClass.Search(Nothing, False), f = c.NextFeature()
-        Do Until f Is Nothing
-            r.Add(CStr(f.Value(f.Fields.FindField("Id"))) & "|" & GeometryBridge.ToWkt(f.Shape))
-            f = c.NextFeature()
-        Loop
-        Return r
+        Return TestEnv.Features(layer).Select(Function(f) TestEnv.Value(f, "Id") & "|" & GeometryBridge.ToWkt(f.Shape)).ToList()
     End Function
 
     <Fact>

@@ -2,14 +2,16 @@
 Public Class SettingsTests
     Inherits HostTest
 
-    ''' <summary>Clicks the command and runs onForm on the settings form; returns the values it showed.</summary>
-    Private Shared Function OpenSettings(onForm As Action(Of frmIniSetting)) As String
+    ''' <summary>Clicks the command, sets 矢印サイズ and エラーログ on the settings form and presses button; returns the values it showed.</summary>
+    Private Shared Function OpenSettings(arrowSize As Integer, errlog As Boolean, button As String) As String
         Dim shown = ""
         TestEnv.RunModal(Sub() TestEnv.Host.Click("ConverterSetting"),
                          Sub(f)
                              Dim s = CType(f, frmIniSetting)
                              shown = String.Join(",", s.nudArrowSize.Value, s.nudDMOut.Value, s.chkMeshFolderName.Checked, s.chkMeshBorderCut.Checked, s.chkErrlog.Checked, s.chkEditTipText.Checked)
-                             onForm(s)
+                             s.nudArrowSize.Value = arrowSize
+                             s.chkErrlog.Checked = errlog
+                             TestEnv.Click(s, button)
                          End Sub)
         Return shown
     End Function
@@ -19,21 +21,13 @@ Public Class SettingsTests
         Dim tmp = TestEnv.NewInstall()
         Dim ini = Path.Combine(tmp, "appdata", "SoldaDor", "OBVOZOArcGISRiverCensus", "RiverCensus.ini")
         Try
-            Dim first = OpenSettings(Sub(s)
-                                         s.nudArrowSize.Value = 5
-                                         s.chkErrlog.Checked = True
-                                         s.btnOK.PerformClick()
-                                     End Sub)
+            Dim first = OpenSettings(5, True, "btnOK")
 
             Assert.Equal("3,2,False,False,False,False", first)
             Assert.Equal({"[View]", "ArrowSize=5", "DMOut=2", "MeshFolderName=False", "MeshBorderCut=False", "Errlog=True", "EditTipText=False"}, File.ReadAllLines(ini))
             Assert.Equal(5L, gvlArrowHyoujiSize)
             Dim saved = File.ReadAllText(ini)
-            Dim second = OpenSettings(Sub(s)
-                                          s.nudArrowSize.Value = 9
-                                          s.chkErrlog.Checked = False
-                                          s.btnCancel.PerformClick()
-                                      End Sub)
+            Dim second = OpenSettings(9, False, "btnCancel")
             Assert.Equal("5,2,False,False,True,False", second)
             Assert.Equal(saved, File.ReadAllText(ini))
             Assert.Equal(5L, gvlArrowHyoujiSize)

@@ -1,5 +1,7 @@
+Imports ESRI.ArcGIS.Carto
 Imports ESRI.ArcGIS.Editor
 Imports ESRI.ArcGIS.esriSystem
+Imports ESRI.ArcGIS.Geodatabase
 
 ' One add-in host per test process and shared globals: the tests run one at a time.
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
@@ -143,6 +145,121 @@ Public Module TestEnv
         If b Is Nothing Then Throw New InvalidOperationException("no button " & name & " on " & f.GetType().Name)
         b.PerformClick()
     End Sub
+
+    ''' <summary>The host's focus map.</summary>
+    Public ReadOnly Property Map As Global.ESRI.ArcGIS.Carto.Map
+        Get
+            Return CType(CType(Host.Application.Document, ESRI.ArcGIS.ArcMapUI.IMxDocument).FocusMap, Global.ESRI.ArcGIS.Carto.Map)
+        End Get
+    End Property
+
+    ''' <summary>The host's editor.</summary>
+    Public ReadOnly Property Editor As ESRI.ArcGIS.Editor.Editor
+        Get
+            Return Host.Application.Editor
+        End Get
+    End Property
+
+    ''' <summary>The map's layers as text: groups as name{children}.</summary>
+    Public Function MapTree() As String
+        Return String.Join(",", Enumerable.Range(0, Map.LayerCount).Select(Function(i) Tree(Map.Layer(i))))
+    End Function
+
+    Private Function Tree(l As ILayer) As String
+        Dim g = TryCast(l, ICompositeLayer)
+        If g Is Nothing Then Return l.Name
+        Return l.Name & "{" & String.Join(",", Enumerable.Range(0, g.Count).Select(Function(i) Tree(g.Layer(i)))) & "}"
+    End Function
+
+    ''' <summary>A step that notes a MsgBox's text and presses OK.</summary>
+    Public Function Ok(msgs As List(Of String)) As Action(Of Form)
+        Return Sub(m)
+                   msgs.Add(MessageText(m))
+                   Click(m, "OK")
+               End Sub
+    End Function
+
+    ''' <summary>Clicks CreateGDB; on frmCreateGDB picks 編集対象 row type, folder, kind (0 .mdb, 1 .gdb), 水系 row suikei, 作成; runs more; returns the messages.</summary>
+    Public Function CreateThroughForm(folder As String, type As Integer, suikei As Integer, kind As Integer, ParamArray more() As Action(Of Form)) As List(Of String)
+        Dim msgs As New List(Of String)
+        Dim steps As New List(Of Action(Of Form)) From {
+            Sub(f)
+                Dim frm = CType(f, frmCreateGDB)
+                frm.cboTypeSetting.SelectedIndex = type
+                frm.cboGDBSetting.SelectedIndex = kind
+                frm.labGDBFolder.Text = folder
+                frm.BeginInvoke(Sub() frm.cboSuikeiSetting.SelectedIndex = suikei)
+            End Sub,
+            Ok(msgs),
+            Sub(f) f.BeginInvoke(Sub() CType(f, frmCreateGDB).btnCreateGDB.PerformClick()),
+            Ok(msgs)}
+        steps.AddRange(more)
+        RunModal(Sub() Host.Click("CreateGDB"), steps.ToArray())
+        Return msgs
+    End Function
+
+    ''' <summary>A geodatabase (.mdb file or .gdb folder) as the stand-ins' stored DataSet.</summary>
+    Public Function ReadGdb(path As String) As DataSet
+        Dim ds As New DataSet
+        ds.ReadXml(If(Directory.Exists(path), IO.Path.Combine(path, "gdb.xml"), path), XmlReadMode.ReadSchema)
+        Return ds
+    End Function
+
+    ''' <summary>Clicks インポート, adds the empty 河川図 layer name by 新規レイヤー追加 and presses OK; returns the messages shown.</summary>
+    Public Function LayerAddThroughForm(name As String) As List(Of String)
+        Dim msgs As New List(Of String)
+        RunModal(Sub() Host.Click("ImportGDB"),
+            Sub(f)
+                Dim frm = CType(f, frmImportGDB)
+                frm.btnLayerAdd.PerformClick()
+                frm.cboDataset.SelectedItem = "河川図"
+                For i = 0 To frm.lstAddLayerList.Items.Count - 1
+                    frm.lstAddLayerList.SetSelected(i, CStr(frm.lstAddLayerList.Items(i)) = name)
+                Next
+                frm.BeginInvoke(Sub() frm.btnImport.PerformClick())
+            End Sub,
+            Ok(msgs))
+        Return msgs
+    End Function
+
+    ''' <summary>Makes the empty master feature class fc in dataset of GDBNAME and adds it to the map as layer name.</summary>
+    Public Function AddMasterLayer(fc As String, dataset As String, name As String) As IFeatureLayer
+        Assert.True(CreateFeature(MASTERGDB, GDBNAME, fc, dataset))
+        Dim l As New FeatureLayer With {.FeatureClass = CType(Workspace.Open(GDBNAME), IFeatureWorkspace).OpenFeatureClass(fc), .Name = name}
+        Map.AddLayer(l)
+        Return l
+    End Function
+
+    ''' <summary>The control of the edit-layer window (編集対象レイヤー, 編集コマンド).</summary>
+    Public Function Panel() As dcwEditLayer
+        Return CType(CType(EditLayerExt.GetSelectionCountWindow(), ESRI.ArcGIS.ArcMapUI.DockWindow).Control, dcwEditLayer)
+    End Function
+
+    ''' <summary>Chooses the command in the edit-layer window and clicks 編集コマンド実行 (MapPointEdit).</summary>
+    Public Sub RunEditCommand(command As String)
+        Panel().lstCommand.SelectedItem = command
+        Host.Click("MapPointEdit")
+    End Sub
+
+    ''' <summary>The layer's features, in object id order.</summary>
+    Public Function Features(layer As IFeatureLayer) As List(Of IFeature)
+        Dim c = layer.FeatureClass.Search(Nothing, False)
+        Dim r As New List(Of IFeature), f = c.NextFeature()
+        Do Until f Is Nothing
+            r.Add(f) : f = c.NextFeature()
+        Loop
+        Return r
+    End Function
+
+    ''' <summary>The features of the map layer of feature class fcName, in object id order.</summary>
+    Public Function Features(fcName As String) As List(Of IFeature)
+        Return Features(CType(fncGetLayerObjct(fcName), IFeatureLayer))
+    End Function
+
+    ''' <summary>A feature's value of field as text ("" for Null).</summary>
+    Public Function Value(f As IFeature, field As String) As String
+        Return f.Value(f.Fields.FindField(field)).ToString()
+    End Function
 End Module
 
 ''' <summary>

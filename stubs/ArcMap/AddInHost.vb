@@ -49,13 +49,12 @@ Public Class AddInHost
             Dim ext = TryCast(create(e), Extension)
             If ext Is Nothing Then Continue For
             host.m_extensions.Add(ext)
-            ext.DoStartup()
         Next
         For Each e In addIn.Descendants(ns + "DockableWindow")
             Dim w = TryCast(create(e), DockableWindow)
             If w Is Nothing Then Continue For
             host.m_windows.Add(w)
-            Dim ctl = Control.FromHandle(w.DoCreateChild(host.Application))
+            Dim ctl = Control.FromHandle(w.DoCreateChild())
             Dim dw As New DockWindow(e.@caption, ctl)
             host.Application.DockableWindows(e.@id) = dw
             Dim placement = e.Element(ns + "InitialPlacement")
@@ -91,9 +90,8 @@ Public Class AddInHost
         Application.Document.CommandBars.Find(id, False, False).Execute()
     End Sub
 
-    ''' <summary>Ends the add-in: extensions, dockable windows, then the startup object.</summary>
+    ''' <summary>Ends the add-in: dockable windows, then the startup object.</summary>
     Public Sub Shutdown()
-        For Each ext In m_extensions : ext.DoShutdown() : Next
         For Each w In m_windows : w.Dispose() : Next
         If m_startup IsNot Nothing Then m_startup.DoShutdown()
     End Sub

@@ -38,16 +38,6 @@ Namespace ESRI.ArcGIS.Desktop.AddIns
 
     ''' <summary>An add-in extension, created by the host at start when it is declared autoLoad.</summary>
     Public MustInherit Class Extension
-        Protected Overridable Sub OnStartup()
-        End Sub
-        Protected Overridable Sub OnShutdown()
-        End Sub
-        Public Sub DoStartup()
-            OnStartup()
-        End Sub
-        Public Sub DoShutdown()
-            OnShutdown()
-        End Sub
     End Class
 
     ''' <summary>
@@ -56,19 +46,12 @@ Namespace ESRI.ArcGIS.Desktop.AddIns
     ''' </summary>
     Public MustInherit Class DockableWindow
         Implements IDisposable
-        Private m_hook As Object
-        Protected ReadOnly Property Hook As Object
-            Get
-                Return m_hook
-            End Get
-        End Property
         Protected Overridable Function OnCreateChild() As IntPtr
             Return IntPtr.Zero
         End Function
         Protected Overridable Sub Dispose(disposing As Boolean)
         End Sub
-        Public Function DoCreateChild(hook As Object) As IntPtr
-            m_hook = hook
+        Public Function DoCreateChild() As IntPtr
             Return OnCreateChild()
         End Function
         Public Sub Dispose() Implements IDisposable.Dispose

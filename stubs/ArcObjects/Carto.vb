@@ -9,10 +9,6 @@ Namespace ESRI.ArcGIS.Carto
 
     Public Enum esriSelectionResultEnum
         esriSelectionResultNew = 0
-        esriSelectionResultAdd = 1
-        esriSelectionResultSubtract = 2
-        esriSelectionResultAnd = 3
-        esriSelectionResultXOR = 4
     End Enum
 
     Public Enum esriViewDrawPhase
@@ -20,11 +16,9 @@ Namespace ESRI.ArcGIS.Carto
         esriViewGeoSelection = 4
     End Enum
 
+    ''' <summary>The add-in assigns the number 2 (one label per part).</summary>
     Public Enum esriBasicNumLabelsOption
-        esriNoLabelRestrictions = 0
-        esriOneLabelPerName = 1
         esriOneLabelPerPart = 2
-        esriOneLabelPerShape = 3
     End Enum
 
     Public Interface ILayer
@@ -71,10 +65,6 @@ Namespace ESRI.ArcGIS.Carto
 
     Public Interface IMap
         Sub AddLayer(layer As ILayer)
-        Sub DeleteLayer(layer As ILayer)
-        Sub ClearSelection()
-        ReadOnly Property LayerCount As Integer
-        ReadOnly Property Layer(index As Integer) As ILayer
         ReadOnly Property Layers(Optional uid As UID = Nothing, Optional recursive As Boolean = False) As IEnumLayer
         Property MapUnits As esriUnits
         Property SpatialReference As ISpatialReference
@@ -88,7 +78,6 @@ Namespace ESRI.ArcGIS.Carto
 
     Public Interface IActiveView
         Property Extent As IEnvelope
-        ReadOnly Property FullExtent As IEnvelope
         Sub PartialRefresh(phase As esriViewDrawPhase, data As Object, envelope As IEnvelope)
         Sub Refresh()
     End Interface
@@ -212,22 +201,14 @@ Namespace ESRI.ArcGIS.Carto
             End If
         End Sub
 
-        Public Sub DeleteLayer(layer As ILayer) Implements IMap.DeleteLayer
-            If Remove(m_layers, layer) Then Adopt(layer, Nothing) : OnContentsChanged()
-        End Sub
-
-        Private Shared Function Remove(list As List(Of ILayer), layer As ILayer) As Boolean
-            If list.Remove(layer) Then Return True
-            Return list.OfType(Of GroupLayer).Any(Function(g) Remove(g.Items, layer))
-        End Function
-
-        Public ReadOnly Property LayerCount As Integer Implements IMap.LayerCount
+        ''' <summary>Top-level layers, for the host's table of contents.</summary>
+        Public ReadOnly Property LayerCount As Integer
             Get
                 Return m_layers.Count
             End Get
         End Property
 
-        Public ReadOnly Property Layer(index As Integer) As ILayer Implements IMap.Layer
+        Public ReadOnly Property Layer(index As Integer) As ILayer
             Get
                 Return m_layers(index)
             End Get
@@ -257,12 +238,6 @@ Namespace ESRI.ArcGIS.Carto
             Next
         End Sub
 
-        Public Sub ClearSelection() Implements IMap.ClearSelection
-            Dim found As New List(Of ILayer)
-            Collect(m_layers, Function(l) TypeOf l Is FeatureLayer, True, found)
-            For Each l As FeatureLayer In found : l.Clear() : Next
-        End Sub
-
         Public Sub SelectionChanged() Implements ISelectionEvents.SelectionChanged
             OnSelectionChanged()
         End Sub
@@ -276,7 +251,8 @@ Namespace ESRI.ArcGIS.Carto
             End Set
         End Property
 
-        Public ReadOnly Property FullExtent As IEnvelope Implements IActiveView.FullExtent
+        ''' <summary>The bounds of all layers' features (the extent until one is set).</summary>
+        Private ReadOnly Property FullExtent As IEnvelope
             Get
                 Dim e As New NtsEnvelope()
                 For Each l In m_layers : e.ExpandToInclude(CartoUtil.Bounds(l)) : Next
@@ -403,6 +379,7 @@ Namespace ESRI.ArcGIS.Carto
         End Property
 
         ' ---- selection ----
+        ''' <summary>A new selection (the only method the add-in uses): the features the filter admits.</summary>
         Public Sub SelectFeatures(filter As IQueryFilter, method As esriSelectionResultEnum, justOne As Boolean) Implements IFeatureSelection.SelectFeatures
             Dim found As New List(Of Integer)
             Dim c = m_fc.Search(filter, False)
@@ -412,13 +389,7 @@ Namespace ESRI.ArcGIS.Carto
                 If justOne Then Exit Do
                 f = c.NextFeature()
             Loop
-            Select Case method
-                Case esriSelectionResultEnum.esriSelectionResultNew : m_oids = found
-                Case esriSelectionResultEnum.esriSelectionResultAdd : m_oids = m_oids.Union(found).ToList()
-                Case esriSelectionResultEnum.esriSelectionResultSubtract : m_oids = m_oids.Except(found).ToList()
-                Case esriSelectionResultEnum.esriSelectionResultAnd : m_oids = m_oids.Intersect(found).ToList()
-                Case esriSelectionResultEnum.esriSelectionResultXOR : m_oids = m_oids.Except(found).Union(found.Except(m_oids)).ToList()
-            End Select
+            m_oids = found
             SelectionChanged()
         End Sub
 

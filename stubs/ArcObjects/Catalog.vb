@@ -13,7 +13,6 @@ Namespace ESRI.ArcGIS.Catalog
 
     Public Interface IEnumGxObject
         Function [Next]() As IGxObject
-        Sub Reset()
     End Interface
 
     Public Interface IGxFile
@@ -59,10 +58,6 @@ Namespace ESRI.ArcGIS.Catalog
             m_pos += 1
             Return m_items(m_pos - 1)
         End Function
-
-        Public Sub Reset() Implements IEnumGxObject.Reset
-            m_pos = 0
-        End Sub
     End Class
 
     ''' <summary>A layer file; setting Path reads the file and builds its layer.</summary>

@@ -12,7 +12,6 @@ Namespace ESRI.ArcGIS.Editor
     Public Enum esriEditState
         esriStateNotEditing = 0
         esriStateEditing = 1
-        esriStateEditingUnfocused = 2
     End Enum
 
     Public Interface IEditTask
@@ -276,7 +275,6 @@ End Namespace
 Namespace ESRI.ArcGIS.Controls
     <Flags>
     Public Enum esriSnappingType
-        esriSnappingTypeNone = 0
         esriSnappingTypePoint = 1
         esriSnappingTypeEndpoint = 2
         esriSnappingTypeVertex = 4

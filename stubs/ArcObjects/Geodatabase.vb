@@ -14,10 +14,9 @@ Namespace ESRI.ArcGIS.Geodatabase
         esriDTTable = 10
     End Enum
 
+    ''' <summary>Values 0 (SmallInteger) and 2 (Single) are only named by position in Field's type tables.</summary>
     Public Enum esriFieldType
-        esriFieldTypeSmallInteger = 0
         esriFieldTypeInteger = 1
-        esriFieldTypeSingle = 2
         esriFieldTypeDouble = 3
         esriFieldTypeString = 4
         esriFieldTypeDate = 5
@@ -53,7 +52,6 @@ Namespace ESRI.ArcGIS.Geodatabase
     End Interface
     Public Interface IGeoDataset
         ReadOnly Property SpatialReference As ISpatialReference
-        ReadOnly Property Extent As IEnvelope
     End Interface
     Public Interface IDataset
         ReadOnly Property BrowseName As String
@@ -255,11 +253,6 @@ Namespace ESRI.ArcGIS.Geodatabase
             If Not Editing Then Write()
         End Sub
 
-        Public ReadOnly Property IsBeingEdited As Boolean
-            Get
-                Return Editing
-            End Get
-        End Property
         Public Sub StartEditSession()
             Editing = True
         End Sub
@@ -322,10 +315,10 @@ Namespace ESRI.ArcGIS.Geodatabase
             Return CInt(If(Data.ExtendedProperties("SR:" & name), "0"))
         End Function
 
-        ''' <summary>Classes of a feature dataset ("" = standalone), or plain tables.</summary>
-        Friend Function Members(dataset As String, tables As Boolean) As List(Of IDataset)
+        ''' <summary>The feature classes of a feature dataset.</summary>
+        Friend Function Members(dataset As String) As List(Of IDataset)
             Return (From t As DataTable In Data.Tables
-                    Where t.ExtendedProperties.Contains("GeometryType") <> tables AndAlso String.Equals(CStr(If(t.ExtendedProperties("FeatureDataset"), "")), dataset, StringComparison.OrdinalIgnoreCase)
+                    Where t.ExtendedProperties.Contains("GeometryType") AndAlso String.Equals(CStr(If(t.ExtendedProperties("FeatureDataset"), "")), dataset, StringComparison.OrdinalIgnoreCase)
                     Select CType(GetClass(t.TableName), IDataset)).ToList()
         End Function
 
@@ -353,16 +346,11 @@ Namespace ESRI.ArcGIS.Geodatabase
             End Get
         End Property
 
+        ''' <summary>The feature datasets (the only kind the add-in lists).</summary>
         Public ReadOnly Property Datasets(datasetType As esriDatasetType) As IEnumDataset Implements IWorkspace.Datasets
             Get
-                Select Case datasetType
-                    Case esriDatasetType.esriDTFeatureDataset
-                        Return New EnumDataset(DatasetNames().Select(Function(n) CType(New FeatureDataset(Me, n), IDataset)))
-                    Case esriDatasetType.esriDTFeatureClass
-                        Return New EnumDataset(Members("", False))
-                    Case Else
-                        Return New EnumDataset(Members("", True))
-                End Select
+                If datasetType <> esriDatasetType.esriDTFeatureDataset Then Throw New NotSupportedException("Datasets of type " & datasetType.ToString())
+                Return New EnumDataset(DatasetNames().Select(Function(n) CType(New FeatureDataset(Me, n), IDataset)))
             End Get
         End Property
 
@@ -429,7 +417,7 @@ Namespace ESRI.ArcGIS.Geodatabase
         End Sub
         Public ReadOnly Property Subsets As IEnumDataset Implements IDataset.Subsets
             Get
-                Return New EnumDataset(Ws.Members(Name, False))
+                Return New EnumDataset(Ws.Members(Name))
             End Get
         End Property
         Public ReadOnly Property Type As esriDatasetType = esriDatasetType.esriDTFeatureDataset Implements IDataset.Type
@@ -632,16 +620,6 @@ Namespace ESRI.ArcGIS.Geodatabase
                 Return mSR
             End Get
         End Property
-        ''' <summary>The envelope of all shapes (empty when there are none).</summary>
-        Public ReadOnly Property Extent As IEnvelope Implements IGeoDataset.Extent
-            Get
-                Dim env As New NetTopologySuite.Geometries.Envelope(), reader As New NetTopologySuite.IO.WKTReader(), si = ShapeIndex
-                For Each r As DataRow In DT.Rows
-                    If Not IsDBNull(r(si)) Then env.ExpandToInclude(reader.Read(CStr(r(si))).EnvelopeInternal)
-                Next
-                Return CType(GeometryBridge.FromNts(GeometryBridge.Factory.ToGeometry(env), esriGeometryType.esriGeometryEnvelope, SpatialReference), IEnvelope)
-            End Get
-        End Property
     End Class
 
     ''' <summary>A row or row buffer (oid -1) of a table: a copy of its values, written by Store.</summary>
@@ -818,15 +796,14 @@ Namespace ESRI.ArcGIS.Geodatabase
 
     Friend Class GeometryDef
         Implements IGeometryDef, IGeometryDefEdit
-        Public GeometryType, SRCode, Grids As Integer
+        Public GeometryType, SRCode As Integer
+        ' The spatial index grid has no effect here.
         Public WriteOnly Property GridCount As Integer Implements IGeometryDefEdit.GridCount
             Set(value As Integer)
-                Grids = value
             End Set
         End Property
         Public WriteOnly Property GridSize(index As Integer) As Double Implements IGeometryDefEdit.GridSize
             Set(value As Double)
-                ' The spatial index grid has no effect here.
             End Set
         End Property
     End Class
@@ -856,9 +833,6 @@ Namespace ESRI.ArcGIS.Geodatabase
         End Sub
         Public Sub Add(oid As Integer)
             If Not Oids.Contains(oid) Then Oids.Add(oid)
-        End Sub
-        Public Sub Clear()
-            Oids.Clear()
         End Sub
         Public ReadOnly Property Count As Integer Implements ISelectionSet.Count
             Get
@@ -952,12 +926,9 @@ Namespace ESRI.ArcGIS.Geodatabase
         End Function
     End Class
 
+    ''' <summary>Field errors (a mended name) or invalid objects (none: every row is copied).</summary>
     Friend Class FieldErrors
         Implements IEnumFieldError, IEnumInvalidObject
-        Public ReadOnly Names As List(Of String)
-        Public Sub New(names As List(Of String))
-            Me.Names = names
-        End Sub
     End Class
 
     ''' <summary>
@@ -968,16 +939,16 @@ Namespace ESRI.ArcGIS.Geodatabase
     Public Class FieldChecker
         Implements IFieldChecker
         Public Sub Validate(fields As IFields, ByRef fieldError As IEnumFieldError, ByRef fixedFields As IFields) Implements IFieldChecker.Validate
-            Dim seen As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase), bad As New List(Of String), out As New List(Of Field)
+            Dim seen As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase), mended = False, out As New List(Of Field)
             For Each f In CType(fields, Fields).Items
                 Dim n = New String(f.Name.Select(Function(c) If(Char.IsWhiteSpace(c) OrElse (AscW(c) < 128 AndAlso Not Char.IsLetterOrDigit(c) AndAlso c <> "_"c), "_"c, c)).ToArray())
                 If n = "" OrElse Char.IsDigit(n(0)) OrElse n(0) = "_"c Then n = "F" & n
                 Do While seen.Contains(n) : n &= "_1" : Loop
                 seen.Add(n)
-                If n <> f.Name Then bad.Add(f.Name)
+                If n <> f.Name Then mended = True
                 out.Add(New Field With {.Name = n, .Type = f.Type, .Length = f.Length, .GeometryDefValue = f.GeometryDefValue})
             Next
-            fieldError = If(bad.Count = 0, Nothing, New FieldErrors(bad))
+            fieldError = If(mended, New FieldErrors, Nothing)
             fixedFields = New Fields(out)
         End Sub
     End Class
@@ -1014,7 +985,7 @@ Namespace ESRI.ArcGIS.Geodatabase
                 d.Rows.Add(nr)
             Next
             dest.Ws.Changed()
-            Return New FieldErrors(New List(Of String))
+            Return New FieldErrors
         End Function
     End Class
     Public Class FeatureDataConverterClass : Inherits FeatureDataConverter : End Class

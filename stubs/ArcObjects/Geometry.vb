@@ -1,7 +1,7 @@
 ' Stand-in for the ArcObjects Geometry library (ESRI.ArcGIS.Geometry): points, point collections, parts,
 ' envelopes and spatial references held in memory; relations and topological operations go through
 ' NetTopologySuite. No reprojection: coordinates are stored as given, a spatial reference keeps its
-' factory code, name, tolerance and the false origin and units it is given.
+' factory code, tolerance and the XY units it is given.
 Namespace ESRI.ArcGIS.Geometry
 
     Public Enum esriGeometryType
@@ -320,28 +320,26 @@ Namespace ESRI.ArcGIS.Geometry
 
     ''' <summary>
     ''' A coordinate system known by its factory code. XYUnits 0 (not set) means full precision in Clip and
-    ''' Intersect; an unknown coordinate system has no XY tolerance (NaN) until one is set.
+    ''' Intersect; an unknown coordinate system has no XY tolerance (NaN). The false origin is not kept: the
+    ''' grid is anchored at 0, and the add-in's origin (-400, -400) lies on it.
     ''' </summary>
     Public MustInherit Class SpatialReferenceBase
         Implements ISpatialReference, ISpatialReferenceTolerance
         Public ReadOnly Property FactoryCode As Integer
-        Public ReadOnly Property Name As String
         Public ReadOnly Property XYTolerance As Double Implements ISpatialReferenceTolerance.XYTolerance
-        Public Property FalseOriginX As Double
-        Public Property FalseOriginY As Double
         Public Property XYUnits As Double
-        Protected Sub New(code As Integer, name As String, tolerance As Double)
-            FactoryCode = code : Me.Name = name : XYTolerance = tolerance
+        Protected Sub New(code As Integer, tolerance As Double)
+            FactoryCode = code : XYTolerance = tolerance
         End Sub
         Public Sub SetFalseOriginAndUnits(falseX As Double, falseY As Double, xyUnits As Double) Implements ISpatialReference.SetFalseOriginAndUnits
-            FalseOriginX = falseX : FalseOriginY = falseY : Me.XYUnits = xyUnits
+            Me.XYUnits = xyUnits
         End Sub
     End Class
 
     Public Class UnknownCoordinateSystem
         Inherits SpatialReferenceBase
         Public Sub New()
-            MyBase.New(0, "Unknown", Double.NaN)
+            MyBase.New(0, Double.NaN)
         End Sub
     End Class
     Public Class UnknownCoordinateSystemClass : Inherits UnknownCoordinateSystem : End Class
@@ -351,8 +349,8 @@ Namespace ESRI.ArcGIS.Geometry
         Inherits SpatialReferenceBase
         Implements IGeographicCoordinateSystem
         Friend Sub New(code As Integer)
-            MyBase.New(code, If(code = 4612, "GCS_JGD_2000", If(code = 4301, "GCS_Tokyo", Nothing)), 0.000000008983153)
-            If Name Is Nothing Then Throw New ArgumentException("Unknown geographic coordinate system " & code)
+            MyBase.New(code, 0.000000008983153)
+            If code <> 4612 AndAlso code <> 4301 Then Throw New ArgumentException("Unknown geographic coordinate system " & code)
         End Sub
     End Class
 
@@ -361,9 +359,8 @@ Namespace ESRI.ArcGIS.Geometry
         Inherits SpatialReferenceBase
         Implements IProjectedCoordinateSystem
         Friend Sub New(code As Integer)
-            MyBase.New(code, If(code >= 2443 AndAlso code <= 2461, "JGD_2000_Japan_Zone_" & (code - 2442),
-                                If(code >= 30161 AndAlso code <= 30179, "Tokyo_Japan_Zone_" & (code - 30160), Nothing)), 0.001)
-            If Name Is Nothing Then Throw New ArgumentException("Unknown projected coordinate system " & code)
+            MyBase.New(code, 0.001)
+            If (code < 2443 OrElse code > 2461) AndAlso (code < 30161 OrElse code > 30179) Then Throw New ArgumentException("Unknown projected coordinate system " & code)
         End Sub
     End Class
 

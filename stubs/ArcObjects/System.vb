@@ -2,20 +2,18 @@
 ' the SystemUI library (ICommand) and OLE's stdole font (IFontDisp, StdFont), as the add-in calls them.
 Namespace ESRI.ArcGIS.esriSystem
     Public Enum esriUnits
-        esriUnknownUnits = 0
         esriMeters = 9
     End Enum
 
     Public Interface IUID
         Property Value As Object
-        Property SubType As Integer
     End Interface
 
     ''' <summary>A class or command identifier: a GUID or ProgID string.</summary>
     Public Class UID
         Implements IUID
         Public Property Value As Object Implements IUID.Value
-        Public Property SubType As Integer Implements IUID.SubType
+        Public Property SubType As Integer
     End Class
 
     Public Class UIDClass
