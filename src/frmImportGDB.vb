@@ -204,9 +204,9 @@ Public Class frmImportGDB
             For i As Integer = 0 To ImportList.Count - 1
                 ImportFolderList.Add(labInputFolder.Text + ImportList(i) + "\")
 
-                ' GetCsvFile_ZUYOU is called only when the descriptor file named after the folder
-                ' is absent, e.g. folder 533945 gives ...\533945\533945.txt.
-                If Dir(labInputFolder.Text + ImportList(i) + "\" + ImportList(i) + ".txt") = "" Then
+                ' GetCsvFile_ZUYOU reads the descriptor file named after the folder when it is
+                ' present, e.g. folder 533945 gives ...\533945\533945.txt.
+                If Dir(labInputFolder.Text + ImportList(i) + "\" + ImportList(i) + ".txt") <> "" Then
                     GetCsvFile_ZUYOU(labInputFolder.Text + ImportList(i) + "\" + ImportList(i) + ".txt")
                 End If
             Next

@@ -29,6 +29,7 @@ Public Class DMTests
         Dm(dir, "ksuiiki.atr", "FH,533945,ksuiiki.atr,2,003", "KA1003,00001,1,本川水域")
         Dm(dir, "rkansoku.pnt", "FH,533945,rkansoku.pnt,3,004", "RP2001,00001,1,7", "5000.00,5000.00")
         Dm(dir, "rkansoku.atr", "FH,533945,rkansoku.atr,2,004", "RP2001,00001,2,石原,8305010001")
+        Dm(dir, "533945.txt", "533945", "b", "c", "d", "e", "f", "g1,g2,g3,g4,g5", "h", "i1,i2,i3,i4,i5,i6,i7,i8,i9", "533945.txt")
         Dm(dir, "rsohan.msh", "MH,533945,rsohan.msh,5,0,0,0,0,10000,10000,10000,10000,0,2,2,4,湛水深,メッシュ番号,氾濫条件,河川コード",
            "RA2002,1,0.5,1,A,8305010001", "RA2002,2,1.5,2,B,8305010001", "RA2002,3,0,3,A,8305010001", "RA2002,4,2,4,C,8305010001")
         Return dir
@@ -185,6 +186,8 @@ Public Class DMTests
         Assert.Equal(4, cells.Count)
         Assert.Contains(cells, Function(c) c.StartsWith("POLYGON ((139.6875 35.6666667, 139.6875 35.7083333, 139.75 35.7083333, 139.75 35.6666667, 139.6875 35.6666667))|0|1.5|2|B|8305010001|533945"))
         Assert.Contains("河川図{河川中心線(KL1001),水域界(KL1002),水域(KA1003)}", TestEnv.MapTree())
+        Dim sheet = TestEnv.ReadGdb(GDBNAME).Tables("ZUYOU_KIJYUTSU").Rows.Cast(Of DataRow).Single()
+        Assert.Equal("533945|g5|h|i9", sheet("図名") & "|" & sheet("項目11") & "|" & sheet("項目12") & "|" & sheet("項目21"))
     End Sub
 
     <Fact>
