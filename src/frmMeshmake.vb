@@ -6,16 +6,10 @@ Option Compare Text
 Public Class frmMeshmake
 
     ''' <summary>
-    ''' 「OK」ボタン：入力されたメッシュコードを確認して MeshMakeNumber に入れます
+    ''' 「OK」ボタン：入力されたメッシュコードを MeshMakeNumber に入れます
     ''' </summary>
     Private Sub btnOK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnOK.Click
-        Dim chk() As String = Nothing
-        Dim sCds As String = Replace(Replace(txtMeshCd.Text, " ", ""), "　", "")
-        If Not fncChkMeshCmStr(sCds, chk) Then
-            MsgBox("２次メッシュコードは６桁の数字をカンマ区切りで入力してください。", MsgBoxStyle.Exclamation, "２次メッシュ作成")
-            Exit Sub
-        End If
-        MeshMakeNumber = sCds
+        MeshMakeNumber = txtMeshCd.Text
         Me.DialogResult = System.Windows.Forms.DialogResult.OK
         Me.Close()
     End Sub

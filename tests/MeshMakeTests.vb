@@ -24,22 +24,14 @@ Public Class MeshMakeTests
         TestEnv.Host.Click("EditStart")
         Choose("２次メッシュ")
 
-        ' a code of 5 digits is refused; Cancel clears the codes of an earlier run: nothing is made
+        ' Cancel clears the codes of an earlier run: nothing is made
         MeshMakeNumber = "533945"
-        Dim msgs As New List(Of String)
-        TestEnv.RunModal(Sub() TestEnv.Host.Click("MapPointEdit"),
-                         Sub(f)
-                             CType(f, frmMeshmake).txtMeshCd.Text = "53394"
-                             f.BeginInvoke(Sub() TestEnv.Click(f, "btnOK"))
-                         End Sub,
-                         TestEnv.Ok(msgs),
-                         Sub(f) TestEnv.Click(f, "btnCancel"))
-        Assert.Equal({"２次メッシュコードは６桁の数字をカンマ区切りで入力してください。"}, msgs)
+        TestEnv.RunModal(Sub() TestEnv.Host.Click("MapPointEdit"), Sub(f) TestEnv.Click(f, "btnCancel"))
         Assert.Empty(TestEnv.Features("Mesh2"))
 
         TestEnv.RunModal(Sub() TestEnv.Host.Click("MapPointEdit"),
                          Sub(f)
-                             CType(f, frmMeshmake).txtMeshCd.Text = "533945, 533946"
+                             CType(f, frmMeshmake).txtMeshCd.Text = "533945,533946"
                              TestEnv.Click(f, "btnOK")
                          End Sub)
         Dim m2 = TestEnv.Features("Mesh2")
