@@ -221,8 +221,8 @@ Partial Module basArcCommon
                                 Dim iIdx As Integer
                                 iIdx = pFeature.Fields.FindField("id")
                                 ' FindField returns -1 for a missing field. Only an index above 0
-                                ' is taken; otherwise lID keeps the value left by the ReDim.
-                                If iIdx > 0 Then
+                                ' holding a value is taken; otherwise lID keeps the value left by the ReDim.
+                                If iIdx > 0 AndAlso Not pFeature.Value(iIdx) Is DBNull.Value Then
                                     ptHeadArc(i).lID = pFeature.Value(iIdx)
                                 End If
                                 '2014/07/04 end

@@ -57,7 +57,7 @@ Public Class PolygonEditTests
     End Function
 
     <Fact>
-    Public Sub DefineEditAndCheckAPolygonOfFourArcsWithALeadIn()
+    Public Sub DefineAndEditAPolygonOfFourArcsWithALeadIn()
         Dim l = Install(Square("139", "139.01").Concat({"6:138.99 34.99, 139 35"}).ToArray())
 
         ' ポリゴン定義 of the four sides: the square with Id 0; a second time it is refused
@@ -81,15 +81,33 @@ Public Class PolygonEditTests
         Assert.Equal({"0|POLYGON ((139 35, 139 35.01, 139.012 35.013, 139.01 35, 139 35))"}, Shapes(l(1)))
         Assert.Equal({"1|LINESTRING (139 35, 139 35.01)", "1|LINESTRING (139 35.01, 139.012 35.013)", "1|LINESTRING (139.012 35.013, 139.01 35)",
                       "1|LINESTRING (139.01 35, 139 35)", "6|LINESTRING (138.99 34.99, 139 35)"}, Shapes(l(0)))
+    End Sub
 
-        ' ポリゴンチェック: all normal; then, with a side moved away, the polygon is selected
+    <Fact>
+    Public Sub CheckOnArcsDrawnWithoutAnIdSelectsThePolygonWhoseArcWasDeleted()
+        Dim l = Install()
+        TestEnv.Panel().lstLayer.SelectedItem = Arcs
+        TestEnv.Editor.SetCurrentLayer(l(0), 0)
+        TestEnv.RunEditCommand("アーク作成")
+        For Each side In Square("139", "139.01").Concat(Square("139.02", "139.03"))
+            TestEnv.Editor.Geometry = GeometryBridge.FromWkt("LINESTRING (" & side & ")", esriGeometryType.esriGeometryPolyline, Nothing)
+            TestEnv.Editor.FinishSketch()
+        Next
+        Pick(l(0), "OBJECTID <= 4")
+        Run("ポリゴン定義")
+        Pick(l(0), "OBJECTID > 4")
+        Run("ポリゴン定義")
+        Assert.Equal(2, Shapes(l(1)).Count)
+
+        ' ポリゴンチェック: all normal; then, with an arc of the second square deleted by the window's 削除, that polygon is selected
         Pick(l(1), "")
         Assert.Equal({Polygons & " は、すべて正常です。"}, Run("ポリゴンチェック", "OK"))
-        Dim side = l(0).FeatureClass.Search(New QueryFilter With {.WhereClause = "Id = 1"}, False).NextFeature()
-        side.Shape = GeometryBridge.FromWkt("LINESTRING (138.9 35, 138.9 35.01)", esriGeometryType.esriGeometryPolyline, Nothing)
-        side.Store()
+        TestEnv.Panel().lstLayer.SelectedItem = Arcs
+        CType(l(0), IFeatureSelection).SelectFeatures(New QueryFilter With {.WhereClause = "OBJECTID = 8"}, esriSelectionResultEnum.esriSelectionResultNew, False)
+        TestEnv.Panel().btnDelete.PerformClick()
+        Pick(l(1), "")
         Assert.Empty(Run("ポリゴンチェック"))
-        Assert.Equal(1, CType(l(1), IFeatureSelection).SelectionSet.Count)
+        Assert.Equal({2}, CType(CType(l(1), IFeatureSelection).SelectionSet, SelectionSet).Oids)
     End Sub
 
     <Fact>
