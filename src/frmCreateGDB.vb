@@ -1041,6 +1041,9 @@ Public Class frmCreateGDB
                 AddLayerFile2Map_Mesh(BasePath & "２次メッシュ.lyr", "Mesh2")
 
                 '座標系の設定
+                For I = 0 To HensyuTaisyo_List.GetUpperBound(0)
+                    If HensyuTaisyo_List(I, 1) = KUBUN And HensyuTaisyo_List(I, 3) = VER Then NewOld = HensyuTaisyo_List(I, 2)
+                Next
                 SetCoordinateSys(CInt(SOKUCHIKEI))
 
                 MsgBox(READRESULT_Text, MsgBoxStyle.Information, READRESULT_Title)

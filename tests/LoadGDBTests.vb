@@ -46,8 +46,8 @@ Public Class LoadGDBTests
 
         Assert.Equal({"読み込みが完了しました"}, msgs)
         Assert.Equal("メッシュ{２次メッシュ,３次メッシュ},基盤{河川図{河川中心線(KL1001)},流域図{想定氾濫区域メッシュ(RA2002)}}", TestEnv.MapTree())
-        ' NewOld is set only by the create job, so after a fresh start the Tokyo-datum zone 9 is used
-        Assert.Equal(30169, GeometryBridge.SpatialReferenceCode(TestEnv.Map.SpatialReference))
+        ' 基盤図作成 is 新測地 in 編集対象マスター: JGD2000 zone 9, also after a fresh start
+        Assert.Equal(2451, GeometryBridge.SpatialReferenceCode(TestEnv.Map.SpatialReference))
         Dim log = File.ReadAllText(ERRLOGFaileName, Text.Encoding.GetEncoding("shift_jis"))
         Assert.Contains("[R_KANSOKU_PNT]は河川ツールの対象レイヤーではありません。", log)
         Assert.Contains("[E_FISH_PNT]は河川ツールの対象レイヤーではありません。", log)
@@ -58,6 +58,14 @@ Public Class LoadGDBTests
             Threading.Thread.Sleep(50)
         Next
         Assert.Equal(IO.Path.GetFullPath(ERRLOGFaileName.Replace("\", "/")), File.ReadAllText(shown).Trim())
+    End Sub
+
+    <Fact>
+    Public Sub LoadGivesADamGeodatabaseTheTokyoDatumOfItsZone()
+        ' ダム調査 is 旧測地 in 編集対象マスター; 石狩川 is zone 12
+        TestEnv.CreateThroughForm(TestEnv.NewInstall(), 2, 0, 0)
+        Assert.Equal({"読み込みが完了しました"}, LoadThroughForm(GDBNAME, 0))
+        Assert.Equal(30172, GeometryBridge.SpatialReferenceCode(TestEnv.Map.SpatialReference))
     End Sub
 
     <Fact>
