@@ -24,14 +24,8 @@ Public Class EditCommandTests
         TestEnv.CreateThroughForm(TestEnv.NewInstall(), 1, 1, 1)
         TestEnv.LayerAddThroughForm("河川中心線(KL1001)")
         TestEnv.Host.Click("EditStart")
-        TestEnv.Panel().lstLayer.SelectedItem = "河川中心線(KL1001)"
         Dim layer = CType(fncGetLayerObjct("K_CHUSIN_ARC"), IFeatureLayer)
-        TestEnv.Editor.SetCurrentLayer(layer, 0)
-        TestEnv.RunEditCommand("アーク作成")
-        For Each arc In arcs
-            TestEnv.Editor.Geometry = GeometryBridge.FromWkt(arc, esriGeometryType.esriGeometryPolyline, Nothing)
-            TestEnv.Editor.FinishSketch()
-        Next
+        TestEnv.DrawArcs(layer, arcs)
         Return layer
     End Function
 

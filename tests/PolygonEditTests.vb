@@ -86,13 +86,7 @@ Public Class PolygonEditTests
     <Fact>
     Public Sub CheckOnArcsDrawnWithoutAnIdSelectsThePolygonWhoseArcWasDeleted()
         Dim l = Install()
-        TestEnv.Panel().lstLayer.SelectedItem = Arcs
-        TestEnv.Editor.SetCurrentLayer(l(0), 0)
-        TestEnv.RunEditCommand("アーク作成")
-        For Each side In Square("139", "139.01").Concat(Square("139.02", "139.03"))
-            TestEnv.Editor.Geometry = GeometryBridge.FromWkt("LINESTRING (" & side & ")", esriGeometryType.esriGeometryPolyline, Nothing)
-            TestEnv.Editor.FinishSketch()
-        Next
+        TestEnv.DrawArcs(l(0), Square("139", "139.01").Concat(Square("139.02", "139.03")).Select(Function(side) "LINESTRING (" & side & ")").ToArray())
         Pick(l(0), "OBJECTID <= 4")
         Run("ポリゴン定義")
         Pick(l(0), "OBJECTID > 4")
@@ -102,8 +96,7 @@ Public Class PolygonEditTests
         ' ポリゴンチェック: all normal; then, with an arc of the second square deleted by the window's 削除, that polygon is selected
         Pick(l(1), "")
         Assert.Equal({Polygons & " は、すべて正常です。"}, Run("ポリゴンチェック", "OK"))
-        TestEnv.Panel().lstLayer.SelectedItem = Arcs
-        CType(l(0), IFeatureSelection).SelectFeatures(New QueryFilter With {.WhereClause = "OBJECTID = 8"}, esriSelectionResultEnum.esriSelectionResultNew, False)
+        Pick(l(0), "OBJECTID = 8")
         TestEnv.Panel().btnDelete.PerformClick()
         Pick(l(1), "")
         Assert.Empty(Run("ポリゴンチェック"))

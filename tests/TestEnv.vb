@@ -241,6 +241,17 @@ Public Module TestEnv
         Host.Click("MapPointEdit")
     End Sub
 
+    ''' <summary>Chooses the layer in the edit-layer window, makes it the editor's target, runs アーク作成 and finishes one sketch per line.</summary>
+    Public Sub DrawArcs(layer As IFeatureLayer, ParamArray lines() As String)
+        Panel().lstLayer.SelectedItem = layer.Name
+        Editor.SetCurrentLayer(layer, 0)
+        RunEditCommand("アーク作成")
+        For Each line In lines
+            Editor.Geometry = ESRI.ArcGIS.Geometry.GeometryBridge.FromWkt(line, ESRI.ArcGIS.Geometry.esriGeometryType.esriGeometryPolyline, Nothing)
+            Editor.FinishSketch()
+        Next
+    End Sub
+
     ''' <summary>The layer's features, in object id order.</summary>
     Public Function Features(layer As IFeatureLayer) As List(Of IFeature)
         Dim c = layer.FeatureClass.Search(Nothing, False)
