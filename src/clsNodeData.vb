@@ -26,7 +26,7 @@ Public Class clsNodeData
             key = m_vntKey
         End Get
         Set(ByVal value As Object)
-            m_vntKey = vnt
+            m_vntKey = value
         End Set
     End Property
 
@@ -35,7 +35,7 @@ Public Class clsNodeData
             dX = m_dX
         End Get
         Set(ByVal value As Object)
-            m_dX = var
+            m_dX = value
         End Set
     End Property
 
@@ -44,7 +44,7 @@ Public Class clsNodeData
             dy = m_dY
         End Get
         Set(ByVal value As Object)
-            m_dY = var
+            m_dY = value
         End Set
     End Property
 
@@ -53,7 +53,7 @@ Public Class clsNodeData
             iTag = m_iTag
         End Get
         Set(ByVal value As Object)
-            m_iTag = var
+            m_iTag = value
         End Set
     End Property
 
@@ -62,7 +62,7 @@ Public Class clsNodeData
             sNo = m_sNo
         End Get
         Set(ByVal value As Object)
-            m_sNo = var
+            m_sNo = value
         End Set
     End Property
 
