@@ -135,7 +135,7 @@ Partial Module basArcCommon
 
                     If ptPolygon.PointCount = 0 Then
                         If gLogDMChk = True Then Call subMyLogWrite(psMeshCd & " : " & psShpName & " ポリゴン " & ptHeadPgn(lPgnNo).sOrgNum & " を読込めませんでした", "インポートエラー.txt", True)
-                        GoTo L1
+                        Continue For
                     End If
 
                     ' When the chained arcs do not close the ring, one more arc is sought whose
@@ -150,6 +150,7 @@ Partial Module basArcCommon
                         Dim ArcNo As String
                         For Each OneOfPolygon In ptDictionaryOfPolygonAndArcNo(ptHeadPgn(lPgnNo).sOrgNum)
                             ArcNo = OneOfPolygon
+                            If Left(ArcNo, 1) = "-" Then ArcNo = Mid(ArcNo, 2)
                             nStartPointNo = -1
                             nEndPointNo = -1
                             Dim ptArcNo As New List(Of tPoint)

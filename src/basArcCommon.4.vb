@@ -249,7 +249,7 @@ Partial Module basArcCommon
                             pPointColl = pFeat.Shape
                             ptHeadPgn(lShpCntTtl).lRecCnt = pPointColl.PointCount
                             ptHeadPgn(lShpCntTtl).lPosition = lSubCnt
-                            ptHeadPgn(lShpCntTtl).sOrgNum = sFNum & sFNum & (lShpCntTtl + 1).ToString.PadLeft(5, "0")
+                            ptHeadPgn(lShpCntTtl).sOrgNum = sFNum & (lShpCntTtl + 1).ToString.PadLeft(5, "0")
                             If lIDf <> -1 Then
                                 If pFeat.Value(lIDf) IsNot System.DBNull.Value Then ptHeadPgn(lShpCntTtl).lID = pFeat.Value(lIDf)
                             End If
