@@ -191,6 +191,24 @@ Public Class DMTests
     End Sub
 
     <Fact>
+    Public Sub ImportGoesOnAfterAPolygonWithoutArcsAndClosesAnOpenRingWithAReversedArc()
+        ' polygon 1 names only a missing arc; polygon 2 lists its arcs so that the ring stays open until the
+        ' reversed arc at its head is added once more (a square 2000-4000)
+        Dim tmp = NewRiverGdb()
+        Dim dir = Path.Combine(tmp, "in", "533945")
+        Dm(dir, "ksuiiki.arc", "FH,533945,ksuiiki.arc,11,002", "KL1002,00200001,2,0", "2000.00,2000.00", "2000.00,4000.00",
+           "KL1002,00200002,3,0", "2000.00,4000.00", "4000.00,4000.00", "4000.00,2000.00", "KL1002,00200003,2,0", "4000.00,2000.00", "2000.00,2000.00")
+        Dm(dir, "ksuiiki.pgn", "FH,533945,ksuiiki.pgn,7,003", "KA1003,00001,1,0", "00209999", "KA1003,00002,3,0", "-00200003", "00200001", "00200002")
+        Dm(dir, "ksuiiki.atr", "FH,533945,ksuiiki.atr,3,003", "KA1003,00001,1,a", "KA1003,00002,1,b")
+
+        Assert.Equal({"インポートが終了しました。"}, ImportThroughForm(Path.Combine(tmp, "in"), {"533945"}))
+
+        Dim pgn = TestEnv.ReadGdb(GDBNAME).Tables("K_SUIIKI_PGN").Rows.Cast(Of DataRow).Single()
+        Dim env = New NetTopologySuite.IO.WKTReader().Read(CStr(pgn("Shape"))).EnvelopeInternal
+        Assert.Equal("139.65,35.68333,139.675,35.7|b", String.Join(",", {env.MinX, env.MinY, env.MaxX, env.MaxY}.Select(Function(v) Math.Round(v, 5))) & "|" & pgn("水域名"))
+    End Sub
+
+    <Fact>
     Public Sub ImportOfKankyoCtlFillsLayerKanriAndTheGridThenTheSecondPressEnds()
         Dim tmp = NewRiverGdb()
         Dm(Path.Combine(tmp, "in"), "kankyo.ctl", "LH,kankyo.ctl,2", "KL1001,2010,a,b,2500,2011,c,d,2500,x")
@@ -268,24 +286,31 @@ Public Class DMTests
         Next
     End Sub
 
-    <Fact>
-    Public Sub ExportCutsAPolygonAtTheMeshEdgeAndWritesItWithTheEdgeArc()
-        ' a square 139.74-139.76 E, 35.70-35.72 N over the east edge of 533945, bounded by two arcs; no Mesh_Cd yet
-        Dim tmp = NewRiverGdb()
+    ''' <summary>Per spec "FC|layer name|group|wkt|wkt…": makes the master feature class in GDBNAME, its map layer and the features (no Mesh_Cd).</summary>
+    Private Shared Sub AddFeatures(ParamArray specs() As String)
         Dim ws = CType(ESRI.ArcGIS.Geodatabase.Workspace.Open(GDBNAME), ESRI.ArcGIS.Geodatabase.IFeatureWorkspace)
-        For Each fc In {"K_SUIIKI_ARC|水域界(KL1002)|LINESTRING (139.74 35.70, 139.74 35.72, 139.76 35.72)|LINESTRING (139.74 35.70, 139.76 35.70, 139.76 35.72)",
-                        "K_SUIIKI_PGN|水域(KA1003)|POLYGON ((139.74 35.70, 139.74 35.72, 139.76 35.72, 139.76 35.70, 139.74 35.70))"}
-            Dim v = fc.Split("|"c)
-            Assert.True(CreateFeature(MASTERGDB, GDBNAME, v(0), "河川図"))
-            CreateLayerFromGeodatabaseName(GDBNAME, v(0), v(1), "河川図")
+        For Each spec In specs
+            Dim v = spec.Split("|"c)
+            Assert.True(CreateFeature(MASTERGDB, GDBNAME, v(0), v(2)))
+            CreateLayerFromGeodatabaseName(GDBNAME, v(0), v(1), v(2))
             Dim cls = ws.OpenFeatureClass(v(0))
-            For Each wkt In v.Skip(2)
+            For Each wkt In v.Skip(3)
                 Dim f = cls.CreateFeature()
                 f.Shape = ESRI.ArcGIS.Geometry.GeometryBridge.FromWkt(wkt, cls.ShapeType, CType(cls, ESRI.ArcGIS.Geodatabase.IGeoDataset).SpatialReference)
                 f.Store()
             Next
         Next
-        For Each code In {"KL1002", "KA1003"}
+    End Sub
+
+    <Fact>
+    Public Sub ExportCutsAPolygonAtTheMeshEdgeAndWritesItWithTheEdgeArc()
+        ' a square 139.74-139.76 E, 35.70-35.72 N over the east edge of 533945, bounded by two arcs; then a flood mesh
+        ' cell over the same edge, whose layer has no arc layer; no Mesh_Cd yet
+        Dim tmp = NewRiverGdb()
+        AddFeatures("K_SUIIKI_ARC|水域界(KL1002)|河川図|LINESTRING (139.74 35.70, 139.74 35.72, 139.76 35.72)|LINESTRING (139.74 35.70, 139.76 35.70, 139.76 35.72)",
+                    "K_SUIIKI_PGN|水域(KA1003)|河川図|POLYGON ((139.74 35.70, 139.74 35.72, 139.76 35.72, 139.76 35.70, 139.74 35.70))",
+                    "R_SOHAN_MSH|想定氾濫区域メッシュ(RA2002)|流域図|POLYGON ((139.745 35.69, 139.745 35.695, 139.755 35.695, 139.755 35.69, 139.745 35.69))")
+        For Each code In {"KL1002", "KA1003", "RA2002"}
             InsertGDBTable("LAYERKANRI", "", {"", code})
         Next
 
@@ -294,6 +319,35 @@ Public Class DMTests
         Dim mesh = Path.Combine(tmp, "533945")
         Assert.Equal({"KL1002,00200003,2,5", "10000.00,6400.00", "10000.00,4000.00"}, File.ReadAllLines(Path.Combine(mesh, "ksuiiki.arc"), SJis).Skip(8))
         Assert.Equal({"KA1003,00001,3,0", "00200003", "-00200002", "00200001"}, File.ReadAllLines(Path.Combine(mesh, "ksuiiki.pgn"), SJis).Skip(1))
+        Assert.Equal(3, TestEnv.ReadGdb(GDBNAME).Tables("K_SUIIKI_ARC").Rows.Count)
+        Assert.Equal({"533945"}, TestEnv.ReadGdb(GDBNAME).Tables("R_SOHAN_MSH").Rows.Cast(Of DataRow).Select(Function(r) CStr(r("Mesh_Cd"))))
+    End Sub
+
+    <Fact>
+    Public Sub ExportJobTakesACodeListedTwiceAndWritesEachMeshItsOwnSheetFile()
+        Dim tmp = NewRiverGdb()
+        WriteMeshFolder(Path.Combine(tmp, "in", "533945"))
+        ImportThroughForm(Path.Combine(tmp, "in"), {"533945"})
+        InsertGDBTable("ZUYOU_KIJYUTSU", "", {"", "533946", "b2"})
+        gDir = Path.Combine(tmp, "out") & "\"
+        Directory.CreateDirectory(Path.Combine(tmp, "out", "533945"))
+        Directory.CreateDirectory(Path.Combine(tmp, "out", "533946"))
+        Dim kanri(0, 9) As String
+        kanri(0, 0) = "KL1001"
+        Dim export As New ExportDMFiles With {.strAllMeshCds = {"533945", "533945"}}
+        export.SetLayerKanri(1, kanri)
+
+        Assert.True(export.Execute())
+        Assert.True(File.Exists(Path.Combine(tmp, "out", "533945", "kchusin.arc")))
+
+        Assert.Equal(0, export.ZuyoukijyutuFileOut("533945,533946", New ArrayList From {"kchusin.arc"}))
+        For Each mesh In {"533945", "533946"}
+            Dim lines = File.ReadAllLines(Path.Combine(tmp, "out", mesh, mesh & ".txt"), SJis)
+            Assert.Equal(mesh & "|" & mesh & ".txt|kchusin.arc", lines(0) & "|" & lines(9) & "|" & lines(10))
+        Next
+        Assert.Equal("b2", File.ReadAllLines(Path.Combine(tmp, "out", "533946", "533946.txt"), SJis)(1))
+        ' no folder 533947 to write into
+        Assert.Equal(1, export.ZuyoukijyutuFileOut("533947", New ArrayList))
     End Sub
 
     <Fact>
