@@ -1710,7 +1710,8 @@ SF_Exit:
 
         ' Deletes the single-part features that the mesh filter selects in each active layer,
         ' after CutByMesh has inserted their pieces. Multipart features are left alone, matching
-        ' CutByMesh, which does not cut them.
+        ' CutByMesh, which does not cut them, and so is a polygon layer whose arc layer is not in
+        ' the map, which CutByMesh skips.
         Dim i As Long
         Dim pGeom As ESRI.ArcGIS.Geometry.IGeometryCollection
         Dim pFeature As ESRI.ArcGIS.Geodatabase.IFeature
@@ -1733,6 +1734,7 @@ SF_Exit:
                         If pFeaLayer1 Is Nothing Then
                             GoTo SF_EXIT
                         End If
+                        If pFeaLayer1.FeatureClass.ShapeType = esriGeometryType.esriGeometryPolygon AndAlso fncGetArcNameFromPgnBun(gMenber1(i)) <> "" AndAlso fncGetLayerObjct(fncGetArcNameFromPgnBun(gMenber1(i))) Is Nothing Then GoTo SF_EXIT
 
                         pFeatureSelection = pFeaLayer1
                         ' Clearing first makes the selection hold only this mesh's features.

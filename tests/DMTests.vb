@@ -324,6 +324,18 @@ Public Class DMTests
     End Sub
 
     <Fact>
+    Public Sub ExportKeepsAPolygonOverTheMeshEdgeWhenItsArcLayerIsNotInTheMap()
+        Dim tmp = NewRiverGdb()
+        AddFeatures("K_SUIIKI_PGN|水域(KA1003)|河川図|POLYGON ((139.74 35.70, 139.74 35.72, 139.76 35.72, 139.76 35.70, 139.74 35.70))")
+        InsertGDBTable("LAYERKANRI", "", {"", "KA1003"})
+
+        ExportThroughForm(tmp, "533945")
+
+        ' the original stays, uncut
+        Assert.True(IsDBNull(TestEnv.ReadGdb(GDBNAME).Tables("K_SUIIKI_PGN").Rows.Cast(Of DataRow).Single()("Mesh_Cd")))
+    End Sub
+
+    <Fact>
     Public Sub ExportJobTakesACodeListedTwiceAndWritesEachMeshItsOwnSheetFile()
         Dim tmp = NewRiverGdb()
         WriteMeshFolder(Path.Combine(tmp, "in", "533945"))
