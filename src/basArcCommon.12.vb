@@ -201,8 +201,8 @@ Partial Module basArcCommon
 			pPoint = New PointClass()
 
 			' Arcs join in ArcCol order. The first arc keeps its stored direction. Each later arc
-			' is appended forward when its first vertex exactly equals the last point so far,
-			' otherwise reversed. This comparison has no tolerance, unlike the search.
+			' is appended forward when its first vertex meets the last point so far within the
+			' arc layer's tolerance, as in the search, otherwise reversed.
 			For lCnt = 1 To pArcCol.Count
 				lCnt1 = pArcCol(lCnt)
 				If pPointColl.PointCount = 0 Then
@@ -212,8 +212,8 @@ Partial Module basArcCommon
 						pPointColl.AddPoint(pPoint)
 					Next lSeq
 				Else
-					If pPointColl.Point(pPointColl.PointCount - 1).X = ptPointArc(ptHeadArc(lCnt1).lPosition).dX And _
-					 pPointColl.Point(pPointColl.PointCount - 1).Y = ptPointArc(ptHeadArc(lCnt1).lPosition).dY Then
+					If isXYEqualTolerance(pArcLayer, pPointColl.Point(pPointColl.PointCount - 1).X, ptPointArc(ptHeadArc(lCnt1).lPosition).dX, _
+					 pPointColl.Point(pPointColl.PointCount - 1).Y, ptPointArc(ptHeadArc(lCnt1).lPosition).dY) Then
 						For lSeq = 0 To ptHeadArc(lCnt1).lRecCnt - 1
 							pPoint.X = ptPointArc(ptHeadArc(lCnt1).lPosition + lSeq).dX
 							pPoint.Y = ptPointArc(ptHeadArc(lCnt1).lPosition + lSeq).dY

@@ -84,6 +84,14 @@ Public Class PolygonEditTests
     End Sub
 
     <Fact>
+    Public Sub DefinitionJoinsArcsWhoseEndsMeetWithinTheTolerance()
+        Dim l = Install("139 35, 139 35.01", "139.000000005 35.01, 139.01 35.01", "139.01 35.01, 139.01 35", "139.01 35, 139 35")
+        Pick(l(0), "")
+        Assert.Empty(Run("ポリゴン定義"))
+        Assert.Equal({"0|POLYGON ((139 35, 139 35.01, 139.000000005 35.01, 139.01 35.01, 139.01 35, 139 35))"}, Shapes(l(1)))
+    End Sub
+
+    <Fact>
     Public Sub CheckOnArcsDrawnWithoutAnIdSelectsThePolygonWhoseArcWasDeleted()
         Dim l = Install()
         TestEnv.DrawArcs(l(0), Square("139", "139.01").Concat(Square("139.02", "139.03")).Select(Function(side) "LINESTRING (" & side & ")").ToArray())
