@@ -161,7 +161,7 @@ Public Class EditStart
             pDoc = CType(My.ArcMap.Document, IDocument)
             pCommand = pDoc.CommandBars.Find(pUID, False, False)
 
-            pCommand.Execute()
+            If pCommand IsNot Nothing Then pCommand.Execute()
             ' Selectable layers are restricted only in the branch where the start command was
             ' found.
             If pCommand Is Nothing Then 'プラグインにない場合
