@@ -97,8 +97,9 @@ Partial Module basArcCommon
                     End While
 
                     pEd.StopOperation("アークの反転")           'エディット終了
-                Finally
+                Catch
                     pEd.AbortOperation()
+                    Throw
                 End Try
 
                 '更新

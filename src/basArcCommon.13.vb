@@ -115,10 +115,11 @@ Partial Module basArcCommon
 #End Region
 
                 pEditor.StopOperation("２次メッシュ作成")
-            Finally
+            Catch
                 ' If anything throws before StopOperation, this discards the features created so
                 ' far. The exception then reaches the outer Catch, which returns True.
                 pEditor.AbortOperation()
+                Throw
             End Try
 
             pMxDoc = My.ArcMap.Document
@@ -299,8 +300,9 @@ Partial Module basArcCommon
                     Loop
                     Mesh3_Make = False
                     pEditor.StopOperation("３次メッシュ作成")
-                Finally
+                Catch
                     pEditor.AbortOperation()
+                    Throw
                 End Try
 
                 pMxDoc.ActiveView.PartialRefresh(esriViewDrawPhase.esriViewGeography, Nothing, Nothing)
@@ -468,8 +470,9 @@ Partial Module basArcCommon
                 Next
                 HanranMesh_Make = False
                 pEditor.StopOperation("氾濫メッシュ作成")
-            Finally
+            Catch
                 pEditor.AbortOperation()
+                Throw
             End Try
 
             pMxDoc.ActiveView.PartialRefresh(esriViewDrawPhase.esriViewGeography, Nothing, Nothing)

@@ -72,6 +72,7 @@ Partial Module basArcCommon
                 If pTempSelection.Count < 2 Then
                     MsgBox(EditLayerName & "を２ライン以上選択してください。", vbExclamation, "コマンド")
                     bFlg = True
+                    pEditor.AbortOperation()
                     Return bFlg
                 Else
                     If pTempSelection.Count = 2 Then
@@ -182,6 +183,7 @@ Partial Module basArcCommon
                         Else
                             MsgBox("ライン以外が選択されました。", vbCritical, "エラー")
                             bFlg = True
+                            pEditor.AbortOperation()
                             Return bFlg
                         End If
                         pNewPC = Nothing
@@ -195,6 +197,7 @@ Partial Module basArcCommon
                             MsgBox("アークの結合に失敗しました。", vbCritical, "エラー")
 
                             bFlg = True
+                            pEditor.AbortOperation()
                             Return bFlg
                         End If
                         pCursor = Nothing
@@ -228,13 +231,14 @@ Partial Module basArcCommon
                     End If
 
                     ' Reached only on success. Every early return above leaves the operation
-                    ' unstopped.
+                    ' aborted instead.
                     pEditor.StopOperation("アーク結合")
                 End If
-            Finally
-                ' After an early return or an exception the operation is still open, and aborting
-                ' it discards the partial edits, so a failed join leaves the data unchanged.
+            Catch
+                ' After an exception the operation is still open, and aborting it discards the
+                ' partial edits, so a failed join leaves the data unchanged.
                 pEditor.AbortOperation()
+                Throw
             End Try
             'Execute the selection changed event to refresh the FeatureLayer toolbar
             pMxDoc = My.ArcMap.Document
@@ -329,10 +333,11 @@ Partial Module basArcCommon
                 pFSel.Clear()
                 pFSel.SelectionChanged()
                 fncArcArrowAll = False
-            Finally
+            Catch
                 ' Discards the edits when a call throws before StopOperation. In that case Clear
                 ' is never reached, so the full selection stays.
                 pEditor.AbortOperation()
+                Throw
             End Try
             'Execute the selection changed event to refresh the FeatureLayer toolbar
             CType(My.ArcMap.Document.FocusMap, ISelectionEvents).SelectionChanged()
