@@ -359,13 +359,14 @@ Partial Module basArcCommon
 
             For lHeadCnt = 0 To UBound(ptHeadArc) - 2
                 ' This search finds the start piece. For each piece, bAddFlag records that its
-                ' first point meets an end of a later piece, and bArcHantenFlag that its last
-                ' point does. Only later pieces are compared, never earlier ones.
+                ' first point meets an end of another piece, and bArcHantenFlag that its last
+                ' point does. Every other piece is compared, earlier ones too.
                 bAddFlag = False
                 bArcHantenFlag = False
 
                 '同一のポイントを持っているか
-                For lHeadCnt2 = lHeadCnt + 1 To UBound(ptHeadArc) - 1
+                For lHeadCnt2 = 0 To UBound(ptHeadArc) - 1
+                    If lHeadCnt2 = lHeadCnt Then Continue For
 
                     'ArcFrom と Arcfrom が同一座標か判定
                     If ptPointArc(ptHeadArc(lHeadCnt).lPosition).dX = ptPointArc(ptHeadArc(lHeadCnt2).lPosition).dX And _

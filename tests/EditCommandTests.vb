@@ -98,6 +98,12 @@ Public Class EditCommandTests
         TestEnv.RunEditCommand("アーク分割")
         Assert.Equal({back & "|"}, Arcs(layer))
         Assert.Equal("{5609B740-112F-11D2-84A9-0000F875B9C6}", CType(TestEnv.Host.Application.CurrentTool, HostCommand).Id)
+
+        ' three arcs stored middle first: the chain starts at the free end of an end arc
+        layer = Drawn(B, C, A)
+        Pick(layer, "1,2,3")
+        TestEnv.RunModal(Sub() TestEnv.RunEditCommand("アーク結合"))
+        Assert.Equal({"LINESTRING (139.875 35.625, 139.75 35.625, 139.625 35.5, 139.5 35.5)|<"}, Arcs(layer))
     End Sub
 
     <Fact>
