@@ -21,7 +21,8 @@ Partial Module basArcCommon
     Private Function fncArcOrgNDegGet_Multi(ByVal lOrikaesi() As Long) As Object
 
         ' Returns the signed arc numbers in outline order, or Nothing when a ring has no arc,
-        ' when too few bridges are found, or when an exception occurs.
+        ' when a ring point is not covered by its arcs, when too few bridges are found, or when
+        ' an exception occurs.
         Dim strArcOrgN() As String
         Dim i As Long
         Dim j As Long
@@ -749,6 +750,9 @@ skipExCheckLoopF:
 
             Next
 
+            ' A ring point left uncovered means an arc is missing: the result stays Nothing.
+            If (bDirSetNG = True) Then GoTo DoExit
+
             clsArcMatchW = New clsArcMatch
             clsArcMSW = New clsArcMatchS
 
@@ -986,8 +990,8 @@ skipExCheckLoopF:
 
         End Try
 
-' Reached by GoTo when a ring has no match. The function returns Nothing and the cleanup
-' assignments are skipped.
+' Reached by GoTo when a ring has no match or a ring point is uncovered. The function returns
+' Nothing and the cleanup assignments are skipped.
 DoExit:
 
     End Function

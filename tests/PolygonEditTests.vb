@@ -112,6 +112,23 @@ Public Class PolygonEditTests
     End Sub
 
     <Fact>
+    Public Sub CheckSelectsAPolygonWithAHoleWhenAnArcOfItsHoleIsMissing()
+        Dim hole = {"139.01 35.002, 139.01 35.008", "139.01 35.008, 139.02 35.008", "139.02 35.008, 139.02 35.002", "139.02 35.002, 139.01 35.002"}
+        Dim l = Install(Square("139", "139.03").Concat(hole).Concat({"6:139 35, 139.01 35.002"}).ToArray())
+        Dim f = l(1).FeatureClass.CreateFeature()
+        f.Shape = GeometryBridge.FromWkt("POLYGON ((139 35, 139 35.01, 139.03 35.01, 139.03 35, 139 35), (139.01 35.002, 139.02 35.002, 139.02 35.008, 139.01 35.008, 139.01 35.002))", esriGeometryType.esriGeometryPolygon, Nothing)
+        f.Store()
+        Pick(l(1), "")
+        Assert.Equal({Polygons & " は、すべて正常です。"}, Run("ポリゴンチェック", "OK"))
+
+        Pick(l(0), "OBJECTID = 6")
+        TestEnv.Panel().btnDelete.PerformClick()
+        Pick(l(1), "")
+        Assert.Empty(Run("ポリゴンチェック"))
+        Assert.Equal({1}, CType(CType(l(1), IFeatureSelection).SelectionSet, SelectionSet).Oids)
+    End Sub
+
+    <Fact>
     Public Sub BulkDefinitionAsksFirstThenMakesAPolygonOfEachClosedRing()
         Dim l = Install(Square("139", "139.01").Concat(Square("139.02", "139.03")).ToArray())
         Pick(l(0), "")
