@@ -27,6 +27,15 @@ Public Class CoreRulesTests
         list.Item("30").kNo = "changed"
         Assert.Equal(4L, copy.Count())
         Assert.Equal("-2", copy.Item("30").kNo)
+        ' both sorts carry each item's extra attribute along as it is
+        list.Item(2).key = #1/2/2020# : list.Item(4).key = 7
+        Dim keyOf = Function(k As String) Enumerable.Range(1, 4).Select(Function(i) list.Item(i)).Single(Function(m) m.kNo = k).key
+        list.ASort(1, list.Count())
+        Assert.Equal({5L, 12L, 12L, 30L}, Enumerable.Range(1, 4).Select(Function(i) list.Item(i).lSt))
+        Assert.Equal({#1/2/2020#, 7}, {keyOf("1"), keyOf("3")})
+        list.DSort(1, list.Count())
+        Assert.Equal({30L, 12L, 12L, 5L}, Enumerable.Range(1, 4).Select(Function(i) list.Item(i).lSt))
+        Assert.Equal({#1/2/2020#, 7}, {keyOf("1"), keyOf("3")})
     End Sub
 
     <Fact>
