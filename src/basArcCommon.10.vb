@@ -314,6 +314,9 @@ fncGetSelPrg_ERROR:
         Dim pPntWK1 As IPoint                               '座標
         Dim pPntWK2 As IPoint
         Dim pGon As IPointCollection
+        Dim pRings As IGeometryCollection                   '編集後の図形（リングの点数）
+        Dim pRing As IPointCollection
+        Dim lRing As Long
         Dim pFSel As IFeatureSelection
         Dim pFCusr As IFeatureCursor
         Dim pIF As IFeature
@@ -439,12 +442,21 @@ fncGetSelPrg_ERROR:
                                     If pIF.Shape.GeometryType = esriGeometryType.esriGeometryPolygon Then
                                         pGon = New Polygon
                                         ' The polygon is rebuilt from X and Y only, in after-edit
-                                        ' order. Any other vertex data on the stored shape is not
+                                        ' order, ring by ring with the stored shape's ring sizes.
+                                        ' Any other vertex data on the stored shape is not
                                         ' carried over.
+                                        pRings = pIF.Shape
+                                        pRing = New Ring
+                                        lRing = 0
                                         For plpCnt3 = 0 To pPgnWK.lRecCnt - 1
                                             pPntWK0.X = pPntWkTBL(plpCnt3).dX
                                             pPntWK0.Y = pPntWkTBL(plpCnt3).dY
-                                            pGon.AddPoint(pPntWK0)
+                                            pRing.AddPoint(pPntWK0)
+                                            If pRing.PointCount = CType(pRings.Geometry(lRing), IPointCollection).PointCount Then
+                                                CType(pGon, IGeometryCollection).AddGeometry(pRing)
+                                                pRing = New Ring
+                                                lRing = lRing + 1
+                                            End If
                                         Next plpCnt3
                                         pIF.Shape = pGon
 

@@ -112,12 +112,22 @@ Public Class PolygonEditTests
     End Sub
 
     <Fact>
-    Public Sub CheckSelectsAPolygonWithAHoleWhenAnArcOfItsHoleIsMissing()
+    Public Sub EditKeepsAPolygonsHoleAndTheCheckSelectsItWhenAHoleArcIsMissing()
         Dim hole = {"139.01 35.002, 139.01 35.008", "139.01 35.008, 139.02 35.008", "139.02 35.008, 139.02 35.002", "139.02 35.002, 139.01 35.002"}
         Dim l = Install(Square("139", "139.03").Concat(hole).Concat({"6:139 35, 139.01 35.002"}).ToArray())
         Dim f = l(1).FeatureClass.CreateFeature()
         f.Shape = GeometryBridge.FromWkt("POLYGON ((139 35, 139 35.01, 139.03 35.01, 139.03 35, 139 35), (139.01 35.002, 139.02 35.002, 139.02 35.008, 139.01 35.008, 139.01 35.002))", esriGeometryType.esriGeometryPolygon, Nothing)
         f.Store()
+
+        ' ポリゴン編集 of an outer corner keeps the hole
+        Pick(l(1), "")
+        Assert.Empty(Run("ポリゴン編集"))
+        Dim ed = TestEnv.Host.Application.Editor
+        ed.Geometry = GeometryBridge.CopyGeometry(f.Shape)
+        ed.MoveSketchVertex(2, 139.032, 35.012)
+        ed.FinishSketch()
+        Assert.Equal("|POLYGON ((139 35, 139 35.01, 139.032 35.012, 139.03 35, 139 35), (139.01 35.002, 139.02 35.002, 139.02 35.008, 139.01 35.008, 139.01 35.002))", Shapes(l(1)).Single())
+
         Pick(l(1), "")
         Assert.Equal({Polygons & " は、すべて正常です。"}, Run("ポリゴンチェック", "OK"))
 
