@@ -76,13 +76,22 @@ Partial Module basArcCommon
                             ' Only X and Y go into the new polyline, so other vertex data of the
                             ' source is not kept.
                             Dim pLine As IPointCollection = New Polyline
+                            Dim pParts As IGeometryCollection = pPolyline   'パーツ（点数）
+                            Dim pPath As IPointCollection = New Path
+                            Dim lPart As Long = pParts.GeometryCount - 1
                             For lpCnt = 0 To pPolyline.PointCount - 1   'アークの反転
                                 ' New index lpCnt takes old index PointCount - lpCnt - 1. With 4
                                 ' points, new 0 is old 3 and new 3 is old 0. The coordinates were
-                                ' copied out first, so the source shape is only read.
+                                ' copied out first, so the source shape is only read. The parts
+                                ' come out last first, each as a part of its own.
                                 pObjPnt.X = ptPointArc(pPolyline.PointCount - lpCnt - 1).dX
                                 pObjPnt.Y = ptPointArc(pPolyline.PointCount - lpCnt - 1).dY
-                                pLine.AddPoint(pObjPnt)
+                                pPath.AddPoint(pObjPnt)
+                                If pPath.PointCount = CType(pParts.Geometry(lPart), IPointCollection).PointCount Then
+                                    CType(pLine, IGeometryCollection).AddGeometry(pPath)
+                                    pPath = New Path
+                                    lPart = lPart - 1
+                                End If
                             Next lpCnt
                             pIF.Shape = pLine
                             ' The arrow is set on the feature after the reversed shape is assigned

@@ -76,6 +76,12 @@ Public Class EditCommandTests
         Pick(layer, "1,2")
         TestEnv.RunEditCommand("アーク方向反転")
         Assert.Equal({"LINESTRING (139.625 35.5, 139.5 35.5)|<", "LINESTRING (139.5 35.625, 139.5 35.5)|>"}, Arcs(layer))
+
+        ' an arc of two parts keeps them apart, each walked backwards, the last first
+        TestEnv.DrawArcs(layer, "MULTILINESTRING ((139.5 35.5, 139.625 35.5), (139.75 35.625, 139.875 35.625))")
+        Pick(layer, "3")
+        TestEnv.RunEditCommand("アーク方向反転")
+        Assert.Equal("MULTILINESTRING ((139.875 35.625, 139.75 35.625), (139.625 35.5, 139.5 35.5))", GeometryBridge.ToWkt(TestEnv.Features(layer)(2).Shape))
     End Sub
 
     <Fact>
