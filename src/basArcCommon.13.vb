@@ -288,7 +288,7 @@ Partial Module basArcCommon
                                 sMesh3_ID = sMesh2_ID & iCnt & iCnt2
                                 If lMesh3_ID >= 0 Then pFea_3.Value(lMesh3_ID) = sMesh2_ID
                                 If lMesh3_index >= 0 Then pFea_3.Value(lMesh3_index) = sMesh3_ID
-                                Call subSetFeatureID(pFea_2, 0)
+                                Call subSetFeatureID(pFea_3, 0)
                                 pFea_3.Store()
                                 pFea_3 = Nothing
                                 pNewPointColl = Nothing
