@@ -367,7 +367,8 @@ Partial Module basArcCommon
 	''' <summary>
 	''' "T********" matches any arc whose interior meets the polygon interior, i.e. a line running
 	''' through the area. Returns 0 when there is none, 1 when a non-6 arc does, and 2 when a
-	''' single-part polygon is also crossed by an Id 6 arc. The caller creates nothing on 1 or 2.
+	''' single-part polygon is also crossed by an Id 6 arc, or on an error. The caller creates
+	''' nothing on 1 or 2.
 	''' The filter needs an Id field on the arc layer.
 	''' </summary>
 	Private Function fncContainsArc(ByVal pPoly As IPolygon, ByVal pLayer As IFeatureLayer) As Integer
@@ -412,8 +413,8 @@ Partial Module basArcCommon
 			End Using
 
 		Catch ex As Exception
-			' An exception reports 0, so the caller carries on as if no arc overlapped.
-			fncContainsArc = 0
+			' An exception reports 2 (system error), so the caller creates nothing.
+			fncContainsArc = 2
 			If gLogDMChk Then Call subMyLogWrite("fncContainsArc(与えられたポリゴンの領域と重複するアークがあるかどうかを返す): " & ex.Message, "システムエラー.txt", True)
 		End Try
 	End Function

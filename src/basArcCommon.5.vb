@@ -53,6 +53,7 @@ Partial Module basArcCommon
                     ' the selection was copied without complaint.
                     If Not fncGetSelPoint(EditFeatureClassName, 2) = True Then
                         pSplitInput.ShowDialog()
+                        pSplitInput.Dispose()
                     End If
                 End If
 

@@ -220,9 +220,9 @@ Partial Module basArcCommon
                                 'ID対応
                                 Dim iIdx As Integer
                                 iIdx = pFeature.Fields.FindField("id")
-                                ' FindField returns -1 for a missing field. Only an index above 0
+                                ' FindField returns -1 for a missing field. Only a found index
                                 ' holding a value is taken; otherwise lID keeps the value left by the ReDim.
-                                If iIdx > 0 AndAlso Not pFeature.Value(iIdx) Is DBNull.Value Then
+                                If iIdx >= 0 AndAlso Not pFeature.Value(iIdx) Is DBNull.Value Then
                                     ptHeadArc(i).lID = pFeature.Value(iIdx)
                                 End If
                                 '2014/07/04 end
@@ -667,9 +667,11 @@ Partial Module basArcCommon
                     pFeature = pCursor.NextFeature
 
                     ' The color comes only from the first feature returned, so every arrow label
-                    ' gets that one color.
-                    pSimpleLineSymbol = pRenderer.SymbolByFeature(pFeature)
-                    pTextSymbol.Color = pSimpleLineSymbol.Color
+                    ' gets that one color. An empty layer keeps the text symbol's color.
+                    If pFeature IsNot Nothing Then
+                        pSimpleLineSymbol = pRenderer.SymbolByFeature(pFeature)
+                        pTextSymbol.Color = pSimpleLineSymbol.Color
+                    End If
                     pLabelEngineLayerProps.Symbol = pTextSymbol
 
                     pLabelEngineLayerProps.IsExpressionSimple = True

@@ -415,9 +415,10 @@ Err_Renamed:
 
                 pArcCmdItem1 = pDoc1.CommandBars.Find(pID1, False, False)
 
-                ' If the command is not found, the function returns False without splitting,
+                ' If the command is not found, the function returns True without splitting,
                 ' although Arrow_Id has already been cleared.
                 If pArcCmdItem1 Is Nothing Then
+                    bRetBln = True
                     GoTo VariableEnd
                 End If
 
