@@ -76,13 +76,22 @@ Partial Module basArcCommon
                             ' Only X and Y go into the new polyline, so other vertex data of the
                             ' source is not kept.
                             Dim pLine As IPointCollection = New Polyline
+                            Dim pParts As IGeometryCollection = pPolyline   'パーツ（点数）
+                            Dim pPath As IPointCollection = New Path
+                            Dim lPart As Long = pParts.GeometryCount - 1
                             For lpCnt = 0 To pPolyline.PointCount - 1   'アークの反転
                                 ' New index lpCnt takes old index PointCount - lpCnt - 1. With 4
                                 ' points, new 0 is old 3 and new 3 is old 0. The coordinates were
-                                ' copied out first, so the source shape is only read.
+                                ' copied out first, so the source shape is only read. The parts
+                                ' come out last first, each as a part of its own.
                                 pObjPnt.X = ptPointArc(pPolyline.PointCount - lpCnt - 1).dX
                                 pObjPnt.Y = ptPointArc(pPolyline.PointCount - lpCnt - 1).dY
-                                pLine.AddPoint(pObjPnt)
+                                pPath.AddPoint(pObjPnt)
+                                If pPath.PointCount = CType(pParts.Geometry(lPart), IPointCollection).PointCount Then
+                                    CType(pLine, IGeometryCollection).AddGeometry(pPath)
+                                    pPath = New Path
+                                    lPart = lPart - 1
+                                End If
                             Next lpCnt
                             pIF.Shape = pLine
                             ' The arrow is set on the feature after the reversed shape is assigned
@@ -97,8 +106,9 @@ Partial Module basArcCommon
                     End While
 
                     pEd.StopOperation("アークの反転")           'エディット終了
-                Finally
+                Catch
                     pEd.AbortOperation()
+                    Throw
                 End Try
 
                 '更新
@@ -313,6 +323,9 @@ fncGetSelPrg_ERROR:
         Dim pPntWK1 As IPoint                               '座標
         Dim pPntWK2 As IPoint
         Dim pGon As IPointCollection
+        Dim pRings As IGeometryCollection                   '編集後の図形（リングの点数）
+        Dim pRing As IPointCollection
+        Dim lRing As Long
         Dim pFSel As IFeatureSelection
         Dim pFCusr As IFeatureCursor
         Dim pIF As IFeature
@@ -438,12 +451,21 @@ fncGetSelPrg_ERROR:
                                     If pIF.Shape.GeometryType = esriGeometryType.esriGeometryPolygon Then
                                         pGon = New Polygon
                                         ' The polygon is rebuilt from X and Y only, in after-edit
-                                        ' order. Any other vertex data on the stored shape is not
+                                        ' order, ring by ring with the stored shape's ring sizes.
+                                        ' Any other vertex data on the stored shape is not
                                         ' carried over.
+                                        pRings = pIF.Shape
+                                        pRing = New Ring
+                                        lRing = 0
                                         For plpCnt3 = 0 To pPgnWK.lRecCnt - 1
                                             pPntWK0.X = pPntWkTBL(plpCnt3).dX
                                             pPntWK0.Y = pPntWkTBL(plpCnt3).dY
-                                            pGon.AddPoint(pPntWK0)
+                                            pRing.AddPoint(pPntWK0)
+                                            If pRing.PointCount = CType(pRings.Geometry(lRing), IPointCollection).PointCount Then
+                                                CType(pGon, IGeometryCollection).AddGeometry(pRing)
+                                                pRing = New Ring
+                                                lRing = lRing + 1
+                                            End If
                                         Next plpCnt3
                                         pIF.Shape = pGon
 

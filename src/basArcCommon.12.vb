@@ -201,8 +201,8 @@ Partial Module basArcCommon
 			pPoint = New PointClass()
 
 			' Arcs join in ArcCol order. The first arc keeps its stored direction. Each later arc
-			' is appended forward when its first vertex exactly equals the last point so far,
-			' otherwise reversed. This comparison has no tolerance, unlike the search.
+			' is appended forward when its first vertex meets the last point so far within the
+			' arc layer's tolerance, as in the search, otherwise reversed.
 			For lCnt = 1 To pArcCol.Count
 				lCnt1 = pArcCol(lCnt)
 				If pPointColl.PointCount = 0 Then
@@ -212,8 +212,8 @@ Partial Module basArcCommon
 						pPointColl.AddPoint(pPoint)
 					Next lSeq
 				Else
-					If pPointColl.Point(pPointColl.PointCount - 1).X = ptPointArc(ptHeadArc(lCnt1).lPosition).dX And _
-					 pPointColl.Point(pPointColl.PointCount - 1).Y = ptPointArc(ptHeadArc(lCnt1).lPosition).dY Then
+					If isXYEqualTolerance(pArcLayer, pPointColl.Point(pPointColl.PointCount - 1).X, ptPointArc(ptHeadArc(lCnt1).lPosition).dX, _
+					 pPointColl.Point(pPointColl.PointCount - 1).Y, ptPointArc(ptHeadArc(lCnt1).lPosition).dY) Then
 						For lSeq = 0 To ptHeadArc(lCnt1).lRecCnt - 1
 							pPoint.X = ptPointArc(ptHeadArc(lCnt1).lPosition + lSeq).dX
 							pPoint.Y = ptPointArc(ptHeadArc(lCnt1).lPosition + lSeq).dY
@@ -367,7 +367,8 @@ Partial Module basArcCommon
 	''' <summary>
 	''' "T********" matches any arc whose interior meets the polygon interior, i.e. a line running
 	''' through the area. Returns 0 when there is none, 1 when a non-6 arc does, and 2 when a
-	''' single-part polygon is also crossed by an Id 6 arc. The caller creates nothing on 1 or 2.
+	''' single-part polygon is also crossed by an Id 6 arc, or on an error. The caller creates
+	''' nothing on 1 or 2.
 	''' The filter needs an Id field on the arc layer.
 	''' </summary>
 	Private Function fncContainsArc(ByVal pPoly As IPolygon, ByVal pLayer As IFeatureLayer) As Integer
@@ -412,8 +413,8 @@ Partial Module basArcCommon
 			End Using
 
 		Catch ex As Exception
-			' An exception reports 0, so the caller carries on as if no arc overlapped.
-			fncContainsArc = 0
+			' An exception reports 2 (system error), so the caller creates nothing.
+			fncContainsArc = 2
 			If gLogDMChk Then Call subMyLogWrite("fncContainsArc(与えられたポリゴンの領域と重複するアークがあるかどうかを返す): " & ex.Message, "システムエラー.txt", True)
 		End Try
 	End Function
