@@ -18,7 +18,8 @@ Public Class CreateGDB
 
         '仮フォーム表示
         Dim frmCreateGDB As New frmCreateGDB
-        frmCreateGDB.ShowDialog()
+        ' A form that found no master has already closed itself.
+        If Not frmCreateGDB.IsDisposed Then frmCreateGDB.ShowDialog()
 
 
     End Sub
@@ -35,7 +36,7 @@ Public Class CreateGDB
             ' 0 opens a personal geodatabase (.mdb) and 1 a file geodatabase (.gdb). GDBPath is
             ' joined without a separator, so it must end with "\", e.g. "C:\data\" + "river" gives
             ' "C:\data\river.gdb". Any other type leaves the workspace Nothing, nothing is
-            ' created, and True is still returned.
+            ' created, an error shows and False is returned.
             If GDBType = 0 Then
                 myAWF = New AccessWorkspaceFactoryClass
                 myAccessWorkspace = myAWF.OpenFromFile(GDBPath + GDBName + ".mdb", 0)
@@ -61,7 +62,7 @@ Public Class CreateGDB
             End If
             mySRe = myGeoCoordSystem
 
-            createDatasetExec(DatasetNamesY, myAccessWorkspace, mySRe)
+            If createDatasetExec(DatasetNamesY, myAccessWorkspace, mySRe) Is Nothing Then Throw New Exception("フィーチャデータセットを作成できませんでした。")
 
             myAccessWorkspace = Nothing
             myAWF = Nothing
@@ -94,7 +95,7 @@ Public Class CreateGDB
 
 
         Catch ex As Exception
-            MsgBox(ex.Message & vbCrLf & "エラー番号： 109", MsgBoxStyle.YesNoCancel, "Dataset作成コマンド")
+            MsgBox(ex.Message & vbCrLf & "エラー番号： 109", MsgBoxStyle.Exclamation Or MsgBoxStyle.OkOnly, "Dataset作成コマンド")
             Return Nothing
         End Try
     End Function
@@ -234,8 +235,8 @@ Public Class CreateGDB
             myFieldChecker = New FieldCheckerClass
             myOldFields = myTable.Fields
 
-            ' myFMD is filled only when fields would need changing. The copy is then skipped, yet
-            ' True is still returned, so True means only that nothing threw.
+            ' myFMD is filled only when fields would need changing. The copy is then skipped and
+            ' False is returned.
             myFieldChecker.Validate(myOldFields, myFMD, myNewFields)
 
             If myFMD Is Nothing Then
@@ -245,7 +246,7 @@ Public Class CreateGDB
                 myFeatureDataConverter.ConvertTable(myOldDatasetName, Nothing, myNewDatasetName, myNewFields, "", 1000, 0)
             End If
 
-            Return True
+            Return myFMD Is Nothing
 
         Catch ex As Exception
             If gLogDMChk = True Then

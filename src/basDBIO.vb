@@ -106,7 +106,7 @@ Public Module basDBIO
                     LayerIndex = " From レイヤマスター Where Filename=" & Layers(index)
                     If Not GetMdb2ListInfo(MASTERMDB, GetField, " From レイヤマスター Where Filename ='" & Replace(CStr(Layers(index)), "'", "''") & "'", ResultList) = 0 Then
                         GetPath = fncGetLayerGDBPath(ResultList(0, 0))
-                        Exit Try
+                        Exit For
                     End If
                 Next
 

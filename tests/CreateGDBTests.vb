@@ -52,10 +52,9 @@ Public Class CreateGDBTests
         ds.WriteXml(mdb, XmlWriteMode.WriteSchema)
         Dim msgs As New List(Of String)
 
-        ' the form closes and disposes itself in its constructor, so the command's ShowDialog then throws
-        ' ObjectDisposedException (as on Windows, where ArcMap catches it)
+        ' the form closes and disposes itself in its constructor, and the command then does not show it
         Try
-            Record.Exception(Sub() TestEnv.RunModal(Sub() TestEnv.Host.Click("CreateGDB"), TestEnv.Ok(msgs)))
+            TestEnv.RunModal(Sub() TestEnv.Host.Click("CreateGDB"), TestEnv.Ok(msgs))
         Finally
             File.WriteAllBytes(mdb, kept)
         End Try
@@ -85,15 +84,39 @@ Public Class CreateGDBTests
         TestEnv.RunModal(Sub() TestEnv.Host.Click("CreateGDB"), TestEnv.Ok(msgs))
         Assert.StartsWith("すでに河川ツールの対象レイヤーが ArcMap に追加されているようです。", msgs.Single())
 
-        ' a layer named by a レイヤマスター FileName: False without a message, so the command does nothing
+        ' a layer named by a レイヤマスター FileName that is also its feature class's name: that geodatabase too
         Assert.True(CreateFeature(MASTERGDB, gdb, "K_SUIIKI_PGN", "河川図"))
+        Dim master = TestEnv.ReadGdb(MASTERMDB)
+        master.Tables("レイヤマスター").Select("FileName = 'ksuiiki.pgn'")(0)("FileName") = "K_SUIIKI_PGN"
+        master.WriteXml(MASTERMDB, XmlWriteMode.WriteSchema)
         CType(TestEnv.Host.Application.Document, ESRI.ArcGIS.ArcMapUI.MxDocument).NewMap()
-        Dim fl As New FeatureLayer With {.Name = "ksuiiki.pgn"}
+        Dim fl As New FeatureLayer With {.Name = "K_SUIIKI_PGN"}
         fl.FeatureClass = CType(Workspace.Open(gdb), IFeatureWorkspace).OpenFeatureClass("K_SUIIKI_PGN")
         TestEnv.Map.AddLayer(fl)
         p = ""
-        Assert.False(GetGDBPath(p, 1))
-        TestEnv.RunModal(Sub() TestEnv.Host.Click("CreateGDB"))
-        Assert.Equal("ksuiiki.pgn", TestEnv.MapTree())
+        Assert.True(GetGDBPath(p, 1))
+        Assert.Equal(gdb.Replace("\", "/"), p.Replace("\", "/"))
+        msgs.Clear()
+        TestEnv.RunModal(Sub() TestEnv.Host.Click("CreateGDB"), TestEnv.Ok(msgs))
+        Assert.StartsWith("すでに河川ツールの対象レイヤーが ArcMap に追加されているようです。", msgs.Single())
+    End Sub
+
+    <Fact>
+    Public Sub DatasetAndTableCopyFailuresAreReported()
+        Dim tmp = TestEnv.NewInstall()
+        TestEnv.CreateThroughForm(tmp, 0, 1, 1)
+        Dim msgs As New List(Of String), done = True
+
+        ' the five feature datasets are there already
+        TestEnv.RunModal(Sub() done = New CreateGDB().CreateDataset(tmp & "/", "RiverCensusDB", 1, "新測地"), TestEnv.Ok(msgs))
+        Assert.False(done)
+        Assert.Equal("フィーチャデータセットを作成できませんでした。" & vbCrLf & "エラー番号： 109", msgs.Single())
+
+        ' a master table with a field name the geodatabase cannot take is not copied
+        Dim master = TestEnv.ReadGdb(MASTERGDB)
+        master.Tables("ZUSIKIBUNRUI").Columns(2).ColumnName = "レイヤー 名"
+        master.WriteXml(MASTERGDB, XmlWriteMode.WriteSchema)
+        Assert.False(New CreateGDB().GDBTableCopy(MASTERGDB, "ZUSIKIBUNRUI", 0, GDBNAME, "ZUSIKIBUNRUI2", 1))
+        Assert.False(TestEnv.ReadGdb(GDBNAME).Tables.Contains("ZUSIKIBUNRUI2"))
     End Sub
 End Class
