@@ -27,7 +27,7 @@ Module basVBCommon
         Dim InsertData(10) As String
         Dim DataMatrix(,) As String = Nothing
         Dim Header() As String = Nothing
-        Call GetCsvFile(psFileName, Header, DataMatrix, 0)
+        If Not GetCsvFile(psFileName, Header, DataMatrix, 0) Then Return False
 
         Dim iNum As Integer
         ' Only the first Header(2)-1 rows are added. For example, a header count of 5 adds rows 0
@@ -44,6 +44,7 @@ Module basVBCommon
             Call LocalDBGrid.Rows.Add(DB)
             Call InsertGDBTable("LAYERKANRI", "", InsertData)
         Next
+        LayerKanriRead = True
 
     End Function
     ''' <summary>
@@ -200,7 +201,7 @@ Module basVBCommon
                 End If
             End If
             Exit Sub
-        Catch ex As System.Data.EvaluateException
+        Catch ex As Exception
             MessageBox.Show(ex.Message & vbCrLf & "エラー番号：9001A", "LogPrintErr")
         End Try
     End Sub
@@ -227,6 +228,7 @@ Module basVBCommon
                 Dim lInstallPath As String
                 ' InstallDir is joined without a separator, so the registry value must end in "\".
                 lInstallPath = lKey.GetValue("InstallDir")
+                lKey.Close()
                 BasePath = lInstallPath + "SoldaDor\RiverCensus\data\"
             End If
 

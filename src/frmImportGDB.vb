@@ -87,6 +87,8 @@ Public Class frmImportGDB
             Panel1.Visible = True
             Panel2.Visible = False
             Panel3.Visible = False
+            btnLayerAdd.Visible = True
+            btnImport.Text = "インポート"
 
             ' btnLayerAdd_Click adds datasets without clearing the combo, so clearing it here
             ' keeps the items from doubling when the form is reset.
@@ -165,11 +167,12 @@ Public Class frmImportGDB
                 Next
             Else
                 ' The second press after the control file has been shown switches to "Import" and
-                ' goes on to import. It reuses ImportList from the first press instead of reading
-                ' the selection again.
+                ' ends the import. The first press has already written the control file, so
+                ' ImportList is emptied and no folder is read.
                 If Me.Tag = "LayerKanri" Then
                     Me.Tag = "Import"
                     btnLayerAdd.Visible = False
+                    ImportList.Clear()
                 Else
                     ImportList = Selecition2list(lstImportFolderList)
                     If ImportList.Count = 0 Then
@@ -188,7 +191,9 @@ Public Class frmImportGDB
                         End If
                         If SinryoukeiPath <> "" Then
                             Dim ErrMsg As String = ""
-                            Call LayerKanriRead(dbgLayerkanri, labInputFolder.Text & "KANKYO.CTL", ErrMsg)
+                            If Not LayerKanriRead(dbgLayerkanri, labInputFolder.Text & "KANKYO.CTL", ErrMsg) Then
+                                Throw New Exception("レイヤー管理ファイルを読み込めませんでした。")
+                            End If
                             Panel1.Visible = False
                             Panel2.Visible = False
                             Panel3.Visible = True
@@ -318,6 +323,7 @@ Public Class frmImportGDB
 
         Catch ex As Exception
             MapRescale()
+            MsgBox("インポートに失敗しました。" & vbCrLf & ex.Message, MsgBoxStyle.Critical, "インポート")
             Close()
             Dispose()
             If gLogDMChk = True Then
@@ -515,9 +521,10 @@ Public Class frmImportGDB
             ' The columns of aryVal follow the order of aryFldName.
             ListCount = GetMdb2ListInfo(MASTERMDB, aryFldName, SQLStr, aryVal, ErrMsg)
 
-            ' When no rows match, the list and LayerArray from the previous query are left as they
-            ' are.
+            ' When no rows match, the list is emptied, so no row of the previous query can be
+            ' picked.
             If ListCount = 0 Then
+                lstAddLayerList.Items.Clear()
                 Exit Sub
             End If
 

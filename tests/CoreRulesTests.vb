@@ -101,4 +101,16 @@ Public Class CoreRulesTests
         Assert.False(fncAtrWrite(buf, "8"))     ' no record: nothing written
         Assert.Equal("本川", buf.Value(3))
     End Sub
+
+    <Fact>
+    Public Sub ALogLineForAMissingFolderIsReportedNotThrown()
+        Dim h = TestEnv.Host, kept = ERRLOGPath, msgs As New List(Of String)
+        ERRLOGPath = IO.Path.Combine(IO.Path.GetTempPath(), "rc-nolog-" & Guid.NewGuid().ToString("N")) & "\"
+        Try
+            TestEnv.RunModal(Sub() subMyLogWrite("x", "システムエラー.txt"), TestEnv.Ok(msgs))
+        Finally
+            ERRLOGPath = kept
+        End Try
+        Assert.EndsWith("エラー番号：9001A", msgs.Single())
+    End Sub
 End Class

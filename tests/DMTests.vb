@@ -208,6 +208,19 @@ Public Class DMTests
         Assert.Equal("KL1001|x", shown)
         Dim row = TestEnv.ReadGdb(GDBNAME).Tables("LAYERKANRI").Rows.Cast(Of DataRow).Single()
         Assert.Equal("KL1001|2010|x", row("図式分類コード") & "|" & row("原図作成年次") & "|" & row("備考"))
+        ' the second press reads no mesh folder
+        Assert.DoesNotContain("kankyo.ctl", TestEnv.Host.Application.StatusBar.ProgressBar.Message & "")
+    End Sub
+
+    <Fact>
+    Public Sub ImportOfAKankyoCtlWithAnotherHeaderSaysItFailed()
+        Dim tmp = NewRiverGdb()
+        Dm(Path.Combine(tmp, "in"), "kankyo.ctl", "FH,kankyo.ctl,2", "KL1001,2010,a,b,2500,2011,c,d,2500,x")
+
+        Dim msgs = ImportThroughForm(Path.Combine(tmp, "in"), {"kankyo.ctl"})
+
+        Assert.Equal({"インポートに失敗しました。" & vbCrLf & "レイヤー管理ファイルを読み込めませんでした。"}, msgs)
+        Assert.Equal(0, TestEnv.ReadGdb(GDBNAME).Tables("LAYERKANRI").Rows.Count)
     End Sub
 
     <Fact>
