@@ -95,8 +95,8 @@ Public Class frmImportSHP
             labInputFolder.Text = FolderBrowserDialog1.SelectedPath
             FolderBrowserDialog1.Dispose()
             ' importShape builds paths as folder text & file name & ".shp", so the folder text
-            ' must end with a backslash.
-            If Strings.Right(labInputFolder.Text, 1) <> "\" Then
+            ' must end with a backslash. A cancelled dialog with no folder leaves it empty.
+            If labInputFolder.Text <> "" And Strings.Right(labInputFolder.Text, 1) <> "\" Then
 
                 labInputFolder.Text = labInputFolder.Text & "\"
             End If
@@ -122,7 +122,7 @@ Public Class frmImportSHP
             Next
 
         Catch ex As Exception
-            MsgBox(ex.Message, MsgBoxStyle.YesNoCancel, "入力シェープファイルのフォルダー選択")
+            MsgBox(ex.Message, MsgBoxStyle.Critical, "入力シェープファイルのフォルダー選択")
             If gLogDMChk Then
                 subMyLogWrite("btnFolderSelect_Click(入力シェープファイルのフォルダー選択) Error: " & ex.Message, "システムエラー.txt", False)
             End If
@@ -150,7 +150,7 @@ Public Class frmImportSHP
             Me.Dispose()
 
         Catch ex As Exception
-            MsgBox(ex.Message, MsgBoxStyle.YesNoCancel, RESULT_Title)
+            MsgBox(ex.Message, MsgBoxStyle.Critical, RESULT_Title)
             If gLogDMChk Then
                 subMyLogWrite("btnImport_Click(シェープファイルのインポート) Error: " & ex.Message, "システムエラー.txt", False)
             End If
@@ -428,9 +428,11 @@ Public Class frmImportSHP
 
                                         strFieldName = destFields.Field(a).Name
                                         'フィールドは最大10バイトまでにする
-                                        If jpEnc.GetByteCount(strFieldName) > 10 Then
-                                            strFieldName = jpEnc.GetString(jpEnc.GetBytes(strFieldName), 0, 10)
-                                        End If
+                                        ' Whole characters are dropped, so a two-byte character is
+                                        ' never cut in half.
+                                        Do While jpEnc.GetByteCount(strFieldName) > 10
+                                            strFieldName = Strings.Left(strFieldName, strFieldName.Length - 1)
+                                        Loop
 
                                         index = srcFeature.Fields.FindField(strFieldName)
 

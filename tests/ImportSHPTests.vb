@@ -55,4 +55,34 @@ Public Class ImportSHPTests
         Assert.Contains("suiiki.shp は河川ツール対象レイヤーではありません。該当する水系が存在しません。", log)
         Assert.DoesNotContain("kansoku", log)
     End Sub
+
+    <Fact>
+    Public Sub ImportFindsAFieldWhoseNameIsCutBeforeATwoByteCharacter()
+        ' 第1観測所名 is 11 bytes in Shift_JIS; the shapefile keeps the 9 whole ones
+        Dim tmp = TestEnv.NewInstall()
+        TestEnv.CreateThroughForm(tmp, 0, 1, 1)
+        Dim master = TestEnv.ReadGdb(MASTERGDB)
+        master.Tables("R_KANSOKU_PNT").Columns.Add("第1観測所名").ExtendedProperties("FieldType") = "4"
+        master.WriteXml(MASTERGDB, XmlWriteMode.WriteSchema)
+        Dim shp = Directory.CreateDirectory(Path.Combine(tmp, "shp")).FullName
+        NetTopologySuite.IO.Esri.Shapefile.WriteAllFeatures({CType(New Feature(New NetTopologySuite.Geometries.Point(1, 2),
+            New AttributesTable(New Dictionary(Of String, Object) From {{"河川コード", "8101010001"}, {"第1観測所", "石狩"}})), IFeature)},
+            Path.Combine(shp, "kansoku.shp"), Nothing, Text.Encoding.GetEncoding(932))
+        File.Delete(Path.Combine(shp, "kansoku.cpg"))
+
+        TestEnv.RunModal(Sub() TestEnv.Host.Click("ImportSHP"),
+            Sub(f)
+                Dim frm = CType(f, frmImportSHP)
+                frm.labInputFolder.Text = shp
+                frm.BeginInvoke(Sub() frm.btnFolderSelect.PerformClick())
+            End Sub,
+            Sub(d) TestEnv.Click(d, "OK"),
+            Sub(f)
+                CType(f, frmImportSHP).lstImportFileList.SetSelected(0, True)
+                f.BeginInvoke(Sub() CType(f, frmImportSHP).btnImport.PerformClick())
+            End Sub,
+            TestEnv.Ok(New List(Of String)))
+
+        Assert.Equal("石狩", TestEnv.ReadGdb(GDBNAME).Tables("R_KANSOKU_PNT").Rows(0)("第1観測所名"))
+    End Sub
 End Class
