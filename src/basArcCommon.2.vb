@@ -128,11 +128,11 @@ Partial Module basArcCommon
         Try
 
             If KUBUN = "基盤図" Then
-                stmSQL = " FROM レイヤマスター Where LCode <> NULL and Type <> '河川環境' and type <>'ダム環境'"
+                stmSQL = " FROM レイヤマスター Where LCode Is Not Null and Type <> '河川環境' and type <>'ダム環境'"
             ElseIf KUBUN = "河川" Then
-                stmSQL = " FROM レイヤマスター Where LCode <> NULL and type <>'ダム環境'"
+                stmSQL = " FROM レイヤマスター Where LCode Is Not Null and type <>'ダム環境'"
             ElseIf KUBUN = "ダム" Then '  DmTypeがダム or 共通で共通のLCodeを書き込む。
-                stmSQL = " FROM レイヤマスター Where LCode <> NULL and Type <> '河川環境'"
+                stmSQL = " FROM レイヤマスター Where LCode Is Not Null and Type <> '河川環境'"
             End If
 
             'レイヤマスターテーブルを読込
@@ -273,7 +273,7 @@ Partial Module basArcCommon
             If Len(ファイル名) >= 3 Then
                 If StrComp(UCase(Left(ファイル名, 3)), "NOT") = 0 Then
                     If Len(ファイル名) = 3 Then
-                        mWhere = "ファイル名 <> NULL AND ファイル名 <> ''"
+                        mWhere = "ファイル名 IS NOT NULL AND ファイル名 <> ''"
                     Else
                         mWhere = "ファイル名 <> '" & Mid(ファイル名, 4) & "'"
                     End If
@@ -295,7 +295,7 @@ Partial Module basArcCommon
             If Len(データの内容) >= 3 Then
                 If StrComp(UCase(Left(データの内容, 3)), "NOT") = 0 Then
                     If Len(データの内容) = 3 Then
-                        mWhere = mWhere & "データの内容 <> NULL AND データの内容 <> ''"
+                        mWhere = mWhere & "データの内容 IS NOT NULL AND データの内容 <> ''"
                     Else
                         mWhere = mWhere & "データの内容 <> '" & Mid(データの内容, 4) & "'"
                     End If
@@ -317,7 +317,7 @@ Partial Module basArcCommon
             If Len(レイヤー名) >= 3 Then
                 If StrComp(UCase(Left(レイヤー名, 3)), "NOT") = 0 Then
                     If Len(レイヤー名) = 3 Then
-                        mWhere = mWhere & "レイヤー名 <> NULL AND レイヤー名 <> ''"
+                        mWhere = mWhere & "レイヤー名 IS NOT NULL AND レイヤー名 <> ''"
                     Else
                         mWhere = mWhere & "レイヤー名 <> '" & Mid(レイヤー名, 4) & "'"
                     End If
@@ -339,7 +339,7 @@ Partial Module basArcCommon
             If Len(アークファイル名) >= 3 Then
                 If StrComp(UCase(Left(アークファイル名, 3)), "NOT") = 0 Then
                     If Len(アークファイル名) = 3 Then
-                        mWhere = mWhere & "アークファイル名 <> NULL AND アークファイル名 <> ''"
+                        mWhere = mWhere & "アークファイル名 IS NOT NULL AND アークファイル名 <> ''"
                     Else
                         mWhere = mWhere & "アークファイル名 <> '" & Mid(アークファイル名, 4) & "'"
                     End If
@@ -361,7 +361,7 @@ Partial Module basArcCommon
             If Len(アークレイヤー名) >= 3 Then
                 If StrComp(UCase(Left(アークレイヤー名, 3)), "NOT") = 0 Then
                     If Len(アークレイヤー名) = 3 Then
-                        mWhere = mWhere & "アークレイヤー名 <> NULL AND アークレイヤー名 <> ''"
+                        mWhere = mWhere & "アークレイヤー名 IS NOT NULL AND アークレイヤー名 <> ''"
                     Else
                         mWhere = mWhere & "アークレイヤー名 <> '" & Mid(アークレイヤー名, 4) & "'"
                     End If
@@ -382,7 +382,7 @@ Partial Module basArcCommon
             If Len(属性ファイル名) >= 3 Then
                 If StrComp(UCase(Left(属性ファイル名, 3)), "NOT") = 0 Then
                     If Len(属性ファイル名) = 3 Then
-                        mWhere = mWhere & "属性ファイル名 <> NULL AND 属性ファイル名 <> ''"
+                        mWhere = mWhere & "属性ファイル名 IS NOT NULL AND 属性ファイル名 <> ''"
                     Else
                         mWhere = mWhere & "属性ファイル名 <> '" & Mid(属性ファイル名, 4) & "'"
                     End If
@@ -403,7 +403,7 @@ Partial Module basArcCommon
             If Len(格納データセット) >= 3 Then
                 If StrComp(UCase(Left(格納データセット, 3)), "NOT") = 0 Then
                     If Len(格納データセット) = 3 Then
-                        mWhere = mWhere & "格納データセット <> NULL AND 格納データセット <> ''"
+                        mWhere = mWhere & "格納データセット IS NOT NULL AND 格納データセット <> ''"
                     Else
                         mWhere = mWhere & "格納データセット <> '" & Mid(格納データセット, 4) & "'"
                     End If
@@ -425,7 +425,7 @@ Partial Module basArcCommon
             If Len(項目) >= 3 Then
                 If StrComp(UCase(Left(項目, 3)), "NOT") = 0 Then
                     If Len(項目) = 3 Then
-                        mWhere = mWhere & "項目 <> NULL AND 項目 <> ''"
+                        mWhere = mWhere & "項目 IS NOT NULL AND 項目 <> ''"
                     Else
                         mWhere = mWhere & "項目 <> '" & Mid(項目, 4) & "'"
                     End If
@@ -455,7 +455,7 @@ Partial Module basArcCommon
             If Len(図式分類コード) >= 3 Then
                 If StrComp(UCase(Left(図式分類コード, 3)), "NOT") = 0 Then
                     If Len(図式分類コード) = 3 Then
-                        mWhere = "図式分類コード <> NULL AND 図式分類コード <> ''"
+                        mWhere = "図式分類コード IS NOT NULL AND 図式分類コード <> ''"
                     Else
                         mWhere = "図式分類コード <> '" & Mid(図式分類コード, 4) & "'"
                     End If
@@ -477,7 +477,7 @@ Partial Module basArcCommon
             If Len(レイヤー名) >= 3 Then
                 If StrComp(UCase(Left(レイヤー名, 3)), "NOT") = 0 Then
                     If Len(レイヤー名) = 3 Then
-                        mWhere = mWhere & "レイヤー名 <> NULL AND レイヤー名 <> ''"
+                        mWhere = mWhere & "レイヤー名 IS NOT NULL AND レイヤー名 <> ''"
                     Else
                         mWhere = mWhere & "レイヤー名 <> '" & Mid(レイヤー名, 4) & "'"
                     End If
@@ -499,7 +499,7 @@ Partial Module basArcCommon
             If Len(格納データセット) >= 3 Then
                 If StrComp(UCase(Left(格納データセット, 3)), "NOT") = 0 Then
                     If Len(格納データセット) = 3 Then
-                        mWhere = mWhere & "格納データセット <> NULL AND 格納データセット <> ''"
+                        mWhere = mWhere & "格納データセット IS NOT NULL AND 格納データセット <> ''"
                     Else
                         mWhere = mWhere & "格納データセット <> '" & Mid(格納データセット, 4) & "'"
                     End If
@@ -521,7 +521,7 @@ Partial Module basArcCommon
             If Len(項目) >= 3 Then
                 If StrComp(UCase(Left(項目, 3)), "NOT") = 0 Then
                     If Len(項目) = 3 Then
-                        mWhere = mWhere & "項目 <> NULL AND 項目 <> ''"
+                        mWhere = mWhere & "項目 IS NOT NULL AND 項目 <> ''"
                     Else
                         mWhere = mWhere & "項目 <> '" & Mid(項目, 4) & "'"
                     End If

@@ -182,7 +182,7 @@ Public Class frmCreateGDB
 
             End If
         Catch e As Exception
-            MsgBox(e.Message, MsgBoxStyle.YesNoCancel, "水系リスト作成")
+            MsgBox(e.Message, MsgBoxStyle.Critical, "水系リスト作成")
 
         End Try
 
@@ -216,7 +216,7 @@ Public Class frmCreateGDB
             Me.HensyuTaisyo_List = aryList
 
         Catch e As Exception
-            MsgBox(e.Message, MsgBoxStyle.YesNoCancel, "編集対象コンボリストの初期化")
+            MsgBox(e.Message, MsgBoxStyle.Critical, "編集対象コンボリストの初期化")
         End Try
 
     End Sub
@@ -282,7 +282,7 @@ Public Class frmCreateGDB
             Me.labGDBFolder.Text = Me.FolderBrowserDialog1.SelectedPath
             Me.FolderBrowserDialog1.Dispose()
         Catch ex As Exception
-            MsgBox(ex.Message, MsgBoxStyle.YesNoCancel, "ジオデータベース作成フォルダーの選択")
+            MsgBox(ex.Message, MsgBoxStyle.Critical, "ジオデータベース作成フォルダーの選択")
             If gLogDMChk Then subMyLogWrite("btnFolderSelect_Click(ジオデータベース作成フォルダーの選択) Error: " & ex.Message, "システムエラー.txt", False)
         End Try
 
@@ -326,7 +326,7 @@ Public Class frmCreateGDB
 
 
         Catch ee As Exception
-            MsgBox(ee.Message, MsgBoxStyle.YesNoCancel, "読み込みジオデータベースの選択")
+            MsgBox(ee.Message, MsgBoxStyle.Critical, "読み込みジオデータベースの選択")
             If gLogDMChk Then subMyLogWrite("btnSrcGDBSelect_Click(読み込みジオデータベースの選択) Error: " & ee.Message, "システムエラー.txt", False)
         End Try
 
@@ -572,9 +572,10 @@ Public Class frmCreateGDB
             pDoc = My.ArcMap.Document
             pMap = pDoc.FocusMap
             pDoc.AddLayer(pFeatLayer)
+            AddFC2ArcMap = True
 
         Catch ex As Exception
-            MsgBox(ex.Message, MsgBoxStyle.YesNoCancel, "ArcMapへフィーチャクラスの取込")
+            MsgBox(ex.Message, MsgBoxStyle.Critical, "ArcMapへフィーチャクラスの取込")
         End Try
 
     End Function
@@ -862,7 +863,7 @@ Public Class frmCreateGDB
 
 
             Catch E As Exception
-                MsgBox(E.Message, MsgBoxStyle.YesNoCancel, "ジオデータベースへの初期設定作業")
+                MsgBox(E.Message, MsgBoxStyle.Critical, "ジオデータベースへの初期設定作業")
             End Try
 
             '座標系の設定
@@ -958,15 +959,15 @@ Public Class frmCreateGDB
 
                     ' 基盤図 excludes both environment types, 河川 excludes dam data, and ダム excludes
                     ' river data. Any other KUBUN leaves queryString empty.
-                    queryString = " FROM レイヤマスター Where LCode <> NULL and Type <> '河川環境' and Type <>'ダム環境'"
+                    queryString = " FROM レイヤマスター Where LCode Is Not Null and Type <> '河川環境' and Type <>'ダム環境'"
 
                 ElseIf KUBUN = "河川" Then
 
-                    queryString = " FROM レイヤマスター Where LCode <> NULL and Type <> 'ダム環境'"
+                    queryString = " FROM レイヤマスター Where LCode Is Not Null and Type <> 'ダム環境'"
 
                 ElseIf KUBUN = "ダム" Then
 
-                    queryString = " FROM レイヤマスター Where LCode <> NULL and Type <> '河川環境'"
+                    queryString = " FROM レイヤマスター Where LCode Is Not Null and Type <> '河川環境'"
 
                 End If
 
@@ -1054,7 +1055,7 @@ Public Class frmCreateGDB
                 Call MapRescale()
 
             Catch E As Exception
-                MsgBox(E.Message, MsgBoxStyle.YesNoCancel, "ジオデータベースへの初期設定作業")
+                MsgBox(E.Message, MsgBoxStyle.Critical, "ジオデータベースへの初期設定作業")
             End Try
 
         Catch E As Exception
