@@ -503,8 +503,9 @@ Partial Module basArcCommon
                 End If
             Next
 
-            ' Keys are taken in the dictionary's enumeration order; no sort is applied here.
+            ' Keys are sorted, so the layers are added in Index order.
             Dim keys As New List(Of Integer)(ManageLayerToAdd.Keys)
+            keys.Sort()
             Dim LayerLine As String(,) = Nothing
             Dim LayerIndex As String = String.Empty
 

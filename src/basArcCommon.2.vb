@@ -566,7 +566,7 @@ Partial Module basArcCommon
         End If
 
         If iiDirAttr = 16 Then                                          '-- フォルダが対象
-            If GetAttr(mFileName) = iiDirAttr Then
+            If (GetAttr(mFileName) And iiDirAttr) = iiDirAttr Then
                 fncFileExist = True
             End If
         Else                                                            '-- フォルダ以外が対象  ファイルはLULUや属性等特定するとシステムバージョンでファイル属性の判定が異なるため
@@ -590,7 +590,7 @@ Partial Module basArcCommon
     ''' <param name="psFileName"></param>
     ''' <param name="psArcFileN"></param>
     ''' <param name="psAtrFileN"></param>
-    ''' <returns>0:正常終了, 1:対象ファイルなし, 2:処理対象外のファイル</returns>
+    ''' <returns>0:正常終了, 1:対象ファイルなし・エラー, 2:処理対象外のファイル</returns>
     ''' <remarks></remarks>
     Public Function fncGisDataRead(ByVal psMeshCd As String, _
                             ByVal psShpName As String, ByVal psFileName As String, _
@@ -673,6 +673,7 @@ Partial Module basArcCommon
             If gLogDMChk = True Then
                 subMyLogWrite("fncGisDataRead(DMファイル読み込み) Error: " & ex.Message, "システムエラー.txt", True)
             End If
+            fncGisDataRead = 1      'エラーとして1を返す
             Exit Function
         End Try
 

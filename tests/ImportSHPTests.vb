@@ -83,6 +83,6 @@ Public Class ImportSHPTests
             End Sub,
             TestEnv.Ok(New List(Of String)))
 
-        Assert.Equal("石狩", TestEnv.ReadGdb(GDBNAME).Tables("R_KANSOKU_PNT").Rows(0)("第1観測所名"))
+        Assert.Equal("石狩", TestEnv.ReadGdb(GDBNAME).Tables("R_KANSOKU_PNT").Rows(0)("第1観測所名").ToString())
     End Sub
 End Class
