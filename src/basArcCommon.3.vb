@@ -344,10 +344,9 @@ L1:
             If StrComp(Dr, ".", CompareMethod.Text) <> 0 And _
                StrComp(Dr, "..", CompareMethod.Text) <> 0 Then    ' カレントディレクトリと親ディレクトリを除く
                 If nDirAttr <> 0 Then    ' テスト属性
-                    ' Dir with the Directory attribute also returns files. The equality test also
-                    ' drops folders that carry any other attribute bit, such as read-only or
-                    ' archive.
-                    If GetAttr(isDir & Dr) = nDirAttr Then    ' 属性に一致
+                    ' Dir with the Directory attribute also returns files. Only the Directory bit
+                    ' is tested, so a folder that is also read-only or archive is kept.
+                    If (GetAttr(isDir & Dr) And nDirAttr) = nDirAttr Then    ' 属性に一致
                         DirCnt = DirCnt + 1
 
                     End If
@@ -368,7 +367,7 @@ L1:
             If StrComp(nDirAray(DirCnt), ".", CompareMethod.Text) <> 0 And _
            StrComp(nDirAray(DirCnt), "..", CompareMethod.Text) <> 0 Then    ' カレントディレクトリと親ディレクトリを除く
                 If nDirAttr <> 0 Then    ' テスト属性
-                    If GetAttr(isDir & nDirAray(DirCnt)) = nDirAttr Then    ' 属性に一致
+                    If (GetAttr(isDir & nDirAray(DirCnt)) And nDirAttr) = nDirAttr Then    ' 属性に一致
                         DirCnt = DirCnt + 1
 
                     End If
