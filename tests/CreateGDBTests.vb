@@ -77,12 +77,16 @@ Public Class CreateGDBTests
         ' a mesh layer in the map: its geodatabase, and the create command refuses to start
         TestEnv.CreateThroughForm(tmp, 0, 1, 1)
         Dim gdb = GDBNAME
-        p = ""
-        Assert.True(GetGDBPath(p, 1))
-        Assert.Equal(gdb.Replace("\", "/"), p.Replace("\", "/"))
-        msgs.Clear()
-        TestEnv.RunModal(Sub() TestEnv.Host.Click("CreateGDB"), TestEnv.Ok(msgs))
-        Assert.StartsWith("すでに河川ツールの対象レイヤーが ArcMap に追加されているようです。", msgs.Single())
+        Dim findsGdbAndCreateRefuses =
+            Sub()
+                p = ""
+                Assert.True(GetGDBPath(p, 1))
+                Assert.Equal(gdb.Replace("\", "/"), p.Replace("\", "/"))
+                msgs.Clear()
+                TestEnv.RunModal(Sub() TestEnv.Host.Click("CreateGDB"), TestEnv.Ok(msgs))
+                Assert.StartsWith("すでに河川ツールの対象レイヤーが ArcMap に追加されているようです。", msgs.Single())
+            End Sub
+        findsGdbAndCreateRefuses()
 
         ' a layer named by a レイヤマスター FileName that is also its feature class's name: that geodatabase too
         Assert.True(CreateFeature(MASTERGDB, gdb, "K_SUIIKI_PGN", "河川図"))
@@ -93,12 +97,7 @@ Public Class CreateGDBTests
         Dim fl As New FeatureLayer With {.Name = "K_SUIIKI_PGN"}
         fl.FeatureClass = CType(Workspace.Open(gdb), IFeatureWorkspace).OpenFeatureClass("K_SUIIKI_PGN")
         TestEnv.Map.AddLayer(fl)
-        p = ""
-        Assert.True(GetGDBPath(p, 1))
-        Assert.Equal(gdb.Replace("\", "/"), p.Replace("\", "/"))
-        msgs.Clear()
-        TestEnv.RunModal(Sub() TestEnv.Host.Click("CreateGDB"), TestEnv.Ok(msgs))
-        Assert.StartsWith("すでに河川ツールの対象レイヤーが ArcMap に追加されているようです。", msgs.Single())
+        findsGdbAndCreateRefuses()
     End Sub
 
     <Fact>
