@@ -1719,6 +1719,7 @@ SF_Exit:
         Dim pFeatureSelection As IFeatureSelection = Nothing
         Dim pFeaLayer1 As IFeatureLayer
         Dim pSelectionSet As ISelectionSet
+        Dim vArcName As String
 
         Dim blSelMode As Boolean
 
@@ -1734,7 +1735,8 @@ SF_Exit:
                         If pFeaLayer1 Is Nothing Then
                             GoTo SF_EXIT
                         End If
-                        If pFeaLayer1.FeatureClass.ShapeType = esriGeometryType.esriGeometryPolygon AndAlso fncGetArcNameFromPgnBun(gMenber1(i)) <> "" AndAlso fncGetLayerObjct(fncGetArcNameFromPgnBun(gMenber1(i))) Is Nothing Then GoTo SF_EXIT
+                        vArcName = If(pFeaLayer1.FeatureClass.ShapeType = esriGeometryType.esriGeometryPolygon, fncGetArcNameFromPgnBun(gMenber1(i)), "")
+                        If vArcName <> "" AndAlso fncGetLayerObjct(vArcName) Is Nothing Then GoTo SF_EXIT
 
                         pFeatureSelection = pFeaLayer1
                         ' Clearing first makes the selection hold only this mesh's features.
