@@ -60,7 +60,7 @@ Public Class EditEnd
         Dim pEditLayerWin As IDockableWindow
         ' The window is fetched after EditEndExecute, so whether it gets hidden depends on the
         ' editor state once the end command has run.
-        pEditLayerWin = EditLayerExt.GetSelectionCountWindow()
+        pEditLayerWin = EditLayerExt.GetEditLayerWindow()
 
         Dim pEditor As IEditor
         Dim pUID As UID = New UID

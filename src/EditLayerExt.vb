@@ -16,7 +16,7 @@ Public Class EditLayerExt
     ''' <summary>
     ''' 編集対象レイヤ選択ウィンドウ（dcwEditLayer）を取得する。ホストにない場合は Nothing
     ''' </summary>
-    Public Shared Function GetSelectionCountWindow() As IDockableWindow
+    Public Shared Function GetEditLayerWindow() As IDockableWindow
         Return My.ArcMap.DockableWindowManager.GetDockableWindow(My.ThisAddIn.ToUID(My.ThisAddIn.IDs.dcwEditLayer))
     End Function
 End Class

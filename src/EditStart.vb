@@ -54,7 +54,7 @@ Public Class EditStart
 
             '----------------------------------------------------------
             '編集対象レイヤ選択ウィンドウを表示()
-            pEditLayerWin = EditLayerExt.GetSelectionCountWindow()
+            pEditLayerWin = EditLayerExt.GetEditLayerWindow()
 
             '対象レイヤリスト再設定
             Call dcwEditLayer.SettingLayerlist()

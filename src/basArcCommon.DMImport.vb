@@ -214,7 +214,7 @@ Partial Module basArcCommon
                     pLayer = fncGetLayerObjct_FC(ResultData(iLopC, 3))
                     If pLayer Is Nothing Then   ' レイヤが存在しない場合は
                         'フィーチャクラス、レイヤーファイルを作成する
-                        If CreateFeature(MASTERGDB, GDBNAME, ResultData(iLopC, 3), ResultData(iLopC, 7)) = False Then
+                        If CopyFeatureClass(MASTERGDB, GDBNAME, ResultData(iLopC, 3), ResultData(iLopC, 7)) = False Then
                             Continue For    ' 次のファイルへ
                         End If
                         CreateLayerFromGeodatabaseName(GDBNAME, ResultData(iLopC, 3), ResultData(iLopC, 2), ResultData(iLopC, 8))

@@ -25,7 +25,7 @@ Partial Module basArcCommon
 
         Try
 
-            gPermission = 0.0000015 '公差のデフォルト
+            gTolerance = 0.0000015 '公差のデフォルト
 
             ' Both drawing commands only switch ArcMap's current tool to the built-in line or
             ' point feature tool. Nothing is copied or edited here.

@@ -32,7 +32,7 @@ Partial Module basArcCommon
     '
 
     '-----------------------------------------------------------------------
-    '名称   :   fncReadFilterdPoint
+    '名称   :   fncReadFilteredPoint
     '機能   :   選択座標の取得
     '説明   :
     '
@@ -45,7 +45,7 @@ Partial Module basArcCommon
     '       　　読込み不備の修正
     '更新   :
     '-----------------------------------------------------------------------
-    Public Function fncReadFilterdPoint(ByVal pFeatureName As String, ByVal pSyoriFlg As Integer, _
+    Public Function fncReadFilteredPoint(ByVal pFeatureName As String, ByVal pSyoriFlg As Integer, _
         ByVal pMeshCd As String, ByVal pEnv As IEnvelope, ByVal piNumLayer As IEnumLayer) As Boolean
 
         Dim i As Long                               'カウンタ
@@ -76,7 +76,7 @@ Partial Module basArcCommon
         ' The result is True for every early exit: no layer, no matching feature, a shape of
         ' the wrong type, or any exception. It is False only after the second pass has filled
         ' the buffers, so callers treat False as success.
-        fncReadFilterdPoint = True
+        fncReadFilteredPoint = True
 
         Try
             Using pComRls As New ComReleaser
@@ -265,7 +265,7 @@ Partial Module basArcCommon
                     lShpCntTtl = lShpCntTtl + 1
                 End While
 
-                fncReadFilterdPoint = False
+                fncReadFilteredPoint = False
 
             End Using
 

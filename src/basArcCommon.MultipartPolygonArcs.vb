@@ -1021,11 +1021,11 @@ DoExit:
             '２点間距離
             dSQ = Math.Sqrt((dX * dX) + (dY * dY))
 
-            ' Exact equality is accepted even when gPermission is zero or negative.
+            ' Exact equality is accepted even when gTolerance is zero or negative.
             If dSQ = 0 Then
                 fncDegPtEqChk = True
 
-            ElseIf dSQ < gPermission Then
+            ElseIf dSQ < gTolerance Then
                 fncDegPtEqChk = True
 
             Else

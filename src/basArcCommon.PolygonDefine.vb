@@ -207,10 +207,10 @@ Partial Module basArcCommon
             dX = piPoint1.X - pipoint2.X
             dY = piPoint1.Y - pipoint2.Y
             dRet = Math.Sqrt((dX * dX) + (dY * dY))
-            ' The comparison is strict, e.g. with gPermission 0.01 the points (0,0) and
-            ' (0.006,0.008) are 0.01 apart and count as different; a gPermission of zero or less
+            ' The comparison is strict, e.g. with gTolerance 0.01 the points (0,0) and
+            ' (0.006,0.008) are 0.01 apart and count as different; a gTolerance of zero or less
             ' never matches.
-            If dRet < gPermission Then
+            If dRet < gTolerance Then
                 fncPointEqChk = True
             Else
                 fncPointEqChk = False

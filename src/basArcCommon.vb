@@ -17,7 +17,7 @@ Partial Module basArcCommon
 
     Public ERRLOGPath As String      'エラーログパス
     Public ERRLOGFlg As Boolean         'エラーログ保存フラグ（True:保存　False:不保存）
-    Public ERRLOGFaileName As String    'エラーログファイル名
+    Public ERRLOGFileName As String    'エラーログファイル名
 
     Public MASTERMDB As String, MASTERGDB As String, BasePath As String, BasePath2 As String, GDBNAME As String, gDir As String, NewOld As String
     Public KUBUN As String, SOKUCHIKEI As Integer, VER As String
@@ -33,7 +33,7 @@ Partial Module basArcCommon
     Public gLogDMChk As Boolean                                     '動作設定でログ出力
     Public gEditTipText As Boolean
 
-    Public gPermission As Double
+    Public gTolerance As Double
 
     Public EditLayerName As String
     Public EditFeatureClassName As String
@@ -64,17 +64,17 @@ Partial Module basArcCommon
     Public gvlArrowHyoujiSize As Long
     Public gvlDMOutputScale As Long, gcArrowSize As Long, gcDMOutputFormat As String
 
-    Public gMenber0() As Boolean
-    Public gMenber1() As String
-    Public gMenber2() As String
-    Public gMenber3() As String
-    Public gMenber4() As String
-    Public gMenber5() As String
-    Public gMenber6() As String
-    Public gMenber7() As String
-    Public gMenber8() As String
-    Public gMenber9() As String
-    Public gMenber10() As String
+    Public gMember0() As Boolean
+    Public gMember1() As String
+    Public gMember2() As String
+    Public gMember3() As String
+    Public gMember4() As String
+    Public gMember5() As String
+    Public gMember6() As String
+    Public gMember7() As String
+    Public gMember8() As String
+    Public gMember9() As String
+    Public gMember10() As String
 
     Public MeshMakeNumber As String
     Public gCombinationFlg As Boolean
@@ -253,7 +253,7 @@ Partial Module basArcCommon
     ''' Returns False and logs on any failure, and True only after the conversion call returns
     ''' without error.
     ''' </summary>
-    Public Function CreateFeature(ByVal FromGDBName As String, ByVal ToGDBName As String, ByVal ClassName As String, ByVal FeatureDataSet As String) As Boolean
+    Public Function CopyFeatureClass(ByVal FromGDBName As String, ByVal ToGDBName As String, ByVal ClassName As String, ByVal FeatureDataSet As String) As Boolean
         Dim pWorkspaceName As IWorkspaceName
         Dim pFieldChecker As IFieldChecker = Nothing
         Dim pDataConverter As IFeatureDataConverter = Nothing

@@ -11,13 +11,13 @@ Module basVBCommon
     ''' Returns the text of each selected item in selection order, or an empty list when nothing is
     ''' selected.
     ''' </summary>
-    Public Function Selecition2list(ByVal LstBox As System.Windows.Forms.ListBox) As ArrayList
+    Public Function Selection2List(ByVal LstBox As System.Windows.Forms.ListBox) As ArrayList
         Dim ReturnedList As New ArrayList
         Dim Ctr As Integer
         For Ctr = 0 To LstBox.SelectedItems.Count - 1
             ReturnedList.Add(LstBox.SelectedItems(Ctr).ToString)
         Next Ctr
-        Selecition2list = ReturnedList
+        Selection2List = ReturnedList
     End Function
 
     Public Function LayerKanriRead(ByVal LocalDBGrid As System.Windows.Forms.DataGridView, ByVal psFileName As String, ByRef psFileNameO As String) As Boolean
@@ -196,8 +196,8 @@ Module basVBCommon
             System.IO.File.AppendAllText(ERRLOGPath & ".\" & Format(Now(), "yyyyMMdd") & "_" & fname, strMsg & vbCrLf, MySj)
             If errFlg = True Then
                 ERRLOGFlg = True
-                If Not ERRLOGFaileName = "" Then
-                    System.IO.File.AppendAllText(ERRLOGFaileName, strMsg & vbCrLf, MySj)
+                If Not ERRLOGFileName = "" Then
+                    System.IO.File.AppendAllText(ERRLOGFileName, strMsg & vbCrLf, MySj)
                 End If
             End If
             Exit Sub
@@ -314,12 +314,12 @@ Module basVBCommon
                 gLogDMChk = cIni1.GetIniString("View", "Errlog", 0)
                 gEditTipText = cIni1.GetIniString("View", "EditTipText", 0)
             ElseIf mode = 1 Then
-                cIni1.SetiniString("View", "ArrowSize", gvlArrowHyoujiSize)
-                cIni1.SetiniString("View", "DMOut", gvlDMOutputScale)
-                cIni1.SetiniString("View", "MeshFolderName", gZFNameHaveDName)
-                cIni1.SetiniString("View", "MeshBorderCut", gCutShpByMesh)
-                cIni1.SetiniString("View", "Errlog", gLogDMChk)
-                cIni1.SetiniString("View", "EditTipText", gEditTipText)
+                cIni1.SetIniString("View", "ArrowSize", gvlArrowHyoujiSize)
+                cIni1.SetIniString("View", "DMOut", gvlDMOutputScale)
+                cIni1.SetIniString("View", "MeshFolderName", gZFNameHaveDName)
+                cIni1.SetIniString("View", "MeshBorderCut", gCutShpByMesh)
+                cIni1.SetIniString("View", "Errlog", gLogDMChk)
+                cIni1.SetIniString("View", "EditTipText", gEditTipText)
             End If
             Return True
         Catch ex As Exception

@@ -25,7 +25,7 @@ Public Class cIni
         Return lpszBuff.ToString()
     End Function
 
-    Public Function SetiniString(ByVal lpszSection As String, ByVal lpszEntry As String, ByVal lpszString As String) As Boolean
+    Public Function SetIniString(ByVal lpszSection As String, ByVal lpszEntry As String, ByVal lpszString As String) As Boolean
         Dim lRet As Boolean
         ' Returns False when the write fails. A missing file is created.
         lRet = WritePrivateProfileString(lpszSection, lpszEntry, lpszString, m_strIniFileName)

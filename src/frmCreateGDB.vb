@@ -377,7 +377,7 @@ Public Class frmCreateGDB
 
     Private Sub btnCreateGDB_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnCreateGDB.Click
         Dim StrMsg As String = String.Empty
-        ' Reset before each run. ImportGDB opens ERRLOGFaileName in Notepad at the end only when
+        ' Reset before each run. ImportGDB opens ERRLOGFileName in Notepad at the end only when
         ' this flag is set.
         ERRLOGFlg = False
         Try
@@ -389,10 +389,10 @@ Public Class frmCreateGDB
 
             If (Me.IsVisibleImportControls) Then
                 ' The timestamp prefix gives each run its own log file name.
-                ERRLOGFaileName = ERRLOGPath & ".\" & (Now.ToString("yyyyMMddHHmmss")) & "ジオデータベース読み込みエラー.txt"
+                ERRLOGFileName = ERRLOGPath & ".\" & (Now.ToString("yyyyMMddHHmmss")) & "ジオデータベース読み込みエラー.txt"
                 Call ImportGDB()
             Else
-                ERRLOGFaileName = ERRLOGPath & ".\" & (Now.ToString("yyyyMMddHHmmss")) & "ジオデータベース新規作成エラー.txt"
+                ERRLOGFileName = ERRLOGPath & ".\" & (Now.ToString("yyyyMMddHHmmss")) & "ジオデータベース新規作成エラー.txt"
                 Call CreateGDB()
             End If
 
@@ -839,10 +839,10 @@ Public Class frmCreateGDB
                 InsertGDBTable("DefSetting", "", Sets)
 
                 '▼メッシュ設定
-                basArcCommon.CreateFeature(MASTERGDB, basArcCommon.GDBNAME, "Mesh2", "メッシュ")
+                basArcCommon.CopyFeatureClass(MASTERGDB, basArcCommon.GDBNAME, "Mesh2", "メッシュ")
                 ' The mesh feature classes must exist in the new geodatabase before
                 ' AddLayerFile2Map_Mesh opens Mesh2 and Mesh3 by name.
-                basArcCommon.CreateFeature(MASTERGDB, basArcCommon.GDBNAME, "Mesh3", "メッシュ")
+                basArcCommon.CopyFeatureClass(MASTERGDB, basArcCommon.GDBNAME, "Mesh3", "メッシュ")
 
                 '【設定】
                 ' レイヤファイルの適用・・・新規作成の場合は一応適用する
@@ -1065,7 +1065,7 @@ Public Class frmCreateGDB
 
         ' Reached only when the import neither exits early nor rethrows.
         If ERRLOGFlg Then
-            System.Diagnostics.Process.Start("Notepad", ERRLOGFaileName)
+            System.Diagnostics.Process.Start("Notepad", ERRLOGFileName)
         End If
 
     End Sub

@@ -77,7 +77,7 @@ Public Class frmExportGDB
         End If
 
         ERRLOGFlg = False
-        ERRLOGFaileName = ERRLOGPath & ".\" & Format(Now(), "yyyyMMddHHmmss") & "ERRORLOG.txt"
+        ERRLOGFileName = ERRLOGPath & ".\" & Format(Now(), "yyyyMMddHHmmss") & "ERRORLOG.txt"
         Try
             ' 出力先は区切り文字で終わる（ExportDMFiles は gDir にファイル名を直接つなぐ）
             If Strings.Right(sDir, 1) <> "\" And Strings.Right(sDir, 1) <> "/" Then sDir = sDir & "\"
@@ -131,9 +131,9 @@ Public Class frmExportGDB
         End Try
 
         If ERRLOGFlg = True Then
-            System.Diagnostics.Process.Start("Notepad", ERRLOGFaileName)
+            System.Diagnostics.Process.Start("Notepad", ERRLOGFileName)
         End If
-        ERRLOGFaileName = ""
+        ERRLOGFileName = ""
     End Sub
 
 End Class

@@ -144,7 +144,7 @@ Public Class frmImportGDB
 
         '--2013/12/2--ADD---S
         ERRLOGFlg = False
-        ERRLOGFaileName = ERRLOGPath & ".\" & Format(Now(), "yyyyMMddHHmmss") & "ERRORLOG.txt"
+        ERRLOGFileName = ERRLOGPath & ".\" & Format(Now(), "yyyyMMddHHmmss") & "ERRORLOG.txt"
         '--2013/12/2--ADD---E
 
         Try
@@ -158,9 +158,9 @@ Public Class frmImportGDB
                     Dim LayerName As String = LayerArray(lstAddLayerList.SelectedIndices(i), 2)
                     Dim TableName As String = LayerArray(lstAddLayerList.SelectedIndices(i), 0)
                     Dim DataSetName As String = LayerArray(lstAddLayerList.SelectedIndices(i), 3)
-                    ' The layer is added to the map only when CreateFeature returns True for that
+                    ' The layer is added to the map only when CopyFeatureClass returns True for that
                     ' feature class.
-                    If CreateFeature(MASTERGDB, GDBNAME, FeatureName, LayerName) = True Then
+                    If CopyFeatureClass(MASTERGDB, GDBNAME, FeatureName, LayerName) = True Then
                         Call CreateLayerFromGeodatabaseName(GDBNAME, FeatureName, TableName, DataSetName)
                     End If
 
@@ -174,7 +174,7 @@ Public Class frmImportGDB
                     btnLayerAdd.Visible = False
                     ImportList.Clear()
                 Else
-                    ImportList = Selecition2list(lstImportFolderList)
+                    ImportList = Selection2List(lstImportFolderList)
                     If ImportList.Count = 0 Then
                         MsgBox(NonSELECTION, MsgBoxStyle.Information, NonSELECTION_TITLE)
                         Exit Sub
@@ -317,7 +317,7 @@ Public Class frmImportGDB
             End If
 
             ' The form is closed and disposed here and also in the Catch block. The code after End
-            ' Try uses only ERRLOGFlg and ERRLOGFaileName, not form state.
+            ' Try uses only ERRLOGFlg and ERRLOGFileName, not form state.
             Close()
             Dispose()
 
@@ -335,12 +335,12 @@ Public Class frmImportGDB
         ' The error log opens in Notepad whenever ERRLOGFlg was set during this run, on both the
         ' normal and the exception path.
         If ERRLOGFlg = True Then
-            System.Diagnostics.Process.Start("Notepad", ERRLOGFaileName)
+            System.Diagnostics.Process.Start("Notepad", ERRLOGFileName)
 
         End If
 
         ' The log name is cleared so that a later run builds a new one.
-        ERRLOGFaileName = ""
+        ERRLOGFileName = ""
     End Sub
 
 

@@ -260,12 +260,12 @@ Public Class frmImportSHP
             ' The flag is reset for each run, so Notepad opens at the end only if this run logged
             ' an error.
             ERRLOGFlg = False
-            ERRLOGFaileName = ERRLOGPath & ".\" & Now.ToString("yyyyMMddHHmmss") & "_シェープファイルインポートエラー.txt"
+            ERRLOGFileName = ERRLOGPath & ".\" & Now.ToString("yyyyMMddHHmmss") & "_シェープファイルインポートエラー.txt"
             ' This holds the log file name passed to subMyLogWrite, not a message text.
             strErrMsg = "シェープファイルインポートエラー.txt"
 
             '一覧にシェープファイルの名前がセットする
-            arrImportFileList = basVBCommon.Selecition2list(lstImportFileList)
+            arrImportFileList = basVBCommon.Selection2List(lstImportFileList)
 
             ' ArcMap作業ファイルに接続する
             pMap = My.ArcMap.Document.FocusMap
@@ -398,7 +398,7 @@ Public Class frmImportSHP
                                 If Nothing Is OBVOZO.ArcGIS.RiverCensus.basArcCommon.fncGetLayerObjct_FC(strKey(0, 3)) Then
 
                                     ' 対象ブロックのレイヤーを追加する
-                                    CreateFeature(MASTERGDB, GDBNAME, strKey(0, 3), strKey(0, 4))
+                                    CopyFeatureClass(MASTERGDB, GDBNAME, strKey(0, 3), strKey(0, 4))
                                 End If
 
 
@@ -507,7 +507,7 @@ passed:
             Throw ex
         End Try
         
-        If OBVOZO.ArcGIS.RiverCensus.basArcCommon.ERRLOGFlg Then System.Diagnostics.Process.Start("Notepad", OBVOZO.ArcGIS.RiverCensus.basArcCommon.ERRLOGFaileName)
+        If OBVOZO.ArcGIS.RiverCensus.basArcCommon.ERRLOGFlg Then System.Diagnostics.Process.Start("Notepad", OBVOZO.ArcGIS.RiverCensus.basArcCommon.ERRLOGFileName)
 
         Return True
 

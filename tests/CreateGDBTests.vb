@@ -89,7 +89,7 @@ Public Class CreateGDBTests
         findsGdbAndCreateRefuses()
 
         ' a layer named by a レイヤマスター FileName that is also its feature class's name: that geodatabase too
-        Assert.True(CreateFeature(MASTERGDB, gdb, "K_SUIIKI_PGN", "河川図"))
+        Assert.True(CopyFeatureClass(MASTERGDB, gdb, "K_SUIIKI_PGN", "河川図"))
         Dim master = TestEnv.ReadGdb(MASTERMDB)
         master.Tables("レイヤマスター").Select("FileName = 'ksuiiki.pgn'")(0)("FileName") = "K_SUIIKI_PGN"
         master.WriteXml(MASTERMDB, XmlWriteMode.WriteSchema)

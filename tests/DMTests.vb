@@ -304,7 +304,7 @@ Public Class DMTests
         Dim ws = CType(ESRI.ArcGIS.Geodatabase.Workspace.Open(GDBNAME), ESRI.ArcGIS.Geodatabase.IFeatureWorkspace)
         For Each spec In specs
             Dim v = spec.Split("|"c)
-            Assert.True(CreateFeature(MASTERGDB, GDBNAME, v(0), v(2)))
+            Assert.True(CopyFeatureClass(MASTERGDB, GDBNAME, v(0), v(2)))
             CreateLayerFromGeodatabaseName(GDBNAME, v(0), v(1), v(2))
             Dim cls = ws.OpenFeatureClass(v(0))
             For Each wkt In v.Skip(3)

@@ -11,7 +11,7 @@ Public Class EditSessionTests
     Private Const Mesh As String = "POLYGON ((139.625 35.6667, 139.625 35.75, 139.75 35.75, 139.75 35.6667, 139.625 35.6667))"   ' clockwise, as stored
 
     Private Shared Function Window() As DockWindow
-        Return CType(EditLayerExt.GetSelectionCountWindow(), DockWindow)
+        Return CType(EditLayerExt.GetEditLayerWindow(), DockWindow)
     End Function
 
     Private Shared Function Layer(name As String) As IFeatureLayer

@@ -58,7 +58,7 @@ Public Class ImportSHPTests
                      gdb.Tables("R_KANSOKU_PNT").Rows.Cast(Of DataRow).Select(Function(r) String.Join("|", r.ItemArray.Skip(1).Take(4))))
         Assert.False(gdb.Tables.Contains("K_CHUSIN_ARC") OrElse gdb.Tables.Contains("K_SUIIKI_ARC"))
         Assert.Equal("メッシュ{２次メッシュ,３次メッシュ},基盤{河川図{},流域図{観測所(RP2001)}}", TestEnv.MapTree())
-        Dim log = File.ReadAllText(ERRLOGFaileName, Text.Encoding.GetEncoding(932))
+        Dim log = File.ReadAllText(ERRLOGFileName, Text.Encoding.GetEncoding(932))
         Assert.Contains("other.shp は河川ツール対象レイヤーではありません。" & vbCrLf, log)
         Assert.Contains("chusin.shp は河川ツール対象レイヤーではありません。属性項目「河川コード」が存在しません。", log)
         Assert.Contains("suiiki.shp は河川ツール対象レイヤーではありません。該当する水系が存在しません。", log)

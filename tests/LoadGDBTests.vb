@@ -37,7 +37,7 @@ Public Class LoadGDBTests
         TestEnv.CreateThroughForm(tmp, 0, 1, 1)
         Dim gdb = GDBNAME
         For Each fc In {"K_CHUSIN_ARC|河川図", "R_KANSOKU_PNT|河川図", "E_FISH_PNT|河川環境", "R_SOHAN_MSH|流域図"}
-            Assert.True(CreateFeature(MASTERGDB, gdb, fc.Split("|"c)(0), fc.Split("|"c)(1)), fc)
+            Assert.True(CopyFeatureClass(MASTERGDB, gdb, fc.Split("|"c)(0), fc.Split("|"c)(1)), fc)
         Next
         Dim shown = IO.Path.Combine(tmp, "notepad.txt")
         Environment.SetEnvironmentVariable("NOTEPAD_LOG", shown)
@@ -48,7 +48,7 @@ Public Class LoadGDBTests
         Assert.Equal("メッシュ{２次メッシュ,３次メッシュ},基盤{河川図{河川中心線(KL1001)},流域図{想定氾濫区域メッシュ(RA2002)}}", TestEnv.MapTree())
         ' 基盤図作成 is 新測地 in 編集対象マスター: JGD2000 zone 9, also after a fresh start
         Assert.Equal(2451, GeometryBridge.SpatialReferenceCode(TestEnv.Map.SpatialReference))
-        Dim log = File.ReadAllText(ERRLOGFaileName, Text.Encoding.GetEncoding("shift_jis"))
+        Dim log = File.ReadAllText(ERRLOGFileName, Text.Encoding.GetEncoding("shift_jis"))
         Assert.Contains("[R_KANSOKU_PNT]は河川ツールの対象レイヤーではありません。", log)
         Assert.Contains("[E_FISH_PNT]は河川ツールの対象レイヤーではありません。", log)
         Assert.DoesNotContain("K_CHUSIN_ARC", log)
@@ -57,7 +57,7 @@ Public Class LoadGDBTests
             If File.Exists(shown) Then Exit For
             Threading.Thread.Sleep(50)
         Next
-        Assert.Equal(IO.Path.GetFullPath(ERRLOGFaileName.Replace("\", "/")), File.ReadAllText(shown).Trim())
+        Assert.Equal(IO.Path.GetFullPath(ERRLOGFileName.Replace("\", "/")), File.ReadAllText(shown).Trim())
     End Sub
 
     <Fact>

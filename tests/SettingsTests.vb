@@ -44,10 +44,10 @@ Public Class SettingsTests
 
         Assert.Equal("3", ini.GetIniString("View", "ArrowSize", "3"))
         Assert.False(File.Exists(Path.Combine(dir, "settings.ini")))
-        Assert.True(ini.SetiniString("View", "ArrowSize", "5"))
-        Assert.True(ini.SetiniString("View", "DMOut", "2"))
-        Assert.True(ini.SetiniString("Other", "ArrowSize", "7"))
-        Assert.True(ini.SetiniString("View", "ArrowSize", "6"))
+        Assert.True(ini.SetIniString("View", "ArrowSize", "5"))
+        Assert.True(ini.SetIniString("View", "DMOut", "2"))
+        Assert.True(ini.SetIniString("Other", "ArrowSize", "7"))
+        Assert.True(ini.SetIniString("View", "ArrowSize", "6"))
 
         Assert.Equal({"[View]", "ArrowSize=6", "DMOut=2", "[Other]", "ArrowSize=7"}, File.ReadAllLines(Path.Combine(dir, "settings.ini")))
         Assert.Equal("6|2|7", ini.GetIniString("view", "arrowsize", "0") & "|" & ini.GetIniString("View", "DMOut", "0") & "|" & ini.GetIniString("Other", "ArrowSize", "0"))

@@ -224,7 +224,7 @@ Public Module TestEnv
 
     ''' <summary>Makes the empty master feature class fc in dataset of GDBNAME and adds it to the map as layer name.</summary>
     Public Function AddMasterLayer(fc As String, dataset As String, name As String) As IFeatureLayer
-        Assert.True(CreateFeature(MASTERGDB, GDBNAME, fc, dataset))
+        Assert.True(CopyFeatureClass(MASTERGDB, GDBNAME, fc, dataset))
         Dim l As New FeatureLayer With {.FeatureClass = CType(Workspace.Open(GDBNAME), IFeatureWorkspace).OpenFeatureClass(fc), .Name = name}
         Map.AddLayer(l)
         Return l
@@ -232,7 +232,7 @@ Public Module TestEnv
 
     ''' <summary>The control of the edit-layer window (編集対象レイヤー, 編集コマンド).</summary>
     Public Function Panel() As dcwEditLayer
-        Return CType(CType(EditLayerExt.GetSelectionCountWindow(), ESRI.ArcGIS.ArcMapUI.DockWindow).Control, dcwEditLayer)
+        Return CType(CType(EditLayerExt.GetEditLayerWindow(), ESRI.ArcGIS.ArcMapUI.DockWindow).Control, dcwEditLayer)
     End Function
 
     ''' <summary>Chooses the command in the edit-layer window and clicks 編集コマンド実行 (MapPointEdit).</summary>
