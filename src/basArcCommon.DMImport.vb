@@ -177,8 +177,8 @@ Partial Module basArcCommon
                 pApp.StatusBar.ProgressBar.Position = iLopC
 
                 Dim bIsSkip As Boolean = False
-                Dim hasDM As Boolean = True
-                Dim hasATR As Boolean = True
+                Dim hasAtrFile As Boolean = True
+                Dim hasArcFile As Boolean = True
 
                 Dim pLayer As ESRI.ArcGIS.Carto.ILayer
 
@@ -194,16 +194,16 @@ Partial Module basArcCommon
                     '読込対象のDMファイルに対応するファイルがメッシュフォルダ内に存在するかチェックする
                     If ResultData(iLopC, 4) IsNot Nothing Then
                         If ResultData(iLopC, 4).Trim() <> "" Then
-                            hasATR = fncFileExist(strDir & "\" & ResultData(iLopC, 4), 0)
-                            bIsSkip = Not hasATR
+                            hasArcFile = fncFileExist(strDir & "\" & ResultData(iLopC, 4), 0)
+                            bIsSkip = Not hasArcFile
                         End If
                     End If
                 End If
                 If bIsSkip = False Then
                     If ResultData(iLopC, 6) IsNot Nothing Then
                         If ResultData(iLopC, 6).Trim() <> "" Then
-                            hasDM = fncFileExist(strDir & "\" & ResultData(iLopC, 6), 0)
-                            bIsSkip = Not hasDM
+                            hasAtrFile = fncFileExist(strDir & "\" & ResultData(iLopC, 6), 0)
+                            bIsSkip = Not hasAtrFile
                         End If
                     End If
                 End If
@@ -232,13 +232,13 @@ Partial Module basArcCommon
                          , CStr(IIf(ResultData(iLopC, 6) = "", "", strDir & ResultData(iLopC, 6))))
                 Else
                     If gLogDMChk = True Then
-                        If Not hasATR And Not hasDM Then
+                        If Not hasArcFile And Not hasAtrFile Then
                             sSkipMsg = ResultData(iLopC, 1) & " をスキップ (" & ResultData(iLopC, 4) & "," & ResultData(iLopC, 6) & " がない為)"
                             subMyLogWrite(sSkipMsg, "インポートエラー.txt", False)
-                        ElseIf Not hasATR Then
+                        ElseIf Not hasArcFile Then
                             sSkipMsg = ResultData(iLopC, 1) & " をスキップ (" & ResultData(iLopC, 4) & " がない為)"
                             subMyLogWrite(sSkipMsg, "インポートエラー.txt", False)
-                        ElseIf Not hasDM Then
+                        ElseIf Not hasAtrFile Then
                             sSkipMsg = ResultData(iLopC, 1) & " をスキップ (" & ResultData(iLopC, 6) & " がない為)"
                             subMyLogWrite(sSkipMsg, "インポートエラー.txt", False)
                         End If
@@ -561,11 +561,11 @@ Partial Module basArcCommon
         End If
 
         '-- フォルダが対象の場合、文字列末に"\"が無かったら付加する
-        If iiDirAttr = 16 And Right(mFileName, 1) <> "\" Then
+        If iiDirAttr = FileAttribute.Directory And Right(mFileName, 1) <> "\" Then
             mFileName = mFileName & "\"
         End If
 
-        If iiDirAttr = 16 Then                                          '-- フォルダが対象
+        If iiDirAttr = FileAttribute.Directory Then                     '-- フォルダが対象
             If (GetAttr(mFileName) And iiDirAttr) = iiDirAttr Then
                 fncFileExist = True
             End If
@@ -585,26 +585,26 @@ Partial Module basArcCommon
     ''' <summary>
     ''' 読込ファイル種類を判定し、GDB内のレイヤへ書き込む
     ''' </summary>
-    ''' <param name="psMeshCd"></param>
+    ''' <param name="psMeshDir"></param>
     ''' <param name="psShpName"></param>
     ''' <param name="psFileName"></param>
     ''' <param name="psArcFileN"></param>
     ''' <param name="psAtrFileN"></param>
     ''' <returns>0:正常終了, 1:対象ファイルなし・エラー, 2:処理対象外のファイル</returns>
     ''' <remarks></remarks>
-    Public Function fncGisDataRead(ByVal psMeshCd As String, _
+    Public Function fncGisDataRead(ByVal psMeshDir As String, _
                             ByVal psShpName As String, ByVal psFileName As String, _
                             ByVal psArcFileN As String, ByVal psAtrFileN As String) As Integer
 
         Dim mchkFile As Boolean
         Dim mKsNo As Integer
         Dim cFileS(7) As String
-        Dim mRet As Integer, i As Integer, kenNo As Integer
+        Dim i As Integer, kenNo As Integer
         Dim mSikibetsu As String
 
         Try
             '4次メッシュコードの抜き出し
-            mSikibetsu = Left(Right(psMeshCd, 7), 6)
+            mSikibetsu = Left(Right(psMeshDir, 7), 6)
 
             cFileS(0) = "txt"
             cFileS(1) = "arc"
@@ -661,9 +661,7 @@ Partial Module basArcCommon
                     If Not fncMeshFileRead(psFileName, mSikibetsu) Then mKsNo = fncMeshWrite(mSikibetsu, psShpName)
             End Select
 
-            mRet = 0
-
-            fncGisDataRead = mRet        '関数復帰値を指定
+            fncGisDataRead = 0           '関数復帰値を指定
 
             ptHeadAtrIndex.Clear()
             ptHeadAtrIndex = Nothing

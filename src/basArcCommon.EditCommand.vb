@@ -32,15 +32,15 @@ Partial Module basArcCommon
             If EditCommand = "点作成" Or EditCommand = "アーク作成" Then  'Toolsからでは、一旦ArcGISのToolに置き換える必要あり
 
                 Dim pBars As ICommandBars = My.ArcMap.Application.Document.CommandBars
-                Dim pBarUID As New UID
+                Dim pToolUID As New UID
                 If EditCommand = "アーク作成" Then
-                    pBarUID.Value = "esriEditor.LineFeatureTool"
+                    pToolUID.Value = "esriEditor.LineFeatureTool"
                 End If
                 If EditCommand = "点作成" Then
-                    pBarUID.Value = "esriEditor.PointFeatureTool"
+                    pToolUID.Value = "esriEditor.PointFeatureTool"
                 End If
-                Dim pTempBar As ICommandItem = pBars.Find(pBarUID, False, False)
-                My.ArcMap.Application.CurrentTool = pTempBar
+                Dim pToolItem As ICommandItem = pBars.Find(pToolUID, False, False)
+                My.ArcMap.Application.CurrentTool = pToolItem
 
             ElseIf EditCommand = "メッシュ作成" Then
 
@@ -104,18 +104,18 @@ Partial Module basArcCommon
                     If Not fncGetSelPrg(EditFeatureClassName, 0) = True Then 'ポリゴンを１つのみ選択
 
                         Dim pEx As New ExportDMFiles
-                        Dim PalcLayer As String = String.Empty
-                        PalcLayer = pEx.fncGetArcLayerName(EditFeatureClassName)
+                        Dim sArcLayerName As String = String.Empty
+                        sArcLayerName = pEx.fncGetArcLayerName(EditFeatureClassName)
                         ' With no arc layer to pair with the polygon class, no topology is set up
                         ' and the command returns False.
-                        If PalcLayer Is Nothing Then
+                        If sArcLayerName Is Nothing Then
                             Return False
                         End If
 
-                        Dim plength As New ArrayList
-                        plength.Add(PalcLayer)
-                        plength.Add(EditFeatureClassName)
-                        funcAddLayerToMapTopology(My.ArcMap.Application, plength)
+                        Dim pTopologyLayerNames As New ArrayList
+                        pTopologyLayerNames.Add(sArcLayerName)
+                        pTopologyLayerNames.Add(EditFeatureClassName)
+                        funcAddLayerToMapTopology(My.ArcMap.Application, pTopologyLayerNames)
                         funcTopologyEditStart(My.ArcMap.Application)
 
                     End If
@@ -241,7 +241,7 @@ Partial Module basArcCommon
         Dim lngCnt As Long '図形名数
         Dim lngLoopCnt As Long
         Dim pID As Long
-        Dim lngArcCount As Long
+        Dim lngPointCount As Long
         Dim pMxDoc As IMxDocument
         Dim pFeature As IFeature
         Dim pSelFeatCursor As IFeatureCursor
@@ -293,7 +293,7 @@ Partial Module basArcCommon
                     comReleaser1.ManageLifetime(pSelFeatCursor)
                     pFeature = pSelFeatCursor.NextFeature()
                     lngLoopCnt = 0
-                    lngArcCount = 0
+                    lngPointCount = 0
                     ' First pass: checks every geometry type and totals the vertices, so the
                     ' arrays can be sized once before anything is copied. A single wrong-typed
                     ' feature aborts before any buffer is touched.
@@ -306,7 +306,7 @@ Partial Module basArcCommon
                                     MsgBox("選択された図形はポイント図形ではありません。", vbInformation + vbOKOnly, "図形選択")
                                     Exit Function
                                 End If
-                                lngArcCount = lngArcCount + 1
+                                lngPointCount = lngPointCount + 1
                             Case esriGeometryType.esriGeometryPolyline
                                 If Not pSyoriFlg = 1 Then
                                     fncGetSelPoint = True
@@ -314,7 +314,7 @@ Partial Module basArcCommon
                                     Exit Function
                                 End If
                                 pPointColl = pFeature.Shape
-                                lngArcCount = lngArcCount + pPointColl.PointCount
+                                lngPointCount = lngPointCount + pPointColl.PointCount
                             Case esriGeometryType.esriGeometryPolygon
                                 If Not pSyoriFlg = 2 Then
                                     fncGetSelPoint = True
@@ -322,7 +322,7 @@ Partial Module basArcCommon
                                     Exit Function
                                 End If
                                 pPointColl = pFeature.Shape
-                                lngArcCount = lngArcCount + pPointColl.PointCount
+                                lngPointCount = lngPointCount + pPointColl.PointCount
                         End Select
                         pFeature = pSelFeatCursor.NextFeature()
                     Loop
@@ -346,21 +346,21 @@ Partial Module basArcCommon
                     ' lPosition 3), and indices 0 to 6 are filled.
                     ReDim ptHeadPnt(pSelSet.Count)
                     '+1 のヘッダー数分の配列確保処理
-                    ReDim ptPointPnt(lngArcCount)
+                    ReDim ptPointPnt(lngPointCount)
                 ElseIf pSyoriFlg = 1 Then
                     ReDim ptHeadArc(pSelSet.Count)
                     '+1 のヘッダー数分の配列確保処理
-                    ReDim ptPointArc(lngArcCount)
+                    ReDim ptPointArc(lngPointCount)
                 ElseIf pSyoriFlg = 2 Then
                     ReDim ptHeadPgn(pSelSet.Count)
                     '+1 のヘッダー数分の配列確保処理
-                    ReDim ptPointPgn(lngArcCount)
+                    ReDim ptPointPgn(lngPointCount)
                 End If
 
-                ' lngArcCount is reused as the running offset into the point array, so each
+                ' lngPointCount is reused as the running offset into the point array, so each
                 ' header's lPosition is the sum of the vertex counts before it.
                 lngLoopCnt = 0
-                lngArcCount = 0
+                lngPointCount = 0
                 Do Until pFeature Is Nothing
                     Select Case pFeature.Shape.GeometryType
                         Case esriGeometryType.esriGeometryPoint
@@ -372,8 +372,8 @@ Partial Module basArcCommon
                             pPoint = pFeature.Shape
                             ' A point feature always takes exactly one slot.
                             ptHeadPnt(lngLoopCnt).lRecCnt = 1
-                            ptHeadPnt(lngLoopCnt).lPosition = lngArcCount
-                            lngArcCount = lngArcCount + 1
+                            ptHeadPnt(lngLoopCnt).lPosition = lngPointCount
+                            lngPointCount = lngPointCount + 1
                             ptPointPnt(ptHeadPnt(lngLoopCnt).lPosition).dX = pPoint.X
                             ptPointPnt(ptHeadPnt(lngLoopCnt).lPosition).dY = pPoint.Y
                         Case esriGeometryType.esriGeometryPolyline
@@ -384,7 +384,7 @@ Partial Module basArcCommon
                             End If
                             pPointColl = pFeature.Shape
                             ptHeadArc(lngLoopCnt).lRecCnt = pPointColl.PointCount
-                            ptHeadArc(lngLoopCnt).lPosition = lngArcCount
+                            ptHeadArc(lngLoopCnt).lPosition = lngPointCount
                             ' lID is set only when the Id field exists and holds a value.
                             ' Otherwise it is left untouched.
                             If Not pID = -1 Then
@@ -392,7 +392,7 @@ Partial Module basArcCommon
                                     ptHeadArc(lngLoopCnt).lID = pFeature.Value(CInt(pID))
                                 End If
                             End If
-                            lngArcCount = lngArcCount + pPointColl.PointCount
+                            lngPointCount = lngPointCount + pPointColl.PointCount
                             For lngCnt = 0 To pPointColl.PointCount - 1
                                 ptPointArc(ptHeadArc(lngLoopCnt).lPosition + lngCnt).dX = pPointColl.Point(lngCnt).X
                                 ptPointArc(ptHeadArc(lngLoopCnt).lPosition + lngCnt).dY = pPointColl.Point(lngCnt).Y
@@ -405,8 +405,8 @@ Partial Module basArcCommon
                             End If
                             pPointColl = pFeature.Shape
                             ptHeadPgn(lngLoopCnt).lRecCnt = pPointColl.PointCount
-                            ptHeadPgn(lngLoopCnt).lPosition = lngArcCount
-                            lngArcCount = lngArcCount + pPointColl.PointCount
+                            ptHeadPgn(lngLoopCnt).lPosition = lngPointCount
+                            lngPointCount = lngPointCount + pPointColl.PointCount
                             For lngCnt = 0 To pPointColl.PointCount - 1
                                 ptPointPgn(ptHeadPgn(lngLoopCnt).lPosition + lngCnt).dX = pPointColl.Point(lngCnt).X
                                 ptPointPgn(ptHeadPgn(lngLoopCnt).lPosition + lngCnt).dY = pPointColl.Point(lngCnt).Y

@@ -46,7 +46,7 @@ Partial Module basArcCommon
     '更新   :
     '-----------------------------------------------------------------------
     Public Function fncReadFilteredPoint(ByVal pFeatureName As String, ByVal pSyoriFlg As Integer, _
-        ByVal pMeshCd As String, ByVal pEnv As IEnvelope, ByVal piNumLayer As IEnumLayer) As Boolean
+        ByVal pMeshCd As String, ByVal pEnv As IEnvelope, ByVal piEnumLayer As IEnumLayer) As Boolean
 
         Dim i As Long                               'カウンタ
         Dim pUID As New ESRI.ArcGIS.esriSystem.UID  'レイヤー識別子
@@ -83,7 +83,7 @@ Partial Module basArcCommon
 
                 'サーバーの該当レイヤーの抽出
 
-                pFLayer = fncFindLayer(piNumLayer, pFeatureName, True)
+                pFLayer = fncFindLayer(piEnumLayer, pFeatureName, True)
                 ' A missing layer is reported to the user and ends the read with True; nothing
                 ' is reallocated.
                 If pFLayer Is Nothing Then
@@ -286,7 +286,7 @@ Partial Module basArcCommon
     '
     '　　　 :
     '
-    'Argument: piNumLayer - (in) 対象レイヤー一覧
+    'Argument: piEnumLayer - (in) 対象レイヤー一覧
     '　　　　: pLayerID   - (in) 取得するレイヤーのコード
     '戻り値 : レイヤーオブジェクト、失敗した場合、Nothingが返されます。
     '説明   :
@@ -294,7 +294,7 @@ Partial Module basArcCommon
     '作成   :   2009/xx/xx
     '更新   :   2011.09.27 テーブル結合されたレイヤを考慮できていない不具合修正
     '-----------------------------------------------------------------------
-    Public Function fncLayerGet(ByVal piNumLayer As IEnumLayer, ByVal pLayerID As String, Optional ByVal strDataSet As String = "") As IFeatureLayer
+    Public Function fncLayerGet(ByVal piEnumLayer As IEnumLayer, ByVal pLayerID As String, Optional ByVal strDataSet As String = "") As IFeatureLayer
         Dim pFeaturelayer As IFeatureLayer
         Dim pDataset As IDataset
         Dim sLayerNm As String
@@ -316,10 +316,10 @@ Partial Module basArcCommon
                 Return Nothing
             End If
             '要素をリセット
-            piNumLayer.Reset()
+            piEnumLayer.Reset()
             'レイヤーを取得してレイヤー名を検索
 
-            pFeaturelayer = piNumLayer.Next
+            pFeaturelayer = piEnumLayer.Next
 
             ' The comparison uses the dataset BrowseName, not the layer's display name. An
             ' element that is not a feature layer fails the implicit cast, and the Catch then
@@ -329,7 +329,7 @@ Partial Module basArcCommon
                 pDataset = pFeaturelayer
                 If pDataset.BrowseName = sLayerNm Then GoTo LayerFound
                 'レイヤー切り替え
-                pFeaturelayer = piNumLayer.Next
+                pFeaturelayer = piEnumLayer.Next
             End While
 LayerFound:
 
@@ -358,8 +358,8 @@ LayerFound:
     '-----------------------------------------------------------------------
     '
     Public Function fncGpsTo2Mesh(ByVal pMesh As String, ByVal px As Double, ByVal py As Double) As IPoint
-        Dim pMM As Double
-        Dim pPM As Double
+        Dim dOffsetX As Double
+        Dim dOffsetY As Double
         Dim pMeshX As Double
         Dim pMeshY As Double
         Dim py2 As Double
@@ -380,16 +380,16 @@ LayerFound:
             ' + 5 * 0.125 = 139.625 and latitude (53 + 4 * 0.125) * 2 / 3 = 35.6667. A
             ' non-numeric character fails the implicit conversion, and the function then
             ' returns Nothing.
-            pMM = px - (100 + pMeshX + xx * 0.125)         'メッシュの x要素を減算
-            pPM = py - (pMeshY + yy * 0.125) * 2 / 3       'メッシュの y要素を減算
+            dOffsetX = px - (100 + pMeshX + xx * 0.125)    'メッシュの x要素を減算
+            dOffsetY = py - (pMeshY + yy * 0.125) * 2 / 3  'メッシュの y要素を減算
 
             'POINT インスタンス化
             pPoint = New ESRI.ArcGIS.Geometry.Point
             ' One mesh cell is 0.125 degrees wide and 0.125 * 2 / 3 degrees high, and both map
             ' to 10000 units. For example, px = 139.6875 in mesh "533945" gives 0.0625 * 8 *
             ' 10000 = 5000. Latitude needs the extra 3 / 2 to undo the 2 / 3 height factor.
-            pPoint.X = CDbl(String.Format(pMM * 8 * 10000, "###0.00")) '経度:0.125=1/8と単位変換
-            pPoint.Y = CDbl(String.Format(pPM * 8 * 10000 * 3 / 2, "###0.00")) '緯度：単位変換
+            pPoint.X = CDbl(String.Format(dOffsetX * 8 * 10000, "###0.00")) '経度:0.125=1/8と単位変換
+            pPoint.Y = CDbl(String.Format(dOffsetY * 8 * 10000 * 3 / 2, "###0.00")) '緯度：単位変換
 
             fncGpsTo2Mesh = pPoint
 
@@ -508,7 +508,7 @@ LayerFound:
     '-----------------------------------------------------------------------
     Private Function fncGetFNumByLayName(ByVal pLayName As String, ByVal iFType As Integer) As String
         Dim sArrayFext(6) As String             '各種ファイル種別の拡張子
-        Dim sVal As String, sVal2 As String     'レイヤー区分
+        Dim sLayerName As String, sObjectId As String     'レイヤー区分
         Dim sMsg As String = ""
         Dim sFlds() As String
         Dim sVals(,) As String = Nothing
@@ -534,16 +534,16 @@ LayerFound:
             ' of the layer name equal the extension for iFType. If there is no row, Nothing is
             ' returned; if the extension does not match, "" is returned.
             If GetMdb2ListInfo(MASTERMDB, sFlds, sWhere, sVals, sMsg) Then
-                sVal = sVals(0, 0)
-                sVal2 = sVals(0, 1)
-                sVal2 = sVal2.PadLeft(3, "0")
+                sLayerName = sVals(0, 0)
+                sObjectId = sVals(0, 1)
+                sObjectId = sObjectId.PadLeft(3, "0")
             Else
                 Return Nothing
             End If
 
             'レイヤー名、最後の拡張子を取得
-            If StrComp(StrConv(Right(sVal, 3), VbStrConv.Lowercase), sArrayFext(iFType), CompareMethod.Text) = 0 Then
-                fncGetFNumByLayName = String.Format(sVal2, "000")
+            If StrComp(StrConv(Right(sLayerName, 3), VbStrConv.Lowercase), sArrayFext(iFType), CompareMethod.Text) = 0 Then
+                fncGetFNumByLayName = String.Format(sObjectId, "000")
             End If
 
         Catch ex As Exception
@@ -695,8 +695,8 @@ LayerFound:
     Public Function GetKasenOKLayer(ByRef ResultOKList As String(,)) As Boolean
 
         'ArrayList
-        Dim list As System.Collections.ArrayList = New System.Collections.ArrayList
-        Dim stValue As String
+        Dim layerNameList As System.Collections.ArrayList
+        Dim sFieldList As String
         Dim cnt As Integer
         cnt = 0
         Try
@@ -711,41 +711,41 @@ LayerFound:
             Dim strSQL As String
             Dim i, k As Integer
 
-            stValue = ""
+            sFieldList = ""
             ' The list becomes "Name,LCode ,FeatureClassName ,Type2 ". It is used both as the
             ' select list and as the GROUP BY, so identical master rows come back once.
             For i = 0 To fields.Length - 1
                 If i = 0 Then
-                    stValue = fields(i)
+                    sFieldList = fields(i)
                 Else
-                    stValue = stValue & "," & fields(i) & " "
+                    sFieldList = sFieldList & "," & fields(i) & " "
                 End If
             Next i
 
             'レイヤーマスタから属性情報を取得
-            strSQL = " FROM (SELECT " & stValue & " FROM レイヤマスター GROUP BY " & stValue & ")"
+            strSQL = " FROM (SELECT " & sFieldList & " FROM レイヤマスター GROUP BY " & sFieldList & ")"
             Dim sMsg As String = ""
-            Dim dResult As Integer
-            dResult = GetMdb2ListInfo(MASTERMDB, fields, strSQL, aryData, sMsg)
+            Dim iRowCount As Integer
+            iRowCount = GetMdb2ListInfo(MASTERMDB, fields, strSQL, aryData, sMsg)
             '2014.10.28 追加
 
-            If dResult = 0 Then
+            If iRowCount = 0 Then
                 Return False
             End If
 
             'TOCからフィーチャレイヤ出力
-            list = fncGetLayerNames()
+            layerNameList = fncGetLayerNames()
             cnt = 0
             Dim j As Integer
-            For i = 0 To (dResult - 1)
-                For j = 0 To (list.Count - 1)
+            For i = 0 To (iRowCount - 1)
+                For j = 0 To (layerNameList.Count - 1)
                     ' A map layer is accepted when its name equals "Name(LCode)" from the
                     ' master table, ignoring case. A bare Name is accepted only for the ２次メッシュ
                     ' and ３次メッシュ layers.
-                    If UCase(list(j).ToString) = UCase(aryData(i, 0) & "(" & aryData(i, 1) & ")") Then
+                    If UCase(layerNameList(j).ToString) = UCase(aryData(i, 0) & "(" & aryData(i, 1) & ")") Then
                         cnt = cnt + 1
-                    ElseIf list(j).ToString = aryData(i, 0) Then
-                        If list(j).ToString = "２次メッシュ" Or list(j).ToString = "３次メッシュ" Then
+                    ElseIf layerNameList(j).ToString = aryData(i, 0) Then
+                        If layerNameList(j).ToString = "２次メッシュ" Or layerNameList(j).ToString = "３次メッシュ" Then
                             cnt = cnt + 1
                         End If
                     End If
@@ -757,17 +757,17 @@ LayerFound:
             ' table of contents produces two rows.
             ReDim ResultOKList(cnt - 1, 2)
             cnt = 0
-            For i = 0 To (dResult - 1)
-                For j = 0 To (list.Count - 1)
-                    If UCase(list(j).ToString) = UCase(aryData(i, 0) & "(" & aryData(i, 1) & ")") Then
+            For i = 0 To (iRowCount - 1)
+                For j = 0 To (layerNameList.Count - 1)
+                    If UCase(layerNameList(j).ToString) = UCase(aryData(i, 0) & "(" & aryData(i, 1) & ")") Then
                         ' Column 0 is the matched layer name, column 1 is Type2, and column 2
                         ' is FeatureClassName.
                         ResultOKList(cnt, 0) = aryData(i, 0) & "(" & aryData(i, 1) & ")"
                         ResultOKList(cnt, 1) = aryData(i, 3)
                         ResultOKList(cnt, 2) = aryData(i, 2)
                         cnt = cnt + 1
-                    ElseIf list(j).ToString = aryData(i, 0) Then
-                        If list(j).ToString = "２次メッシュ" Or list(j).ToString = "３次メッシュ" Then
+                    ElseIf layerNameList(j).ToString = aryData(i, 0) Then
+                        If layerNameList(j).ToString = "２次メッシュ" Or layerNameList(j).ToString = "３次メッシュ" Then
                             ResultOKList(cnt, 0) = aryData(i, 0)
                             ResultOKList(cnt, 1) = aryData(i, 3)
                             ResultOKList(cnt, 2) = aryData(i, 2)

@@ -20,18 +20,18 @@ Partial Module basArcCommon
         Dim lPgnNo As Long
         Dim bInsertChk, bInsertErr, bInsertBack, bInsertChk2 As Boolean
         Dim dStaX, dStaY As Double
-        Dim plftFeature As ESRI.ArcGIS.Geodatabase.IFeatureBuffer
-        Dim prgtFeature As ESRI.ArcGIS.Geodatabase.IFeatureBuffer
+        Dim pFeatureBuffer As ESRI.ArcGIS.Geodatabase.IFeatureBuffer
+        Dim pShapeOnlyBuffer As ESRI.ArcGIS.Geodatabase.IFeatureBuffer
 
         Dim pFeatClass As ESRI.ArcGIS.Geodatabase.IFeatureClass
         Dim pFeatLayer As ESRI.ArcGIS.Carto.IGeoFeatureLayer
         Dim pFeatCursor As ESRI.ArcGIS.Geodatabase.IFeatureCursor
 
-        Dim plyrGeoDB As ESRI.ArcGIS.Geodatabase.IGeoDataset
+        Dim pGeoDataset As ESRI.ArcGIS.Geodatabase.IGeoDataset
 
         Dim pPoint As ESRI.ArcGIS.Geometry.IPoint
         Dim pSpRef As ESRI.ArcGIS.Geometry.ISpatialReference
-        Dim lReMovedPointCount As Long
+        Dim lRemovedPointCount As Long
 
         Dim ptPolygon As ESRI.ArcGIS.Geometry.IPointCollection
         Dim pTopOP As ESRI.ArcGIS.Geometry.ITopologicalOperator
@@ -41,7 +41,7 @@ Partial Module basArcCommon
 
         Dim StartToEnd As Boolean
 
-        Dim pPointOthCnt, pPointPolyCnt As Long
+        Dim lPointCntBefore, lPointCntAfter As Long
 
         Using pComReleaser
             fncPgnWrite = 0
@@ -66,13 +66,13 @@ Partial Module basArcCommon
 
             pComReleaser.ManageLifetime(pFeatCursor)
 
-            plftFeature = pFeatClass.CreateFeatureBuffer
-            pComReleaser.ManageLifetime(plftFeature)
-            prgtFeature = pFeatClass.CreateFeatureBuffer
-            pComReleaser.ManageLifetime(prgtFeature)
+            pFeatureBuffer = pFeatClass.CreateFeatureBuffer
+            pComReleaser.ManageLifetime(pFeatureBuffer)
+            pShapeOnlyBuffer = pFeatClass.CreateFeatureBuffer
+            pComReleaser.ManageLifetime(pShapeOnlyBuffer)
 
-            plyrGeoDB = pFeatClass
-            pSpRef = plyrGeoDB.SpatialReference
+            pGeoDataset = pFeatClass
+            pSpRef = pGeoDataset.SpatialReference
 
             For lPgnNo = 0 To UBound(ptHeadPgn) - 1
 
@@ -144,39 +144,39 @@ Partial Module basArcCommon
                     If isSamePosition(ptPolygon.Point(ptPolygon.PointCount - 1), ptPolygon.Point(0)) = False Then
                         Dim nStartPointNo As Integer
                         Dim nEndPointNo As Integer
-                        Dim ptOneArcNoNoNe As ESRI.ArcGIS.Geometry.IPoint
-                        Dim ptOneArcNoNeNo As ESRI.ArcGIS.Geometry.IPoint
-                        Dim StartToEndPartB As Boolean
+                        Dim pArcStartPoint As ESRI.ArcGIS.Geometry.IPoint
+                        Dim pArcEndPoint As ESRI.ArcGIS.Geometry.IPoint
+                        Dim EndToStartPartB As Boolean
                         Dim ArcNo As String
                         For Each OneOfPolygon In ptDictionaryOfPolygonAndArcNo(ptHeadPgn(lPgnNo).sOrgNum)
                             ArcNo = OneOfPolygon
                             If Left(ArcNo, 1) = "-" Then ArcNo = Mid(ArcNo, 2)
                             nStartPointNo = -1
                             nEndPointNo = -1
-                            Dim ptArcNo As New List(Of tPoint)
+                            Dim ptArcEnds As New List(Of tPoint)
                             For i As Long = 0 To ptHeadArc.Length - 1
                                 If ptHeadArc(i).sOrgNum = ArcNo Then
                                     nStartPointNo = ptHeadArc(i).lPosition
                                     nEndPointNo = getEndIndex(i)
-                                    ptArcNo.Add(ptPointArc(nStartPointNo))
-                                    ptArcNo.Add(ptPointArc(nEndPointNo))
+                                    ptArcEnds.Add(ptPointArc(nStartPointNo))
+                                    ptArcEnds.Add(ptPointArc(nEndPointNo))
                                     Exit For
                                 End If
                             Next
-                            ptOneArcNoNoNe = fnc2MeshToGps(psMeshCd, ptArcNo(0).dX, ptArcNo(0).dY)
-                            ptOneArcNoNeNo = fnc2MeshToGps(psMeshCd, ptArcNo(1).dX, ptArcNo(1).dY)
+                            pArcStartPoint = fnc2MeshToGps(psMeshCd, ptArcEnds(0).dX, ptArcEnds(0).dY)
+                            pArcEndPoint = fnc2MeshToGps(psMeshCd, ptArcEnds(1).dX, ptArcEnds(1).dY)
                             ' An arc whose two ends coincide cannot extend an open ring, so it is
                             ' skipped.
-                            If isSamePosition(ptOneArcNoNoNe, ptOneArcNoNeNo) = False Then
+                            If isSamePosition(pArcStartPoint, pArcEndPoint) = False Then
                                 Dim hit As Boolean
                                 hit = False
-                                StartToEndPartB = False
-                                If isSamePosition(ptOneArcNoNoNe, ptPolygon.Point(ptPolygon.PointCount - 1)) Then
+                                EndToStartPartB = False
+                                If isSamePosition(pArcStartPoint, ptPolygon.Point(ptPolygon.PointCount - 1)) Then
                                     hit = True
                                 Else
-                                    If isSamePosition(ptOneArcNoNeNo, ptPolygon.Point(ptPolygon.PointCount - 1)) Then
+                                    If isSamePosition(pArcEndPoint, ptPolygon.Point(ptPolygon.PointCount - 1)) Then
                                         hit = True
-                                        StartToEndPartB = True
+                                        EndToStartPartB = True
                                     End If
                                 End If
                                 If hit Then
@@ -185,9 +185,9 @@ Partial Module basArcCommon
                                     Dim nStep As Integer
                                     ' The arc is walked forward from lPosition when its start
                                     ' meets the ring, otherwise backward from its end index.
-                                    nStartCount = CInt(IIf(StartToEndPartB, nEndPointNo, nStartPointNo))
-                                    nEndCount = CInt(IIf(StartToEndPartB, nStartPointNo, nEndPointNo))
-                                    nStep = CInt(IIf(StartToEndPartB, -1, 1))
+                                    nStartCount = CInt(IIf(EndToStartPartB, nEndPointNo, nStartPointNo))
+                                    nEndCount = CInt(IIf(EndToStartPartB, nStartPointNo, nEndPointNo))
+                                    nStep = CInt(IIf(EndToStartPartB, -1, 1))
                                     For j As Long = nStartCount To nEndCount Step nStep
                                         pPoint = fnc2MeshToGps(psMeshCd, ptPointArc(j).dX, ptPointArc(j).dY)
                                         ptPolygon.AddPoint(pPoint)
@@ -199,7 +199,7 @@ Partial Module basArcCommon
                     End If
 
                     If bInsertChk2 = False Then
-                        pPointOthCnt = ptPolygon.PointCount
+                        lPointCntBefore = ptPolygon.PointCount
                         pPolygon = ptPolygon
                         pPolygon.SpatialReference = pSpRef
                         pTopOP = pPolygon
@@ -209,39 +209,39 @@ Partial Module basArcCommon
 
                         'ポリゴン抽出前後のポイントの数を比較
                         ptPolygon = pTopOP
-                        pPointPolyCnt = ptPolygon.PointCount
+                        lPointCntAfter = ptPolygon.PointCount
 
-                        lReMovedPointCount = pPointOthCnt - pPointPolyCnt
+                        lRemovedPointCount = lPointCntBefore - lPointCntAfter
 
                         '抽出前ポイント数が3より大きい場合レコード処理を行う
-                        If pPointOthCnt > 3 Then 'ポリゴン抽出前ポイント数
+                        If lPointCntBefore > 3 Then 'ポリゴン抽出前ポイント数
 
                             ' Note that insert buffers may or may not set the default values for a feature
                             ' or object. If the schema is such that the attributes have default domain, it is
                             ' wise to set the default value
 
-                            plftFeature.Shape = pTopOP
-                            ' prgtFeature gets the same simplified shape but no ID, attributes or
+                            pFeatureBuffer.Shape = pTopOP
+                            ' pShapeOnlyBuffer gets the same simplified shape but no ID, attributes or
                             ' mesh code. It is the fallback row when the first insert fails.
-                            prgtFeature.Shape = pTopOP
+                            pShapeOnlyBuffer.Shape = pTopOP
 
                             'アークが持っているID属性をポリゴンにセット
-                            subSetFeatureID(plftFeature, ptHeadPgn(lPgnNo).lID)
+                            subSetFeatureID(pFeatureBuffer, ptHeadPgn(lPgnNo).lID)
 
-                            bInsertErr = fncAtrWrite(plftFeature, ptHeadPgn(lPgnNo).sOrgNum)
-                            bInsertErr = fncMeshCdSet(plftFeature, psMeshCd)
+                            bInsertErr = fncAtrWrite(pFeatureBuffer, ptHeadPgn(lPgnNo).sOrgNum)
+                            bInsertErr = fncMeshCdSet(pFeatureBuffer, psMeshCd)
 
                             bInsertChk = True
-                            pFeatCursor.InsertFeature(plftFeature)
+                            pFeatCursor.InsertFeature(pFeatureBuffer)
                             ' bInsertBack is set only by the error handler after the insert above
                             ' fails, and is reset for each polygon, so the shape-only copy goes in
                             ' at most once per failure.
                             If bInsertBack = True Then
-                                pFeatCursor.InsertFeature(prgtFeature)
+                                pFeatCursor.InsertFeature(pShapeOnlyBuffer)
                             End If
                         Else
                             If gLogDMChk Then
-                                If lReMovedPointCount <> 0 Then
+                                If lRemovedPointCount <> 0 Then
                                     Call subMyLogWrite(psMeshCd & " : " & psShpName & " ポリゴン " & ptHeadPgn(lPgnNo).sOrgNum & " を" & "読込めませんでした(simplify後のポイントが不足しています)", "インポートエラー.txt", True)
                                 Else
                                     Call subMyLogWrite(psMeshCd & " : " & psShpName & " ポリゴン " & ptHeadPgn(lPgnNo).sOrgNum & " を" & "読込めませんでした(ポイントが不足しています)", "インポートエラー.txt", True)
@@ -269,7 +269,7 @@ Partial Module basArcCommon
         Exit Function
 
 ' Reached by a runtime error. If the attributed insert has just failed (bInsertChk set), Resume
-' Next lands on the check after it and inserts prgtFeature, which carries only the shape. Any
+' Next lands on the check after it and inserts pShapeOnlyBuffer, which carries only the shape. Any
 ' other error marks the current polygon as unreadable through bInsertChk2.
 L1:
         '1回目のインサートエラーの時、アトリビュートを持たないフィーチャをインサートする
@@ -287,28 +287,28 @@ L1:
     End Function
 
 
-    Public Sub sub2MeshToGps(ByVal pMesh As String, ByVal px As Double, ByVal py As Double, ByRef lRetX As Double, ByRef lRetY As Double)
+    Public Sub sub2MeshToGps(ByVal pMesh As String, ByVal px As Double, ByVal py As Double, ByRef dRetX As Double, ByRef dRetY As Double)
         Try
-            Dim numX2 As Double
-            Dim numX1 As Double
-            Dim numY1 As Double
-            Dim numY2 As Double
+            Dim dMeshX As Double
+            Dim dMeshY As Double
+            Dim dSubY As Double
+            Dim dSubX As Double
 
-            numX2 = CDbl(Mid(pMesh, 3, 2))
-            numX1 = CDbl(Left(pMesh, 2))
-            numY2 = CDbl(Right(pMesh, 1))
-            numY1 = CDbl(Mid(pMesh, 5, 1))
+            dMeshX = CDbl(Mid(pMesh, 3, 2))
+            dMeshY = CDbl(Left(pMesh, 2))
+            dSubX = CDbl(Right(pMesh, 1))
+            dSubY = CDbl(Mid(pMesh, 5, 1))
 
             ' The mesh code is read as characters 1-2, 3-4, 5 and the last one, so a six-character
             ' code is expected. Each cell is 0.125 degrees of longitude by 0.125*2/3 (1/12)
             ' degrees of latitude, and px, py from 0 to 10000 span one cell. Example: "533945"
             ' with px = py = 5000 gives X = 100+39+5*0.125+0.0625 = 139.6875 and Y =
             ' (53+4*0.125)*2/3+0.041667 = 35.7083.
-            lRetX = 100 + numX2 + numY2 * 0.125 + px * 0.125 / 10000
-            lRetY = (numX1 + numY1 * 0.125) * 2 / 3 + py * 0.125 / 10000 * 2 / 3
+            dRetX = 100 + dMeshX + dSubX * 0.125 + px * 0.125 / 10000
+            dRetY = (dMeshY + dSubY * 0.125) * 2 / 3 + py * 0.125 / 10000 * 2 / 3
 
         Catch ex As Exception
-            ' On a bad mesh code the error is logged and lRetX, lRetY keep the values the caller
+            ' On a bad mesh code the error is logged and dRetX, dRetY keep the values the caller
             ' passed in.
             If (gLogDMChk) Then
                 subMyLogWrite("sub2MeshToGps(２次メッシュ座標から緯度・経度を算出) Error: " & ex.Message, "システムエラー.txt", True)
@@ -318,14 +318,14 @@ L1:
     End Sub
 
     ''' <summary>
-    ''' Returns the names of the entries matching isDir, followed by one "" slot. isDir is joined
+    ''' Returns the names of the entries matching psPathPattern, followed by one "" slot. psPathPattern is joined
     ''' directly to each name for GetAttr, so a folder pattern needs its trailing separator.
     ''' iiDirAttr 1 keeps folders only; 2 or any other value lists ordinary files.
     ''' </summary>
-    Public Function fncDirChk(ByVal isDir As String, ByVal iiDirAttr As Integer)
+    Public Function fncDirChk(ByVal psPathPattern As String, ByVal iiDirAttr As Integer)
         Dim Dr As String
         Dim DirCnt As Long
-        Dim nDirAray() As String
+        Dim sDirArray() As String
         Dim nDirAttr As Integer '検索ディレクトリの検索属性
 
         'select case の調査ディレクトリ属性を整数に 
@@ -338,7 +338,7 @@ L1:
                 nDirAttr = FileAttribute.Normal '0
         End Select
 
-        Dr = Dir(isDir, nDirAttr)   ' Retrieve the first entry.
+        Dr = Dir(psPathPattern, nDirAttr)   ' Retrieve the first entry.
 
         Do While Dr <> ""   ' Start the loop.
             If StrComp(Dr, ".", CompareMethod.Text) <> 0 And _
@@ -346,7 +346,7 @@ L1:
                 If nDirAttr <> 0 Then    ' テスト属性
                     ' Dir with the Directory attribute also returns files. Only the Directory bit
                     ' is tested, so a folder that is also read-only or archive is kept.
-                    If (GetAttr(isDir & Dr) And nDirAttr) = nDirAttr Then    ' 属性に一致
+                    If (GetAttr(psPathPattern & Dr) And nDirAttr) = nDirAttr Then    ' 属性に一致
                         DirCnt = DirCnt + 1
 
                     End If
@@ -359,15 +359,15 @@ L1:
 
         ' The first pass only counted. The array gets one slot more than the count, and that slot
         ' ends up holding the empty string that stops the second loop.
-        ReDim nDirAray(CInt(DirCnt))
+        ReDim sDirArray(CInt(DirCnt))
 
-        nDirAray(0) = Dir(isDir, nDirAttr)
+        sDirArray(0) = Dir(psPathPattern, nDirAttr)
         DirCnt = 0
-        Do While nDirAray(DirCnt) <> ""   ' Start the loop.
-            If StrComp(nDirAray(DirCnt), ".", CompareMethod.Text) <> 0 And _
-           StrComp(nDirAray(DirCnt), "..", CompareMethod.Text) <> 0 Then    ' カレントディレクトリと親ディレクトリを除く
+        Do While sDirArray(DirCnt) <> ""   ' Start the loop.
+            If StrComp(sDirArray(DirCnt), ".", CompareMethod.Text) <> 0 And _
+           StrComp(sDirArray(DirCnt), "..", CompareMethod.Text) <> 0 Then    ' カレントディレクトリと親ディレクトリを除く
                 If nDirAttr <> 0 Then    ' テスト属性
-                    If (GetAttr(isDir & nDirAray(DirCnt)) And nDirAttr) = nDirAttr Then    ' 属性に一致
+                    If (GetAttr(psPathPattern & sDirArray(DirCnt)) And nDirAttr) = nDirAttr Then    ' 属性に一致
                         DirCnt = DirCnt + 1
 
                     End If
@@ -378,11 +378,11 @@ L1:
             ' A rejected entry is overwritten by the next Dir result, since DirCnt only advances
             ' on a match. Dir() continues the last search, so nothing may call Dir between the two
             ' passes.
-            nDirAray(DirCnt) = Dir()    'Dir Function
+            sDirArray(DirCnt) = Dir()    'Dir Function
         Loop
 
 
-        fncDirChk = nDirAray
+        fncDirChk = sDirArray
 
     End Function
 
@@ -394,11 +394,11 @@ L1:
     'ArrowId属性があればセット
     On Error GoTo L0
 
-    Dim lRow As Long
+    Dim lArrowField As Long
     Dim pPointColl As ESRI.ArcGIS.Geometry.IPointCollection
 
-        lRow = pFeature.Fields.FindField("Arrow_Id")
-        If lRow = -1 Then
+        lArrowField = pFeature.Fields.FindField("Arrow_Id")
+        If lArrowField = -1 Then
             Return True
         End If
 
@@ -409,14 +409,14 @@ L1:
                 ' points. Rightward gives ">" and leftward "<". A vertical segment gives "<" going
                 ' up, and ">" going down or when both points coincide.
                 If pPointColl.Point(pPointColl.PointCount - 1).X > pPointColl.Point(pPointColl.PointCount - 2).X Then
-                    pFeature.Value(lRow) = ">"
+                    pFeature.Value(lArrowField) = ">"
                 ElseIf pPointColl.Point(pPointColl.PointCount - 1).X < pPointColl.Point(pPointColl.PointCount - 2).X Then
-                    pFeature.Value(lRow) = "<"
+                    pFeature.Value(lArrowField) = "<"
                 Else
                     If pPointColl.Point(pPointColl.PointCount - 1).Y > pPointColl.Point(pPointColl.PointCount - 2).Y Then
-                        pFeature.Value(lRow) = "<"
+                        pFeature.Value(lArrowField) = "<"
                     Else
-                        pFeature.Value(lRow) = ">"
+                        pFeature.Value(lArrowField) = ">"
                     End If
 
                 End If
@@ -430,36 +430,31 @@ L0:
 
     Public Function fnc2MeshToGps(ByVal pMesh As String, ByVal px As Double, py As Double) As ESRI.ArcGIS.Geometry.IPoint
         On Error GoTo L0
-        Dim numX2 As Double
-        Dim numX1 As Double
-        Dim numY1 As Double
-        Dim numY2 As Double
+        Dim dMeshX As Double
+        Dim dMeshY As Double
+        Dim dSubY As Double
+        Dim dSubX As Double
 
-        numX2 = CDbl(Mid(pMesh, 3, 2))
-        numX1 = CDbl(Left(pMesh, 2))
-        numY2 = CDbl(Right(pMesh, 1))
-        numY1 = CDbl(Mid(pMesh, 5, 1))
+        dMeshX = CDbl(Mid(pMesh, 3, 2))
+        dMeshY = CDbl(Left(pMesh, 2))
+        dSubX = CDbl(Right(pMesh, 1))
+        dSubY = CDbl(Mid(pMesh, 5, 1))
 
         Dim pPoint As ESRI.ArcGIS.Geometry.IPoint
-        Dim pPoint2 As ESRI.ArcGIS.Geometry.IPoint
 
         pPoint = New ESRI.ArcGIS.Geometry.Point
         ' This is the same formula as sub2MeshToGps, so keep the two in step. A non-numeric mesh
         ' code returns Nothing instead of a point.
-        pPoint.X = 100 + numX2 + numY2 * 0.125 + px * 0.125 / 10000
-        pPoint.Y = (numX1 + numY1 * 0.125) * 2 / 3 + py * 0.125 / 10000 * 2 / 3
+        pPoint.X = 100 + dMeshX + dSubX * 0.125 + px * 0.125 / 10000
+        pPoint.Y = (dMeshY + dSubY * 0.125) * 2 / 3 + py * 0.125 / 10000 * 2 / 3
 
-        pPoint2 = pPoint
-        pPoint = Nothing
-
-        Return pPoint2
+        Return pPoint
 L0:
         Return Nothing
     End Function
 
     Public Function GetKasenMapLayers(ByRef GetResultList(,) As String) As Boolean
-        Dim sFC As New ArrayList
-        sFC = fncGetFCNames()
+        Dim sFC As ArrayList = fncGetFCNames()
         Dim i As Integer
         Dim j As Integer
         ' Sized Count+1 rows by 2 columns (Name, LCode). The last row and any layer without a
@@ -608,16 +603,16 @@ L0:
             Dim pComReleaser As ComReleaser
             Dim lngCnt As Long, i As Integer
 
-            Dim lngNoMsg As Long
+            Dim lngRecCnt As Long
             pGeoDB = New clsGeoDB
             pGeoDB.GDBOpen(GdbFile)
             pComReleaser = New ComReleaser
             Try
 
                 'テーブルのレコードセット取得
-                pFeatCursor = pGeoDB.OpenTable(mdbTable, SQLText, lngNoMsg)
+                pFeatCursor = pGeoDB.OpenTable(mdbTable, SQLText, lngRecCnt)
                 pComReleaser.ManageLifetime(pFeatCursor)
-                If lngNoMsg = 0 Then
+                If lngRecCnt = 0 Then
                     GetGDB2ListInfo = 0
                     Exit Function
                 End If
@@ -626,11 +621,11 @@ L0:
                     Exit Function
                 End If
                 pRowObj = pFeatCursor.NextRow
-                ' The column count comes from the first row. Exactly lngNoMsg rows are read; if
+                ' The column count comes from the first row. Exactly lngRecCnt rows are read; if
                 ' the cursor yields fewer, the missing row is Nothing and the error path returns
                 ' 0.
-                ReDim GetList(lngNoMsg - 1, pRowObj.Fields.FieldCount - 1)
-                For lngCnt = 0 To lngNoMsg - 1
+                ReDim GetList(lngRecCnt - 1, pRowObj.Fields.FieldCount - 1)
+                For lngCnt = 0 To lngRecCnt - 1
                     For i = 0 To pRowObj.Fields.FieldCount - 1
                         ' Null fields become empty strings, since DBNull.ToString returns "".
                         GetList(lngCnt, i) = pRowObj.Value(i).ToString
@@ -638,7 +633,7 @@ L0:
                     pRowObj = pFeatCursor.NextRow
                 Next
 
-                GetGDB2ListInfo = CInt(lngNoMsg)
+                GetGDB2ListInfo = CInt(lngRecCnt)
             Finally
                 ' This also runs on the early Exit Function paths, so the cursor is released
                 ' either way.
@@ -659,7 +654,7 @@ L0:
     Private Function fncGetTagCode(ByVal pLayer As ESRI.ArcGIS.Carto.IFeatureLayer, dXmin As Double, dYmin As Double, dXmax As Double, dYmax As Double, pNd As ESRI.ArcGIS.Geometry.IPoint) As Integer
         Dim lSum As Integer
         Dim lCode As Integer
-        Dim lP1, lP2, lP3, lP4, lP6, lP7, lP8, lP9 As Integer
+        Dim lTopLeft, lTop, lBottom, lRight, lLeft, lTopRight, lBottomRight, lBottomLeft As Integer
         Dim pFilter As ESRI.ArcGIS.Geodatabase.ISpatialFilter
         Dim lCnt As Long
 
@@ -668,49 +663,49 @@ L0:
             ' corner gives a distinct sum: top-left 8, top-right 5, bottom-right 6, bottom-left 9.
             ' Codes run clockwise from top-left as 1 to 8. 0 means inside, or a mix such as top
             ' and bottom at once.
-            lP1 = 0
-            lP2 = 1
-            lP3 = 2
-            lP4 = 4
-            lP6 = 7
+            lTopLeft = 0
+            lTop = 1
+            lBottom = 2
+            lRight = 4
+            lLeft = 7
 
-            lP7 = lP2 + lP4
-            lP8 = lP3 + lP4
-            lP9 = lP3 + lP6
-            lP1 = lP2 + lP6
+            lTopRight = lTop + lRight
+            lBottomRight = lBottom + lRight
+            lBottomLeft = lBottom + lLeft
+            lTopLeft = lTop + lLeft
 
 
             lSum = 0
             ' Bounds are inclusive, so a node exactly on the frame edge counts as on that side.
             If pNd.X <= dXmin Then
-                lSum = lSum + lP6
+                lSum = lSum + lLeft
             End If
             If pNd.Y <= dYmin Then
-                lSum = lSum + lP3
+                lSum = lSum + lBottom
             End If
             If pNd.X >= dXmax Then
-                lSum = lSum + lP4
+                lSum = lSum + lRight
             End If
             If pNd.Y >= dYmax Then
-                lSum = lSum + lP2
+                lSum = lSum + lTop
             End If
 
             Select Case lSum
-                Case lP1 '1
+                Case lTopLeft '1
                     lCode = 1
-                Case lP2 '2
+                Case lTop '2
                     lCode = 2
-                Case lP7
+                Case lTopRight
                     lCode = 3
-                Case lP4
+                Case lRight
                     lCode = 4
-                Case lP8
+                Case lBottomRight
                     lCode = 5
-                Case lP3
+                Case lBottom
                     lCode = 6
-                Case lP9
+                Case lBottomLeft
                     lCode = 7
-                Case lP6
+                Case lLeft
                     lCode = 8
                 Case Else
                     lCode = 0

@@ -448,7 +448,7 @@ Partial Module basArcCommon
         Dim lyr As ESRI.ArcGIS.Carto.ILayer
         Dim m_uid As ESRI.ArcGIS.esriSystem.IUID
         m_uid = New ESRI.ArcGIS.esriSystem.UID
-        Dim rtnArrayList As New List(Of IFeatureLayer)
+        Dim rtnList As New List(Of IFeatureLayer)
         Dim m_Dataset As ESRI.ArcGIS.Geodatabase.IDataset
         Try
             m_uid.Value = "{E156D7E5-22AF-11D3-9F99-00C04F6BC78E}"
@@ -463,11 +463,11 @@ Partial Module basArcCommon
                 ' With Option Strict Off, adding to List(Of IFeatureLayer) casts implicitly. A
                 ' layer that is not an IFeatureLayer throws, and the whole list is lost to
                 ' Nothing.
-                rtnArrayList.Add(m_Dataset)
+                rtnList.Add(m_Dataset)
                 lyr = pEnumLayer.Next
             Loop
 
-            Return rtnArrayList
+            Return rtnList
         Catch ex As Exception
             If gLogDMChk = True Then
                 Call subMyLogWrite("fncGetFCObjects Error: " & ex.Message, "システムエラー.txt", True)
