@@ -30,14 +30,14 @@ Partial Module basArcCommon
         Dim pFromFea As IFeature
         Dim pToFea As IFeature
         Dim pNewPoint As IPoint             '追加する点情報のクラス
-        Dim pOrgPointA As IPoint             '接続元ポイント情報
-        Dim pOrgPointB As IPoint             '接続元ポイント情報
-        Dim pNewPointA As IPoint             '接続先ポイント情報
-        Dim pNewPointB As IPoint             '接続先ポイント情報
+        Dim pFromStart As IPoint             '接続元ポイント情報
+        Dim pFromEnd As IPoint             '接続元ポイント情報
+        Dim pToStart As IPoint             '接続先ポイント情報
+        Dim pToEnd As IPoint             '接続先ポイント情報
 
         Dim pNewPC As IPointCollection       '編集中のオブジェクトで使用
-        Dim pNewPC1 As IPointCollection       '編集中のオブジェクトで使用
-        Dim pNewPC2 As IPointCollection       '編集中のオブジェクトで使用
+        Dim pFromPC As IPointCollection       '編集中のオブジェクトで使用
+        Dim pToPC As IPointCollection       '編集中のオブジェクトで使用
         Dim pTempSelection As ISelectionSet
         Dim tmpPoint() As tPoint
         Dim pEditor As IEditor
@@ -86,45 +86,45 @@ Partial Module basArcCommon
                         pToFea = pCursor.NextFeature
 
                         pNewPoint = New PointClass
-                        pOrgPointA = New PointClass
-                        pOrgPointB = New PointClass
-                        pNewPointA = New PointClass
-                        pNewPointB = New PointClass
+                        pFromStart = New PointClass
+                        pFromEnd = New PointClass
+                        pToStart = New PointClass
+                        pToEnd = New PointClass
                         If pFromFea.Shape.GeometryType = esriGeometryType.esriGeometryPolyline _
                         And pToFea.Shape.GeometryType = esriGeometryType.esriGeometryPolyline Then
-                            pNewPC1 = pFromFea.Shape
-                            pNewPC2 = pToFea.Shape
+                            pFromPC = pFromFea.Shape
+                            pToPC = pToFea.Shape
                             pNewPC = New PolylineClass
-                            pOrgPointA.X = pNewPC1.Point(0).X
-                            pOrgPointA.Y = pNewPC1.Point(0).Y
-                            pOrgPointB.X = pNewPC1.Point(pNewPC1.PointCount - 1).X
-                            pOrgPointB.Y = pNewPC1.Point(pNewPC1.PointCount - 1).Y
-                            pNewPointA.X = pNewPC2.Point(0).X
-                            pNewPointA.Y = pNewPC2.Point(0).Y
-                            pNewPointB.X = pNewPC2.Point(pNewPC2.PointCount - 1).X
-                            pNewPointB.Y = pNewPC2.Point(pNewPC2.PointCount - 1).Y
+                            pFromStart.X = pFromPC.Point(0).X
+                            pFromStart.Y = pFromPC.Point(0).Y
+                            pFromEnd.X = pFromPC.Point(pFromPC.PointCount - 1).X
+                            pFromEnd.Y = pFromPC.Point(pFromPC.PointCount - 1).Y
+                            pToStart.X = pToPC.Point(0).X
+                            pToStart.Y = pToPC.Point(0).Y
+                            pToEnd.X = pToPC.Point(pToPC.PointCount - 1).X
+                            pToEnd.Y = pToPC.Point(pToPC.PointCount - 1).Y
                             ' Each length pairs one end of the first line with one end of the
                             ' second: A start-start, B start-end, C end-start, D end-end. The
                             ' closest pair becomes the joint, and on a tie the earlier test wins.
                             ' Both joint vertices are kept, so the joined line has the vertices of
                             ' both lines.
-                            ALen = fncPointLen(pOrgPointA, pNewPointA)
-                            BLen = fncPointLen(pOrgPointA, pNewPointB)
-                            CLen = fncPointLen(pOrgPointB, pNewPointA)
-                            DLen = fncPointLen(pOrgPointB, pNewPointB)
+                            ALen = fncPointLen(pFromStart, pToStart)
+                            BLen = fncPointLen(pFromStart, pToEnd)
+                            CLen = fncPointLen(pFromEnd, pToStart)
+                            DLen = fncPointLen(pFromEnd, pToEnd)
                             If ALen <= BLen And ALen <= CLen And ALen <= DLen Then
                                 ' Start-to-start: the first line is walked backwards so that its
                                 ' start meets the second line's start. Example: first 1-2-3 and
                                 ' second 4-5 give 3-2-1-4-5.
-                                For l = 1 To pNewPC1.PointCount
-                                    pNewPoint.X = pNewPC1.Point(pNewPC1.PointCount - l).X
-                                    pNewPoint.Y = pNewPC1.Point(pNewPC1.PointCount - l).Y
+                                For l = 1 To pFromPC.PointCount
+                                    pNewPoint.X = pFromPC.Point(pFromPC.PointCount - l).X
+                                    pNewPoint.Y = pFromPC.Point(pFromPC.PointCount - l).Y
                                     pNewPC.AddPoint(pNewPoint)
                                 Next l
 
-                                For l = 0 To pNewPC2.PointCount - 1
-                                    pNewPoint.X = pNewPC2.Point(l).X
-                                    pNewPoint.Y = pNewPC2.Point(l).Y
+                                For l = 0 To pToPC.PointCount - 1
+                                    pNewPoint.X = pToPC.Point(l).X
+                                    pNewPoint.Y = pToPC.Point(l).Y
                                     pNewPC.AddPoint(pNewPoint)
                                 Next l
 
@@ -132,51 +132,51 @@ Partial Module basArcCommon
                                 ' Start-to-end: the second line goes first so that its end meets
                                 ' the first line's start. Example: first 1-2-3 and second 4-5 give
                                 ' 4-5-1-2-3.
-                                For l = 0 To pNewPC2.PointCount - 1
-                                    pNewPoint.X = pNewPC2.Point(l).X
-                                    pNewPoint.Y = pNewPC2.Point(l).Y
+                                For l = 0 To pToPC.PointCount - 1
+                                    pNewPoint.X = pToPC.Point(l).X
+                                    pNewPoint.Y = pToPC.Point(l).Y
                                     pNewPC.AddPoint(pNewPoint)
                                 Next l
 
-                                For l = 0 To pNewPC1.PointCount - 1
-                                    pNewPoint.X = pNewPC1.Point(l).X
-                                    pNewPoint.Y = pNewPC1.Point(l).Y
+                                For l = 0 To pFromPC.PointCount - 1
+                                    pNewPoint.X = pFromPC.Point(l).X
+                                    pNewPoint.Y = pFromPC.Point(l).Y
                                     pNewPC.AddPoint(pNewPoint)
                                 Next l
 
                             ElseIf CLen <= ALen And CLen <= BLen And CLen <= DLen Then
                                 ' End-to-start: both lines keep their direction, first line then
                                 ' second. Example: 1-2-3-4-5.
-                                For l = 0 To pNewPC1.PointCount - 1
-                                    pNewPoint.X = pNewPC1.Point(l).X
-                                    pNewPoint.Y = pNewPC1.Point(l).Y
+                                For l = 0 To pFromPC.PointCount - 1
+                                    pNewPoint.X = pFromPC.Point(l).X
+                                    pNewPoint.Y = pFromPC.Point(l).Y
                                     pNewPC.AddPoint(pNewPoint)
                                 Next l
 
-                                For l = 0 To pNewPC2.PointCount - 1
-                                    pNewPoint.X = pNewPC2.Point(l).X
-                                    pNewPoint.Y = pNewPC2.Point(l).Y
+                                For l = 0 To pToPC.PointCount - 1
+                                    pNewPoint.X = pToPC.Point(l).X
+                                    pNewPoint.Y = pToPC.Point(l).Y
                                     pNewPC.AddPoint(pNewPoint)
                                 Next l
 
                             ElseIf DLen <= ALen And DLen <= BLen And DLen <= CLen Then
-                                For l = 0 To pNewPC1.PointCount - 1
-                                    pNewPoint.X = pNewPC1.Point(l).X
-                                    pNewPoint.Y = pNewPC1.Point(l).Y
+                                For l = 0 To pFromPC.PointCount - 1
+                                    pNewPoint.X = pFromPC.Point(l).X
+                                    pNewPoint.Y = pFromPC.Point(l).Y
                                     pNewPC.AddPoint(pNewPoint)
                                 Next l
 
                                 ' End-to-end: the second line is walked backwards so that its end
                                 ' meets the first line's end. Example: 1-2-3-5-4.
-                                For l = 1 To pNewPC2.PointCount
-                                    pNewPoint.X = pNewPC2.Point(pNewPC2.PointCount - l).X
-                                    pNewPoint.Y = pNewPC2.Point(pNewPC2.PointCount - l).Y
+                                For l = 1 To pToPC.PointCount
+                                    pNewPoint.X = pToPC.Point(pToPC.PointCount - l).X
+                                    pNewPoint.Y = pToPC.Point(pToPC.PointCount - l).Y
                                     pNewPC.AddPoint(pNewPoint)
                                 Next l
                             End If
                             NormalizePCol(pNewPC)
                             pFromFea.Shape = pNewPC
-                            fncArcAdd = fncArrowSet(pFromFea)
+                            fncArrowSet(pFromFea)
                             ' The joined shape is stored before the second line is deleted.
                             pFromFea.Store()
                             pToFea.Delete()
@@ -187,13 +187,12 @@ Partial Module basArcCommon
                             Return bFlg
                         End If
                         pNewPC = Nothing
-                        pNewPC1 = Nothing
+                        pFromPC = Nothing
                     Else
                         ' tmpPoint gets as many slots as ptPointArc. A True result from
                         ' fncPointAdd means the join failed, and the operation is aborted.
                         ReDim tmpPoint(UBound(ptPointArc))
-                        fncArcAdd = fncPointAdd(tmpPoint)
-                        If fncArcAdd = True Then
+                        If fncPointAdd(tmpPoint) = True Then
                             MsgBox("アークの結合に失敗しました。", vbCritical, "エラー")
 
                             bFlg = True
@@ -217,7 +216,7 @@ Partial Module basArcCommon
                             Next l
                             NormalizePCol(pNewPC)
                             pFromFea.Shape = pNewPC
-                            fncArcAdd = fncArrowSet(pFromFea)
+                            fncArrowSet(pFromFea)
                             pFromFea.Store()
                             pFromFea = pCursor.NextFeature
                         End If
@@ -277,7 +276,6 @@ Partial Module basArcCommon
         Dim pFSel As IFeatureSelection
         Dim pGLayer As IGeoFeatureLayer
         Dim lIndex As Long
-        Dim tmp As Boolean
 
         Try
             'COMオブジェクトの廃棄を管理するComReleaserオブジェクトを生成
@@ -325,7 +323,7 @@ Partial Module basArcCommon
                 pFeature = pCursor.NextFeature
 
                 Do Until pFeature Is Nothing
-                    tmp = fncArrowSet(pFeature)
+                    fncArrowSet(pFeature)
                     pFeature.Store()
                     pFeature = pCursor.NextFeature
                 Loop
@@ -365,9 +363,9 @@ Partial Module basArcCommon
         '対象レイヤー： この関数が呼ばれる前にチェック
         '----------------------------------------------------------------
 
-        Dim pArcLayer As IFeatureLayer
-        Dim pArcSelection As IFeatureSelection
-        Dim pArcSelSet As ISelectionSet
+        Dim pPgnLayer As IFeatureLayer
+        Dim pPgnSelection As IFeatureSelection
+        Dim pPgnSelSet As ISelectionSet
         Dim pCursor As IFeatureCursor
         Dim pFeature As IFeature
         Dim pPointCol As IPointCollection
@@ -380,12 +378,12 @@ Partial Module basArcCommon
 
             fncSketchToPolygon = False
 
-            pArcLayer = fncGetLayerObjct(sFeatureName)
-            pArcSelection = pArcLayer
-            pArcSelSet = pArcSelection.SelectionSet
+            pPgnLayer = fncGetLayerObjct(sFeatureName)
+            pPgnSelection = pPgnLayer
+            pPgnSelSet = pPgnSelection.SelectionSet
             ' With no selection there is no feature to write the sketch back to, so the change is
             ' refused.
-            If pArcSelSet.Count < 1 Then
+            If pPgnSelSet.Count < 1 Then
                 'アーク編集中に選択レイヤーでフィーチャ選択時のエラー
                 MsgBox(EditLayerName & "の選択に失敗しました。", vbExclamation, "ポリゴン編集")
                 fncSketchToPolygon = True
@@ -393,7 +391,7 @@ Partial Module basArcCommon
             End If
 
             pCursor = Nothing
-            pArcSelSet.Search(Nothing, False, pCursor)
+            pPgnSelSet.Search(Nothing, False, pCursor)
             pComReleaser.ManageLifetime(pCursor)
             pFeature = pCursor.NextFeature
             If pFeature Is Nothing Then
@@ -461,9 +459,9 @@ Partial Module basArcCommon
         Dim lParts() As Long
         Dim lPartsOut As Long
         Dim lNum As Long
-        Dim lIndex As Long
+        Dim lRecCount As Long
         Dim bErr As Boolean
-        Dim pArcArg As Object
+        Dim oArcList As Object
         Dim sFieldName() As String
         Dim sWhere As String
         Dim sResult(,) As String
@@ -502,15 +500,15 @@ Partial Module basArcCommon
             ' literal.
             sWhere = " From ZUYOU Where レイヤー名='" & Replace(sFeatureName, "'", "''") & "'"
 
-            lIndex = GetMdb2ListInfo(MASTERMDB, sFieldName, sWhere, sResult, "")
-            If lIndex > 0 Then
+            lRecCount = GetMdb2ListInfo(MASTERMDB, sFieldName, sWhere, sResult, "")
+            If lRecCount > 0 Then
                 sArcTable = sResult(0, 0)
             End If
 
             bErr = True
             ' Only a result of exactly 1 loads the arc layer. Otherwise bErr stays True, every
             ' polygon is skipped, and the run ends with the all-normal message.
-            If lIndex = 1 Then
+            If lRecCount = 1 Then
                 'レイヤーテーブル
                 bErr = fncGetAllFeature(sArcTable, False)
             End If
@@ -560,7 +558,7 @@ Partial Module basArcCommon
                                 lNum = lNum + pPC.PointCount
                             End If
                         Next j
-                        pArcArg = fncArcOrgNDegGet_Multi(lParts)
+                        oArcList = fncArcOrgNDegGet_Multi(lParts)
                     Else
                         pPC = pFeature.Shape
                         ReDim ptPointPgn(pPC.PointCount - 1)
@@ -569,9 +567,9 @@ Partial Module basArcCommon
                             ptPointPgn(j).dY = pPC.Point(j).Y
                             Debug.Print(ptPointPgn(j).dX & "," & ptPointPgn(j).dY)
                         Next j
-                        pArcArg = fncArcOrgNDegGet()
+                        oArcList = fncArcOrgNDegGet()
                     End If
-                    If pArcArg Is Nothing = False Then
+                    If oArcList Is Nothing = False Then
                         lErrCount = lErrCount + 1
                         lPartsOut = lPartsOut + 1
                     Else

@@ -280,14 +280,14 @@ Partial Module basArcCommon
     ''' Straight-line distance in map units; for example, (0,0) to (3,4) gives 5. Returns -1 on
     ''' error, a value no real distance can take.
     ''' </summary>
-    Private Function fncPointLen(ByVal piPoint1 As IPoint, ByVal pipoint2 As IPoint) As Double
+    Private Function fncPointLen(ByVal piPoint1 As IPoint, ByVal piPoint2 As IPoint) As Double
         Dim dLen As Double      '２点間の距離
         Dim dDiffX As Double    'X座標差
         Dim dDiffY As Double    'Y座標差
 
         Try
-            dDiffX = piPoint1.X - pipoint2.X
-            dDiffY = piPoint1.Y - pipoint2.Y
+            dDiffX = piPoint1.X - piPoint2.X
+            dDiffY = piPoint1.Y - piPoint2.Y
             dLen = System.Math.Sqrt((dDiffX * dDiffX) + (dDiffY * dDiffY))
 
             fncPointLen = dLen
@@ -318,12 +318,12 @@ Partial Module basArcCommon
         ' shared end point is copied from both pieces, so every join appears twice in the output.
         ' Returns False once every piece is used, and True when a pass finds no piece that
         ' continues the chain.
-        Dim bAddFlag As Boolean                     '既読フラグ（追加不要時はT）
+        Dim bStartShared As Boolean                     '既読フラグ（追加不要時はT）
         Dim bArcChgFlag As Boolean                  '既読フラグ（アークの向きを変更なしで連結が完了した時にTRUE]）
-        Dim bArcHantenFlag As Boolean           'アークの向きを変更する必要が有ればTRUEがセットされる
+        Dim bEndShared As Boolean           'アークの向きを変更する必要が有ればTRUEがセットされる
         Dim bRes As Boolean
         Dim lFindPos As Long                        '最小値/最大値のある位置
-        Dim lHeadFromPos As Long                    '開始位置
+        Dim lOutPos As Long                    '開始位置
         Dim lHeadToPos As Long                      '終了位置
         Dim lHeadCnt As Long                        'ArcFromのカウンタ
         Dim lHeadCnt2 As Long                       'ArcToのカウンタ
@@ -358,11 +358,11 @@ Partial Module basArcCommon
             '引数の設定
 
             For lHeadCnt = 0 To UBound(ptHeadArc) - 2
-                ' This search finds the start piece. For each piece, bAddFlag records that its
-                ' first point meets an end of another piece, and bArcHantenFlag that its last
+                ' This search finds the start piece. For each piece, bStartShared records that its
+                ' first point meets an end of another piece, and bEndShared that its last
                 ' point does. Every other piece is compared, earlier ones too.
-                bAddFlag = False
-                bArcHantenFlag = False
+                bStartShared = False
+                bEndShared = False
 
                 '同一のポイントを持っているか
                 For lHeadCnt2 = 0 To UBound(ptHeadArc) - 1
@@ -372,14 +372,14 @@ Partial Module basArcCommon
                     If ptPointArc(ptHeadArc(lHeadCnt).lPosition).dX = ptPointArc(ptHeadArc(lHeadCnt2).lPosition).dX And _
                        ptPointArc(ptHeadArc(lHeadCnt).lPosition).dY = ptPointArc(ptHeadArc(lHeadCnt2).lPosition).dY Then
 
-                        bAddFlag = True
+                        bStartShared = True
 
                     Else
                         'ArcFrom と Arcto が同一座標か判定
                         If ptPointArc(ptHeadArc(lHeadCnt).lPosition).dX = ptPointArc(ptHeadArc(lHeadCnt2).lPosition + ptHeadArc(lHeadCnt2).lRecCnt - 1).dX And _
                            ptPointArc(ptHeadArc(lHeadCnt).lPosition).dY = ptPointArc(ptHeadArc(lHeadCnt2).lPosition + ptHeadArc(lHeadCnt2).lRecCnt - 1).dY Then
 
-                            bAddFlag = True
+                            bStartShared = True
 
                         Else
 
@@ -387,7 +387,7 @@ Partial Module basArcCommon
                             If ptPointArc(ptHeadArc(lHeadCnt).lPosition + ptHeadArc(lHeadCnt).lRecCnt - 1).dX = ptPointArc(ptHeadArc(lHeadCnt2).lPosition).dX And _
                                ptPointArc(ptHeadArc(lHeadCnt).lPosition + ptHeadArc(lHeadCnt).lRecCnt - 1).dY = ptPointArc(ptHeadArc(lHeadCnt2).lPosition).dY Then
 
-                                bArcHantenFlag = True
+                                bEndShared = True
 
                             Else
 
@@ -395,7 +395,7 @@ Partial Module basArcCommon
                                 If ptPointArc(ptHeadArc(lHeadCnt).lPosition + ptHeadArc(lHeadCnt).lRecCnt - 1).dX = ptPointArc(ptHeadArc(lHeadCnt2).lPosition + ptHeadArc(lHeadCnt2).lRecCnt - 1).dX And _
                                    ptPointArc(ptHeadArc(lHeadCnt).lPosition + ptHeadArc(lHeadCnt).lRecCnt - 1).dY = ptPointArc(ptHeadArc(lHeadCnt2).lPosition + ptHeadArc(lHeadCnt2).lRecCnt - 1).dY Then
 
-                                    bArcHantenFlag = True
+                                    bEndShared = True
                                 End If
                             End If
                         End If
@@ -406,7 +406,7 @@ Partial Module basArcCommon
                 ' The first piece whose two ends do not both meet a later piece becomes the start.
                 ' When no piece qualifies, both flags stay as the last tested piece left them, and
                 ' the piece at index 0 is used.
-                If ((bAddFlag And bArcHantenFlag) = False) Then
+                If ((bStartShared And bEndShared) = False) Then
                     lFindPos = lHeadCnt
                     Exit For
                 End If
@@ -421,21 +421,21 @@ Partial Module basArcCommon
             End If
 
             'カウンタの初期化
-            lHeadFromPos = -1
+            lOutPos = -1
 
             ' A start piece whose first point is shared is copied backwards. Its other end then
             ' leads, and the shared point comes last, where the next piece can attach.
-            If (bAddFlag = True) Then
+            If (bStartShared = True) Then
 
                 '座標の配列入れ替え
                 For lHeadCnt = ptHeadArc(lFindPos).lRecCnt - 1 To 0 Step -1
 
-                    ' lHeadFromPos always holds the index of the last point written. It starts at
+                    ' lOutPos always holds the index of the last point written. It starts at
                     ' -1 so the first write lands at 0.
-                    lHeadFromPos = lHeadFromPos + 1
+                    lOutPos = lOutPos + 1
 
-                    tOutPnt(lHeadFromPos).dX = ptPointArc(ptHeadArc(lFindPos).lPosition + lHeadCnt).dX
-                    tOutPnt(lHeadFromPos).dY = ptPointArc(ptHeadArc(lFindPos).lPosition + lHeadCnt).dY
+                    tOutPnt(lOutPos).dX = ptPointArc(ptHeadArc(lFindPos).lPosition + lHeadCnt).dX
+                    tOutPnt(lOutPos).dY = ptPointArc(ptHeadArc(lFindPos).lPosition + lHeadCnt).dY
 
                 Next lHeadCnt
 
@@ -443,10 +443,10 @@ Partial Module basArcCommon
 
                 For lHeadCnt = 0 To (ptHeadArc(lFindPos).lRecCnt - 1)
 
-                    lHeadFromPos = lHeadFromPos + 1
+                    lOutPos = lOutPos + 1
 
-                    tOutPnt(lHeadFromPos).dX = ptPointArc(ptHeadArc(lFindPos).lPosition + lHeadCnt).dX
-                    tOutPnt(lHeadFromPos).dY = ptPointArc(ptHeadArc(lFindPos).lPosition + lHeadCnt).dY
+                    tOutPnt(lOutPos).dX = ptPointArc(ptHeadArc(lFindPos).lPosition + lHeadCnt).dX
+                    tOutPnt(lOutPos).dY = ptPointArc(ptHeadArc(lFindPos).lPosition + lHeadCnt).dY
 
                 Next lHeadCnt
 
@@ -458,7 +458,7 @@ Partial Module basArcCommon
             bArcChgFlag = False
 
             ' Each pass appends every unused piece that touches the current last point. Because
-            ' lHeadFromPos moves with each append, several pieces can join in one pass, in index
+            ' lOutPos moves with each append, several pieces can join in one pass, in index
             ' order.
             While (bArcChgFlag = False)
 
@@ -471,16 +471,16 @@ Partial Module basArcCommon
                     If (bAddPointFlag(lHeadCnt) = False) Then
 
                         'アークfrom = 配列Toの時
-                        If (tOutPnt(lHeadFromPos).dX = ptPointArc(ptHeadArc(lHeadCnt).lPosition).dX And _
-                            tOutPnt(lHeadFromPos).dY = ptPointArc(ptHeadArc(lHeadCnt).lPosition).dY) Then
+                        If (tOutPnt(lOutPos).dX = ptPointArc(ptHeadArc(lHeadCnt).lPosition).dX And _
+                            tOutPnt(lOutPos).dY = ptPointArc(ptHeadArc(lHeadCnt).lPosition).dY) Then
 
                             '座標の配列入れ替え
                             For lHeadCnt2 = 0 To (ptHeadArc(lHeadCnt).lRecCnt - 1)
 
-                                lHeadFromPos = lHeadFromPos + 1
+                                lOutPos = lOutPos + 1
 
-                                tOutPnt(lHeadFromPos).dX = ptPointArc(ptHeadArc(lHeadCnt).lPosition + lHeadCnt2).dX
-                                tOutPnt(lHeadFromPos).dY = ptPointArc(ptHeadArc(lHeadCnt).lPosition + lHeadCnt2).dY
+                                tOutPnt(lOutPos).dX = ptPointArc(ptHeadArc(lHeadCnt).lPosition + lHeadCnt2).dX
+                                tOutPnt(lOutPos).dY = ptPointArc(ptHeadArc(lHeadCnt).lPosition + lHeadCnt2).dY
 
                             Next lHeadCnt2
 
@@ -490,18 +490,18 @@ Partial Module basArcCommon
                         Else
 
                             'アークTo = 配列Toの時
-                            If (tOutPnt(lHeadFromPos).dX = ptPointArc(ptHeadArc(lHeadCnt).lPosition + ptHeadArc(lHeadCnt).lRecCnt - 1).dX And _
-                                tOutPnt(lHeadFromPos).dY = ptPointArc(ptHeadArc(lHeadCnt).lPosition + ptHeadArc(lHeadCnt).lRecCnt - 1).dY) Then
+                            If (tOutPnt(lOutPos).dX = ptPointArc(ptHeadArc(lHeadCnt).lPosition + ptHeadArc(lHeadCnt).lRecCnt - 1).dX And _
+                                tOutPnt(lOutPos).dY = ptPointArc(ptHeadArc(lHeadCnt).lPosition + ptHeadArc(lHeadCnt).lRecCnt - 1).dY) Then
 
                                 '座標の配列入れ替え
                                 For lHeadCnt2 = (ptHeadArc(lHeadCnt).lRecCnt - 1) To 0 Step -1
 
                                     ' A piece that meets the chain with its last point is appended
                                     ' backwards.
-                                    lHeadFromPos = lHeadFromPos + 1
+                                    lOutPos = lOutPos + 1
 
-                                    tOutPnt(lHeadFromPos).dX = ptPointArc(ptHeadArc(lHeadCnt).lPosition + lHeadCnt2).dX
-                                    tOutPnt(lHeadFromPos).dY = ptPointArc(ptHeadArc(lHeadCnt).lPosition + lHeadCnt2).dY
+                                    tOutPnt(lOutPos).dX = ptPointArc(ptHeadArc(lHeadCnt).lPosition + lHeadCnt2).dX
+                                    tOutPnt(lOutPos).dY = ptPointArc(ptHeadArc(lHeadCnt).lPosition + lHeadCnt2).dY
 
                                 Next lHeadCnt2
 

@@ -35,7 +35,7 @@ Partial Module basArcCommon
         Dim lfromDmp As Long
         Dim lfromHit As Long
         Dim lpfrom2 As Long
-        Dim lKeykHit As Long
+        Dim lKeyHit As Long
         Dim lfirst As Long
         Dim lSoutoLp As Long
         Dim lOutIdx As Long
@@ -45,11 +45,11 @@ Partial Module basArcCommon
         Dim bArcfrom As Boolean
         Dim bMultiV As Boolean
         Dim bArcTo As Boolean
-        Dim bEndLoop As Boolean
-        Dim bMatchAarc As Boolean
-        Dim bOttono As Boolean
+        Dim bMatching As Boolean
+        Dim bMatchArc As Boolean
+        Dim bRevDirSetNG As Boolean
         Dim lMulti() As Integer
-        Dim bArcMatch() As Boolean
+        Dim bArcLoop() As Boolean
         Dim clsArcMatch As clsArcMatch
         Dim clsArcMSo As clsArcMatchS
         Dim clsArcMSB As clsArcMatchS
@@ -78,7 +78,7 @@ Partial Module basArcCommon
             'マッチングカウント
             lMatchCnt = 0
 
-            ReDim bArcMatch(UBound(ptHeadArc))
+            ReDim bArcLoop(UBound(ptHeadArc))
 
             ' Stops before UBound, so the last element of ptHeadArc is never visited here or
             ' in either matching phase.
@@ -92,7 +92,7 @@ Partial Module basArcCommon
                 'アークの始点と終点が同一の場合
                 If ((ptPointArc(ptHeadArc(i).lPosition).dX = ptPointArc(ptHeadArc(i).lPosition + ptHeadArc(i).lRecCnt - 1).dX) And (ptPointArc(ptHeadArc(i).lPosition).dY = ptPointArc(ptHeadArc(i).lPosition + ptHeadArc(i).lRecCnt - 1).dY)) Then
 
-                    bArcMatch(i) = True
+                    bArcLoop(i) = True
 
                 End If
 
@@ -117,7 +117,7 @@ Partial Module basArcCommon
 
                 lfrom = lpfrom
 
-                bMatchAarc = False
+                bMatchArc = False
 
                 For i = 0 To UBound(ptHeadArc) - 1
 
@@ -134,11 +134,11 @@ Partial Module basArcCommon
 
                     bDirSetNG = True
 
-                    bEndLoop = False
+                    bMatching = False
 
                     ' For a closed arc the last vertex repeats the first, so it is skipped to
                     ' avoid matching the same ring point twice.
-                    If (bArcMatch(i) = True) Then
+                    If (bArcLoop(i) = True) Then
 
                         lpfrom2 = 1
 
@@ -160,7 +160,7 @@ Partial Module basArcCommon
                             If (fncDegPtEqChk(ptPointArc(j + ptHeadArc(i).lPosition).dX, ptPointPgn(lfrom).dX, ptPointArc(j + ptHeadArc(i).lPosition).dY, ptPointPgn(lfrom).dY) = True) Then
 
                                 'マッチングが続いている場合
-                                If (bEndLoop = True) Then
+                                If (bMatching = True) Then
 
                                     ' bDirSetNG is cleared only by a second consecutive match,
                                     ' so an arc that touches the ring at just one point is
@@ -170,7 +170,7 @@ Partial Module basArcCommon
                                 Else
 
                                     'マッチングフラグオン
-                                    bEndLoop = True
+                                    bMatching = True
 
                                     'マッチング開始点の設定
                                     lfromHit = lfrom
@@ -182,7 +182,7 @@ Partial Module basArcCommon
                                 lTo = lfrom
 
                                 'アークが１点の場合
-                                If (bArcMatch(i) = True) Then
+                                If (bArcLoop(i) = True) Then
 
                                     'ポリゴン指定レコードのポイント数が０の場合
                                     If (lMulti(lfrom) = 0) Then
@@ -268,10 +268,10 @@ Partial Module basArcCommon
 
                             '２点が同一ポイントでない場合
                             'マッチングが行われている場合
-                            If (bEndLoop = True) Then
+                            If (bMatching = True) Then
 
                                 'マッチングフラグをオフにする
-                                bEndLoop = False
+                                bMatching = False
                                 bDirSetNG = True
 
                                 'ループを抜ける
@@ -296,7 +296,7 @@ Partial Module basArcCommon
 
                         ' Stops the arc when a vertex has no match anywhere in the ring or the
                         ' chain has broken. In either case bDirSetNG is still True.
-                        If ((bEndLoop = False) And (bDirSetNG = True)) Then
+                        If ((bMatching = False) And (bDirSetNG = True)) Then
 
                             Exit For
 
@@ -340,10 +340,10 @@ Partial Module basArcCommon
                         'アーク先頭頂点を設定
                         lfrom = lfromDmp
 
-                        ' bOttono plays the role of bDirSetNG for the reverse pass.
-                        bOttono = True
+                        ' bRevDirSetNG plays the role of bDirSetNG for the reverse pass.
+                        bRevDirSetNG = True
 
-                        bEndLoop = False
+                        bMatching = False
 
                         '逆方向に頂点数分ループ
                         For j = ptHeadArc(i).lRecCnt - 1 - lpfrom2 To 0 Step -1
@@ -354,14 +354,14 @@ Partial Module basArcCommon
                                 If (fncDegPtEqChk(ptPointArc(j + ptHeadArc(i).lPosition).dX, ptPointPgn(lfrom).dX, ptPointArc(j + ptHeadArc(i).lPosition).dY, ptPointPgn(lfrom).dY) = True) Then
 
                                     'マッチングが続いている場合
-                                    If (bEndLoop = True) Then
+                                    If (bMatching = True) Then
 
-                                        bOttono = False
+                                        bRevDirSetNG = False
 
                                     Else
 
                                         'マッチングフラグオン
-                                        bEndLoop = True
+                                        bMatching = True
 
                                         'マッチング開始点の設定
                                         lfromHit = lfrom
@@ -372,7 +372,7 @@ Partial Module basArcCommon
                                     lTo = lfrom
 
                                     'アークが１点の場合
-                                    If (bArcMatch(i) = True) Then
+                                    If (bArcLoop(i) = True) Then
 
                                         'ポリゴン指定レコードのポイント数が０の場合
                                         If (lMulti(lfrom) = 0) Then
@@ -454,11 +454,11 @@ Partial Module basArcCommon
 
                                 '２点が同一ポイントでない場合
                                 'マッチングが行われている場合
-                                If (bEndLoop = True) Then
+                                If (bMatching = True) Then
 
                                     'マッチングフラグをオフにする
-                                    bEndLoop = False
-                                    bOttono = True
+                                    bMatching = False
+                                    bRevDirSetNG = True
 
                                     'ループを抜ける
                                     Exit For
@@ -479,7 +479,7 @@ Partial Module basArcCommon
 
                             Next
 
-                            If ((bEndLoop = False) And (bOttono = True)) Then
+                            If ((bMatching = False) And (bRevDirSetNG = True)) Then
 
                                 Exit For
 
@@ -488,7 +488,7 @@ Partial Module basArcCommon
                         Next
 
                         '逆方向でもマッチングが完結しない場合
-                        If (bOttono = True) Then
+                        If (bRevDirSetNG = True) Then
 
                             'マークを元に戻す
                             For j = lpfrom To lpto
@@ -528,7 +528,7 @@ Partial Module basArcCommon
                                 clsArcMatch.kNo = "-" & ptHeadArc(i).sOrgNum
 
                                 'マッチング開始点
-                                If (bArcMatch(i) = True) Then
+                                If (bArcLoop(i) = True) Then
 
                                     ' For an arc whose first and last vertices are equal,
                                     ' start and end are the same ring point.
@@ -550,7 +550,7 @@ Partial Module basArcCommon
                                 clsArcMatch.kNo = ptHeadArc(i).sOrgNum
 
                                 'マッチング開始点
-                                If (bArcMatch(i) = True) Then
+                                If (bArcLoop(i) = True) Then
 
                                     clsArcMatch.lSt = lTo
 
@@ -572,7 +572,7 @@ Partial Module basArcCommon
                             lMatchCnt = lMatchCnt + 1
 
                             'マッチングあり
-                            bMatchAarc = True
+                            bMatchArc = True
 
                             ' Commits the marks: 2, 4 and 5 become 6 (finished), and 1 becomes
                             ' 3 (an endpoint used once). Only 6 counts as complete in the
@@ -611,7 +611,7 @@ Partial Module basArcCommon
                             clsArcMatch.lSt = lfromHit
 
                             '終点をセット
-                            If (bArcMatch(i) = True) Then
+                            If (bArcLoop(i) = True) Then
 
                                 clsArcMatch.lEd = lfromHit
 
@@ -631,7 +631,7 @@ Partial Module basArcCommon
                             clsArcMatch.lSt = lfromHit
 
                             '終点をセット
-                            If (bArcMatch(i) = True) Then
+                            If (bArcLoop(i) = True) Then
 
                                 clsArcMatch.lEd = lfromHit
 
@@ -652,7 +652,7 @@ Partial Module basArcCommon
                         lMatchCnt = lMatchCnt + 1
 
                         'マッチングあり
-                        bMatchAarc = True
+                        bMatchArc = True
 
                         For j = lpfrom To lpto
 
@@ -704,7 +704,7 @@ skipExCheckLoopF:
                 Next
 
                 'マッチングがない場合
-                If (bMatchAarc = False) Then
+                If (bMatchArc = False) Then
 
                     fncArcOrgNDegGet_Multi = Nothing
                     ' Leaves through DoExit, so the result stays Nothing.
@@ -759,7 +759,7 @@ skipExCheckLoopF:
             'アーク始終点がポリゴン上にない場合
             bDirSetNG = True
 
-            lKeykHit = 0
+            lKeyHit = 0
 
             ' Second phase: unassigned arcs with lID equal to 6 are bridges. Their first and
             ' last vertices must each lie on a ring point.
@@ -854,7 +854,7 @@ skipExCheckLoopF:
                         'マッチング済みにセット
                         ptHeadArc(lArcLp).errFlag = False
 
-                        lKeykHit = lKeykHit + 1
+                        lKeyHit = lKeyHit + 1
 
                         '出力レコードが有る場合
                         lMatchCnt = lMatchCnt + 1
@@ -873,7 +873,7 @@ skipExCheckLoopF:
                     End If
 
                     'すべてのアークがマッチングした場合
-                    If (lKeykHit = UBound(lOrikaesi) - 1) Then
+                    If (lKeyHit = UBound(lOrikaesi) - 1) Then
 
                         bDirSetNG = False
 

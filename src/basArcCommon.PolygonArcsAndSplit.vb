@@ -24,7 +24,7 @@ Partial Module basArcCommon
     'ポリゴンデータとアークデータを比較し、ポリゴンファイルのアーク指定レコードを取得（緯度経度用）
     Private Function fncArcOrgNDegGet() As Object
 
-        On Error GoTo Err_Renamed
+        On Error GoTo ErrHandler
 
         Dim NextRec As Long
         Dim ArrowFlag As Boolean
@@ -37,9 +37,9 @@ Partial Module basArcCommon
         Dim ArcLoopChk() As Boolean
         Dim EqStartRec As Long
 
-        Dim strOrgNum() As String
-        Dim strOrgNum2() As String
-        Dim strOrgNumTemp() As String
+        Dim strSortedKeys() As String
+        Dim strArcOrgN() As String
+        Dim strStartKeyTemp() As String
 
         If True Then
             '変数初期化
@@ -60,9 +60,9 @@ Partial Module basArcCommon
 
             ' Holds the outline index where each accepted arc starts, in acceptance order; "-999"
             ' marks unused slots.
-            ReDim strOrgNumTemp(UBound(ptPointPgn))
+            ReDim strStartKeyTemp(UBound(ptPointPgn))
             For i = 0 To UBound(ptPointPgn)
-                strOrgNumTemp(i) = "-999"
+                strStartKeyTemp(i) = "-999"
             Next i
 
             '始端と終端が等しいかをチェック
@@ -254,7 +254,7 @@ NextN1:
                         ' The key is the outline index where the run began, so sorting the keys
                         ' gives outline order. Two arcs that start at the same index raise a
                         ' duplicate-key error, and the handler turns it into Nothing.
-                        strOrgNumTemp(RecCnt) = CStr(EqStartRec)
+                        strStartKeyTemp(RecCnt) = CStr(EqStartRec)
                         ptHeadArc(i).errFlag = False
                         RecCnt = RecCnt + 1
                         ArrowFlag = True
@@ -271,7 +271,7 @@ NextN1:
                 Else
                     'アークIDをコレクションに追加
                     oColArrayReachOrg.Add(ptHeadArc(i).sOrgNum, CStr(EqStartRec), Nothing, Nothing)
-                    strOrgNumTemp(RecCnt) = CStr(EqStartRec)
+                    strStartKeyTemp(RecCnt) = CStr(EqStartRec)
                     ptHeadArc(i).errFlag = False
                     RecCnt = RecCnt + 1
                     ArrowFlag = True
@@ -312,22 +312,22 @@ ArcNextCtrl:
                     ' Example: outline P0..P3 with a closing P4=P0. Arc A is P0,P1,P2 and matches
                     ' forward at index 0. Arc B is P0,P3,P2 and matches only in reverse, at index
                     ' 2. Keys "0" and "2" give {"A", "-B"}.
-                    ReDim strOrgNum(oColArrayReachOrg.Count - 1)
+                    ReDim strSortedKeys(oColArrayReachOrg.Count - 1)
                     l = 0
                     For i = 0 To UBound(ptPointPgn)
-                        If strOrgNumTemp(i) <> "-999" Then
-                            strOrgNum(l) = strOrgNumTemp(i)
+                        If strStartKeyTemp(i) <> "-999" Then
+                            strSortedKeys(l) = strStartKeyTemp(i)
                             l = l + 1
                         End If
                     Next i
                     'ソート（小さい順に並び替え）
-                    SortStrKeys(strOrgNum, 0, UBound(strOrgNum))
-                    ReDim strOrgNum2(oColArrayReachOrg.Count - 1)
-                    For i = 0 To UBound(strOrgNum)
-                        strOrgNum2(i) = oColArrayReachOrg(strOrgNum(i))
+                    SortStrKeys(strSortedKeys, 0, UBound(strSortedKeys))
+                    ReDim strArcOrgN(oColArrayReachOrg.Count - 1)
+                    For i = 0 To UBound(strSortedKeys)
+                        strArcOrgN(i) = oColArrayReachOrg(strSortedKeys(i))
                     Next i
 
-                    fncArcOrgNDegGet = strOrgNum2
+                    fncArcOrgNDegGet = strArcOrgN
                 End If
             End If
             oColArrayReachOrg = Nothing
@@ -335,7 +335,7 @@ ArcNextCtrl:
 
         Exit Function
 
-Err_Renamed:
+ErrHandler:
         If gLogDMChk = True Then Call subMyLogWrite("fncArcOrgNDegGet(ポリゴンデータとアークデータを比較し、ポリゴンファイルのアーク指定レコードを取得（緯度経度用）) Error: " & Err.Description, "システムエラー.txt", True)
         ' Any error, including a duplicate key, yields Nothing, the same result as no match.
         fncArcOrgNDegGet = Nothing
@@ -350,9 +350,9 @@ Err_Renamed:
         ' Returns True when the layer is missing, when the selection is not exactly one feature,
         ' or when an exception occurs; otherwise it returns False.
         Dim bRetBln As Boolean
-        Dim pArcCmdItem1 As ICommandItem
-        Dim pDoc1 As IDocument
-        Dim pID1 As UID = New UID
+        Dim pSplitCmdItem As ICommandItem
+        Dim pDoc As IDocument
+        Dim pUID As UID = New UID
         Dim pFeature As IFeature
         Dim pCursor As IFeatureCursor
         Dim pFtrSelect As IFeatureSelection
@@ -409,20 +409,20 @@ Err_Renamed:
                     pFeature = pCursor.NextFeature
                 Loop
 
-                pDoc1 = My.ArcMap.Document
+                pDoc = My.ArcMap.Document
 
-                pID1.Value = "{5609B740-112F-11D2-84A9-0000F875B9C6}"
+                pUID.Value = "{5609B740-112F-11D2-84A9-0000F875B9C6}"
 
-                pArcCmdItem1 = pDoc1.CommandBars.Find(pID1, False, False)
+                pSplitCmdItem = pDoc.CommandBars.Find(pUID, False, False)
 
                 ' If the command is not found, the function returns True without splitting,
                 ' although Arrow_Id has already been cleared.
-                If pArcCmdItem1 Is Nothing Then
+                If pSplitCmdItem Is Nothing Then
                     bRetBln = True
                     GoTo VariableEnd
                 End If
 
-                pArcCmdItem1.Execute()
+                pSplitCmdItem.Execute()
 
                 ' Redraws only the geography phase so that the split is shown.
                 pMxDoc.ActiveView.PartialRefresh(esriViewDrawPhase.esriViewGeography, Nothing, Nothing)
