@@ -25,7 +25,7 @@ Partial Module basArcCommon
     Private Function fncArcRev(ByVal psFeatureName As String) As Boolean
         Try
             Using pCom As New ComReleaser
-                Dim pBasFlg As Boolean
+                Dim bArrowErr As Boolean
                 Dim pPolyline As IPointCollection
                 Dim lpCnt As Long
 
@@ -56,12 +56,12 @@ Partial Module basArcCommon
                 End If
                 pEd.StartOperation()                            'エディット開始
                 Try
-                    Dim pFCusr As IFeatureCursor = Nothing
-                    pSelSet.Search(Nothing, False, pFCusr)
+                    Dim pFCursor As IFeatureCursor = Nothing
+                    pSelSet.Search(Nothing, False, pFCursor)
                     ' ComReleaser releases the cursor when the Using block ends.
-                    pCom.ManageLifetime(pFCusr)
+                    pCom.ManageLifetime(pFCursor)
 
-                    Dim pIF As IFeature = pFCusr.NextFeature
+                    Dim pIF As IFeature = pFCursor.NextFeature
                     Dim pObjPnt As IPoint = New ESRI.ArcGIS.Geometry.Point
                     While Not pIF Is Nothing
                         If pIF.Shape.GeometryType = esriGeometryType.esriGeometryPolyline Then
@@ -96,13 +96,13 @@ Partial Module basArcCommon
                             pIF.Shape = pLine
                             ' The arrow is set on the feature after the reversed shape is assigned
                             ' and before Store, so both changes go into one store.
-                            pBasFlg = fncArrowSet(pIF)          '矢印方向を設定
+                            bArrowErr = fncArrowSet(pIF)          '矢印方向を設定
 
                             pIF.Store()
                             pPolyline = Nothing
                             pLine = Nothing
                         End If
-                        pIF = pFCusr.NextFeature
+                        pIF = pFCursor.NextFeature
                     End While
 
                     pEd.StopOperation("アークの反転")           'エディット終了
@@ -204,8 +204,8 @@ fncAtrChk_ERROR:
             Using pCom As New ComReleaser
                 Dim lRec As Long
                 Dim lCnt As Long
-                Dim lcnt2 As Long
-                Dim pFCusr As IFeatureCursor
+                Dim lCnt2 As Long
+                Dim pFCursor As IFeatureCursor
                 Dim pIF As IFeature
                 Dim pPnt As IPointCollection
                 Dim pFSel As IFeatureSelection
@@ -223,11 +223,11 @@ fncAtrChk_ERROR:
                     Exit Function
                 End If
 
-                pFCusr = Nothing
-                pSelSet.Search(Nothing, False, pFCusr)          '選択セット上のフィーチャカーソルを処理
-                pCom.ManageLifetime(pFCusr)
+                pFCursor = Nothing
+                pSelSet.Search(Nothing, False, pFCursor)        '選択セット上のフィーチャカーソルを処理
+                pCom.ManageLifetime(pFCursor)
 
-                pIF = pFCusr.NextFeature()                      '最初のフィーチャが得られる
+                pIF = pFCursor.NextFeature()                    '最初のフィーチャが得られる
                 ' Flag 0 fills the before-edit tables and flag 1 the after-edit tables. Any other
                 ' value returns True with neither table touched.
                 If pSFlg = 0 Then
@@ -249,7 +249,7 @@ fncAtrChk_ERROR:
                         ' between polygons. For a 5-point polygon the next one starts at index 6.
                         lRec = lRec + pPnt.PointCount + 1
                     End If
-                    pIF = pFCusr.NextFeature()
+                    pIF = pFCursor.NextFeature()
                 Loop
                 If pSFlg = 0 Then
                     ' Sized lRec + 1, so the array has two more entries than the points counted,
@@ -261,9 +261,9 @@ fncAtrChk_ERROR:
 
                 ' This is a second pass over the same selection. The first pass only counted,
                 ' because the point array has to be sized before any coordinates are written.
-                pSelSet.Search(Nothing, False, pFCusr)          '選択セット上のフィーチャカーソルを処理
-                pCom.ManageLifetime(pFCusr)
-                pIF = pFCusr.NextFeature()                      '最初のフィーチャが得られる
+                pSelSet.Search(Nothing, False, pFCursor)        '選択セット上のフィーチャカーソルを処理
+                pCom.ManageLifetime(pFCursor)
+                pIF = pFCursor.NextFeature()                    '最初のフィーチャが得られる
                 lCnt = 0
                 lRec = 0
                 Do Until pIF Is Nothing
@@ -284,18 +284,18 @@ fncAtrChk_ERROR:
                         End If
                         lRec = lRec + pPnt.PointCount + 1
                         If pSFlg = 0 Then
-                            For lcnt2 = 0 To pPnt.PointCount - 1
-                                ptPointPgnOrg(ptHeadPgnOrg(lCnt).lPosition + lcnt2).dX = pPnt.Point(lcnt2).X       'フィーチャの座標を取得
-                                ptPointPgnOrg(ptHeadPgnOrg(lCnt).lPosition + lcnt2).dY = pPnt.Point(lcnt2).Y
-                            Next lcnt2
+                            For lCnt2 = 0 To pPnt.PointCount - 1
+                                ptPointPgnOrg(ptHeadPgnOrg(lCnt).lPosition + lCnt2).dX = pPnt.Point(lCnt2).X       'フィーチャの座標を取得
+                                ptPointPgnOrg(ptHeadPgnOrg(lCnt).lPosition + lCnt2).dY = pPnt.Point(lCnt2).Y
+                            Next lCnt2
                         ElseIf pSFlg = 1 Then
-                            For lcnt2 = 0 To pPnt.PointCount - 1
-                                ptPointPgn(ptHeadPgn(lCnt).lPosition + lcnt2).dX = pPnt.Point(lcnt2).X              'フィーチャの座標を取得
-                                ptPointPgn(ptHeadPgn(lCnt).lPosition + lcnt2).dY = pPnt.Point(lcnt2).Y
-                            Next lcnt2
+                            For lCnt2 = 0 To pPnt.PointCount - 1
+                                ptPointPgn(ptHeadPgn(lCnt).lPosition + lCnt2).dX = pPnt.Point(lCnt2).X              'フィーチャの座標を取得
+                                ptPointPgn(ptHeadPgn(lCnt).lPosition + lCnt2).dY = pPnt.Point(lCnt2).Y
+                            Next lCnt2
                         End If
                     End If
-                    pIF = pFCusr.NextFeature()
+                    pIF = pFCursor.NextFeature()
                     lCnt = lCnt + 1
                 Loop
             End Using
@@ -327,7 +327,7 @@ fncGetSelPrg_ERROR:
         Dim pRing As IPointCollection
         Dim lRing As Long
         Dim pFSel As IFeatureSelection
-        Dim pFCusr As IFeatureCursor
+        Dim pFCursor As IFeatureCursor
         Dim pIF As IFeature
         Dim pSelSet As ISelectionSet
         Dim pDoc As IMxDocument
@@ -442,10 +442,10 @@ fncGetSelPrg_ERROR:
                                 End If
                                 pFSel.Clear()
                                 pFSel.SelectionChanged()
-                                pFCusr = Nothing
-                                pSelSet.Search(Nothing, False, pFCusr)      '選択セット上のフィーチャカーソルを処理
-                                pCom.ManageLifetime(pFCusr)
-                                pIF = pFCusr.NextFeature()                  '最初のフィーチャが得られる
+                                pFCursor = Nothing
+                                pSelSet.Search(Nothing, False, pFCursor)    '選択セット上のフィーチャカーソルを処理
+                                pCom.ManageLifetime(pFCursor)
+                                pIF = pFCursor.NextFeature()                '最初のフィーチャが得られる
                                 pPntWK0 = New ESRI.ArcGIS.Geometry.Point
                                 Do Until pIF Is Nothing
                                     If pIF.Shape.GeometryType = esriGeometryType.esriGeometryPolygon Then
@@ -471,7 +471,7 @@ fncGetSelPrg_ERROR:
 
                                         pIF.Store()
                                     End If
-                                    pIF = pFCusr.NextFeature()
+                                    pIF = pFCursor.NextFeature()
                                 Loop
                             End If
                         End If

@@ -331,7 +331,7 @@ Partial Module basArcCommon
 			' 与えられた地物のフィルター設定
 			pSpaFilter.Geometry = pPoly
 			' 関係: 空間属性（内部、交差）
-			pSpaFilter.SpatialRel = ESRISpatialRelEnum.esriSpatialRelRelation
+			pSpaFilter.SpatialRel = esriSpatialRelEnum.esriSpatialRelRelation
 			' 論理積
 			pSpaFilter.SpatialRelDescription = "TFFFTFFF*"
 
@@ -388,7 +388,7 @@ Partial Module basArcCommon
 				With pSpatialFilter		'ポリゴンのジオメトリーを渡す
 					.Geometry = pPoly
 					.GeometryField = pLayer.FeatureClass.ShapeFieldName		' Generic
-					.SpatialRel = ESRISpatialRelEnum.esriSpatialRelRelation
+					.SpatialRel = esriSpatialRelEnum.esriSpatialRelRelation
 					' 論理積
 					.SpatialRelDescription = "T********"
 					' ポリゴン要素なし

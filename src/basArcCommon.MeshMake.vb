@@ -26,8 +26,8 @@ Partial Module basArcCommon
     ''' </summary>
     Public Function Mesh2_Make() As Boolean
 #Region "2次メッシュ作成"
-        Dim iGet1 As Long
-        Dim i_x As Long
+        Dim iCode As Long
+        Dim lMeshIdFld As Long
         Dim pFeaLay As IFeatureLayer
         Dim pFeaClass As IFeatureClass
         Dim pFea As IFeature
@@ -37,7 +37,7 @@ Partial Module basArcCommon
         Dim dMinY As Double
         Dim pMxDoc As IMxDocument
         Dim mcsForm As New frmMeshmake
-        Dim chk() As String = Nothing
+        Dim sMeshCds() As String = Nothing
         Dim east As Double
         Dim nor As Double
         Try
@@ -47,15 +47,15 @@ Partial Module basArcCommon
                 Return True
             End If
             pFeaClass = pFeaLay.FeatureClass
-            i_x = pFeaClass.Fields.FindField("Mesh2_ID")
+            lMeshIdFld = pFeaClass.Fields.FindField("Mesh2_ID")
             ' MeshMakeNumber is read after the dialog closes; an empty value means nothing is
             ' built.
             mcsForm.ShowDialog()
             If MeshMakeNumber = "" Then
                 Exit Function
             End If
-            ' fncChkMeshCmStr fills chk from the entered text; one feature is built per element.
-            Call fncChkMeshCmStr(MeshMakeNumber, chk)
+            ' fncChkMeshCmStr fills sMeshCds from the entered text; one feature is built per element.
+            Call fncChkMeshCmStr(MeshMakeNumber, sMeshCds)
             Dim pEditor As ESRI.ArcGIS.Editor.IEditor
             Dim pEditorUID As ESRI.ArcGIS.esriSystem.IUID
             pEditorUID = New ESRI.ArcGIS.esriSystem.UID
@@ -71,14 +71,14 @@ Partial Module basArcCommon
             Try
 
 #Region "２分の１地域メッシュの作成"
-                For iGet1 = 0 To UBound(chk)
+                For iCode = 0 To UBound(sMeshCds)
                     ' Each code splits into two latitude digits, two longitude digits, one row
                     ' digit and one column digit. A non-numeric part makes the conversion throw,
                     ' and the outer Catch turns that into a True return.
-                    dMinY = Left(chk(iGet1), 2)
-                    dMinX = Mid(chk(iGet1), 3, 2)
-                    nor = Mid(chk(iGet1), 5, 1)
-                    east = Right(chk(iGet1), 1)
+                    dMinY = Left(sMeshCds(iCode), 2)
+                    dMinX = Mid(sMeshCds(iCode), 3, 2)
+                    nor = Mid(sMeshCds(iCode), 5, 1)
+                    east = Right(sMeshCds(iCode), 1)
 
                     ' The five points run top-left, top-right, bottom-right, bottom-left and back
                     ' to top-left, closing the ring clockwise.
@@ -107,7 +107,7 @@ Partial Module basArcCommon
                     pFea.Shape = pNewPointColl
                     ' FindField gives -1 when the field is missing; the shape is still stored,
                     ' just without an ID.
-                    If i_x >= 0 Then pFea.Value(i_x) = chk(iGet1)
+                    If lMeshIdFld >= 0 Then pFea.Value(lMeshIdFld) = sMeshCds(iCode)
                     Call subSetFeatureID(pFea, 0)
                     pFea.Store()
                 Next
@@ -164,9 +164,9 @@ Partial Module basArcCommon
         Dim eY As Double
         Dim iCnt As Long
         Dim iCnt2 As Long
-        Dim lMesh3_index As Long
-        Dim lMesh2_ID As Long
-        Dim lMesh3_ID As Long
+        Dim lMesh3IdFld As Long
+        Dim lMesh2IdFld As Long
+        Dim lMesh3ParentFld As Long
         Dim pFeaClass_2 As IFeatureClass
         Dim pFeaClass_3 As IFeatureClass
         Dim pFea_2 As IFeature
@@ -174,7 +174,7 @@ Partial Module basArcCommon
         Dim pPnt As IPoint
         Dim pNewPointColl As IPointCollection
         Dim sMesh2_ID As String
-        Dim sMesh3_ID As Long
+        Dim lMesh3Cd As Long
         Dim nor As Double
         Dim east As Double
         Dim dMX As Double
@@ -203,12 +203,12 @@ Partial Module basArcCommon
                     Return True
                 End If
                 pFeaClass_2 = pFeaLay_2.FeatureClass
-                lMesh2_ID = pFeaClass_2.Fields.FindField("Mesh2_ID")
+                lMesh2IdFld = pFeaClass_2.Fields.FindField("Mesh2_ID")
                 pFeaClass_3 = pFeaLay_3.FeatureClass
-                ' lMesh3_ID indexes the Mesh2_ID field in MESH3, so every cell keeps its parent's
-                ' code; the cell's own code goes in lMesh3_index.
-                lMesh3_ID = pFeaClass_3.Fields.FindField("Mesh2_ID")
-                lMesh3_index = pFeaClass_3.Fields.FindField("Mesh3_ID")
+                ' lMesh3ParentFld indexes the Mesh2_ID field in MESH3, so every cell keeps its parent's
+                ' code; the cell's own code goes in lMesh3IdFld.
+                lMesh3ParentFld = pFeaClass_3.Fields.FindField("Mesh2_ID")
+                lMesh3IdFld = pFeaClass_3.Fields.FindField("Mesh3_ID")
 
                 '画面上で２次メッシュを選択して、チェックを入れてください。
                 pFeaSel = CType(pFeaLay_2, ESRI.ArcGIS.Carto.IFeatureSelection)
@@ -242,7 +242,7 @@ Partial Module basArcCommon
                     pPnt = New Point
 
                     Do Until pFea_2 Is Nothing
-                        sMesh2_ID = pFea_2.Value(lMesh2_ID)
+                        sMesh2_ID = pFea_2.Value(lMesh2IdFld)
 
 #Region "２次メッシュIDの分解"
                         nor = Left(sMesh2_ID, 2)
@@ -285,9 +285,9 @@ Partial Module basArcCommon
                                 pFea_3.Shape = pNewPointColl
                                 ' Row and then column are appended to the parent code: parent
                                 ' "533945", row 3, column 7 gives 53394537, held as a Long.
-                                sMesh3_ID = sMesh2_ID & iCnt & iCnt2
-                                If lMesh3_ID >= 0 Then pFea_3.Value(lMesh3_ID) = sMesh2_ID
-                                If lMesh3_index >= 0 Then pFea_3.Value(lMesh3_index) = sMesh3_ID
+                                lMesh3Cd = sMesh2_ID & iCnt & iCnt2
+                                If lMesh3ParentFld >= 0 Then pFea_3.Value(lMesh3ParentFld) = sMesh2_ID
+                                If lMesh3IdFld >= 0 Then pFea_3.Value(lMesh3IdFld) = lMesh3Cd
                                 Call subSetFeatureID(pFea_3, 0)
                                 pFea_3.Store()
                                 pFea_3 = Nothing
@@ -381,7 +381,7 @@ Partial Module basArcCommon
         Dim pFeaLay As IFeatureLayer
         Dim pFeaClass As IFeatureClass
         Dim pFea As IFeature
-        Dim PP As IPoint
+        Dim pPnt As IPoint
         Dim pNewPointColl As IPointCollection
         Dim pMxDoc As IMxDocument
         Dim pMinPnt As IPoint
@@ -420,11 +420,11 @@ Partial Module basArcCommon
                 ' This collection serves only to find the corner points; each cell gets a new one
                 ' below.
                 pNewPointColl = New Polygon
-                PP = New Point
+                pPnt = New Point
                 For iCnt = 0 To ptHeadPgn(0).lRecCnt - 1
-                    PP.X = ptPointPgn(iCnt).dX
-                    PP.Y = ptPointPgn(iCnt).dY
-                    pNewPointColl.AddPoint(PP)
+                    pPnt.X = ptPointPgn(iCnt).dX
+                    pPnt.Y = ptPointPgn(iCnt).dY
+                    pNewPointColl.AddPoint(pPnt)
                 Next
                 pMinPnt = fncMinPoint(pNewPointColl)
                 pMaxPnt = fncMaxPoint(pNewPointColl)
@@ -441,21 +441,21 @@ Partial Module basArcCommon
                     For iCnt2 = 0 To pSplitX - 1
                         pFea = pFeaClass.CreateFeature
                         pNewPointColl = New Polygon
-                        PP.X = pMinPnt.X + dHaba * iCnt2
-                        PP.Y = pMinPnt.Y + dTakasa * iCnt + dTakasa
-                        pNewPointColl.AddPoint(PP)
-                        PP.X = pMinPnt.X + dHaba * iCnt2 + dHaba
-                        PP.Y = pMinPnt.Y + dTakasa * iCnt + dTakasa
-                        pNewPointColl.AddPoint(PP)
-                        PP.X = pMinPnt.X + dHaba * iCnt2 + dHaba
-                        PP.Y = pMinPnt.Y + dTakasa * iCnt
-                        pNewPointColl.AddPoint(PP)
-                        PP.X = pMinPnt.X + dHaba * iCnt2
-                        PP.Y = pMinPnt.Y + dTakasa * iCnt
-                        pNewPointColl.AddPoint(PP)
-                        PP.X = pMinPnt.X + dHaba * iCnt2
-                        PP.Y = pMinPnt.Y + dTakasa * iCnt + dTakasa
-                        pNewPointColl.AddPoint(PP)
+                        pPnt.X = pMinPnt.X + dHaba * iCnt2
+                        pPnt.Y = pMinPnt.Y + dTakasa * iCnt + dTakasa
+                        pNewPointColl.AddPoint(pPnt)
+                        pPnt.X = pMinPnt.X + dHaba * iCnt2 + dHaba
+                        pPnt.Y = pMinPnt.Y + dTakasa * iCnt + dTakasa
+                        pNewPointColl.AddPoint(pPnt)
+                        pPnt.X = pMinPnt.X + dHaba * iCnt2 + dHaba
+                        pPnt.Y = pMinPnt.Y + dTakasa * iCnt
+                        pNewPointColl.AddPoint(pPnt)
+                        pPnt.X = pMinPnt.X + dHaba * iCnt2
+                        pPnt.Y = pMinPnt.Y + dTakasa * iCnt
+                        pNewPointColl.AddPoint(pPnt)
+                        pPnt.X = pMinPnt.X + dHaba * iCnt2
+                        pPnt.Y = pMinPnt.Y + dTakasa * iCnt + dTakasa
+                        pNewPointColl.AddPoint(pPnt)
 
                         pFea.Shape = pNewPointColl
                         If lIdx >= 0 Then
@@ -496,7 +496,7 @@ Partial Module basArcCommon
         Dim pLay As ILayer
         Dim pMap As IMap
         Dim pMxDoc As IMxDocument
-        Dim TF As IGeoFeatureLayer
+        Dim pGeoFeaLay As IGeoFeatureLayer
         Dim iFlg As Integer
         Try
             pMxDoc = My.ArcMap.Document
@@ -510,8 +510,8 @@ Partial Module basArcCommon
             Do Until pLay Is Nothing
                 ' A layer that does not cast to IGeoFeatureLayer throws here and ends the zoom in
                 ' the Catch.
-                TF = pLay
-                pFeaClass = TF.FeatureClass
+                pGeoFeaLay = pLay
+                pFeaClass = pGeoFeaLay.FeatureClass
                 ' Empty layers are skipped so their extent cannot widen the view.
                 If pFeaClass.FeatureCount(Nothing) <= 0 Then
                 Else
@@ -545,7 +545,7 @@ Partial Module basArcCommon
 
 #Region "全件選択"
     Public Sub SelFeatures(sFeatureName As String)
-        Dim pFeatureLayer As IFeatureSelection
+        Dim pFeaSel As IFeatureSelection
         Dim pMxDoc As IMxDocument
 
         ' エラー時の処理
@@ -554,7 +554,7 @@ Partial Module basArcCommon
             pMxDoc = My.ArcMap.Document
             ' A missing layer gives Nothing here and the next call throws. The failure is only
             ' logged, and only when gLogDMChk is set.
-            pFeatureLayer = CType(fncGetLayerObjct(sFeatureName), ESRI.ArcGIS.Carto.IFeatureSelection)
+            pFeaSel = CType(fncGetLayerObjct(sFeatureName), ESRI.ArcGIS.Carto.IFeatureSelection)
 
             'すべて選択
             Dim pQueryFilter As ESRI.ArcGIS.Geodatabase.IQueryFilter = New ESRI.ArcGIS.Geodatabase.QueryFilter
@@ -562,9 +562,9 @@ Partial Module basArcCommon
             pQueryFilter.WhereClause = ""
 
             ' New replaces any existing selection; False selects all matches rather than just one.
-            pFeatureLayer.SelectFeatures(pQueryFilter, esriSelectionResultEnum.esriSelectionResultNew, False)
+            pFeaSel.SelectFeatures(pQueryFilter, esriSelectionResultEnum.esriSelectionResultNew, False)
             ' Raises the selection-changed notification so listeners see the new selection.
-            pFeatureLayer.SelectionChanged()
+            pFeaSel.SelectionChanged()
             pMxDoc.ActiveView.Refresh()
             Exit Sub
         Catch ex As Exception

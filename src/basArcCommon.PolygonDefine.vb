@@ -34,7 +34,7 @@ Partial Module basArcCommon
         Dim SQL As String
         Dim strTmp(0) As String
         Dim strTable(,) As String
-        Dim varLayerName As String = ""
+        Dim sArcLayerName As String = ""
         '延長線の処理フラグ（全てチェック済なら終了）
         Dim bFlg As Boolean
         '処理済フラグ（i番目の座標値を修正済なら真に設定）
@@ -53,11 +53,11 @@ Partial Module basArcCommon
                 SQL = " From ZUYOU Where レイヤー名='" & sFeatureName & "'"
                 '
                 If GetMdb2ListInfo(MASTERMDB, strTmp, SQL, strTable, "") <> 0 Then
-                    varLayerName = strTable(0, 0)
+                    sArcLayerName = strTable(0, 0)
                 End If
 
-                ' If the Zuyou lookup returns no row, varLayerName stays empty.
-                pFeatureSelection = fncGetLayerObjct(varLayerName)
+                ' If the Zuyou lookup returns no row, sArcLayerName stays empty.
+                pFeatureSelection = fncGetLayerObjct(sArcLayerName)
                 pQf = New QueryFilter
                 pQf.WhereClause = ""
 
@@ -67,7 +67,7 @@ Partial Module basArcCommon
 
                 pSelSet = pFeatureSelection.SelectionSet
                 If pSelSet.Count < 1 Then
-                    MsgBox(EditLayerName & "が選択されていません。", 48, "コマンド")
+                    MsgBox(EditLayerName & "が選択されていません。", MsgBoxStyle.Exclamation, "コマンド")
                     ' True is also returned when the layer has no features, although nothing
                     ' failed.
                     Return True
@@ -197,15 +197,15 @@ Partial Module basArcCommon
     ''' 2点目が最初の1点と同一であればTrue
     ''' </summary>
     ''' <remarks></remarks>
-    Private Function fncPointEqChk(ByVal piPoint1 As IPoint, ByVal pipoint2 As IPoint) As Boolean
+    Private Function fncPointEqChk(ByVal piPoint1 As IPoint, ByVal piPoint2 As IPoint) As Boolean
 
         Dim dRet As Double
         Dim dX As Double
         Dim dY As Double
 
         Try
-            dX = piPoint1.X - pipoint2.X
-            dY = piPoint1.Y - pipoint2.Y
+            dX = piPoint1.X - piPoint2.X
+            dY = piPoint1.Y - piPoint2.Y
             dRet = Math.Sqrt((dX * dX) + (dY * dY))
             ' The comparison is strict, e.g. with gTolerance 0.01 the points (0,0) and
             ' (0.006,0.008) are 0.01 apart and count as different; a gTolerance of zero or less
@@ -230,15 +230,15 @@ Partial Module basArcCommon
     Private Function fncMakePluralPlg(ByVal pFeatureName As String) As Boolean
 
         Dim pPoint As tPoint
-        Dim pColl As Collection
+        Dim pArcCol As Collection
         Dim i As Long
-        Dim lngMaxLayer As Long
+        Dim lngLeadInCnt As Long
         Dim pFeatLayer As IFeatureLayer
         Dim pEditor As IEditor
         Dim pEditLayer As IEditLayers
         Dim pID As New UID
         Dim pLayer As ILayer
-        Dim pEditCol As Collection
+        Dim pWayCol As Collection
         Dim pMxDoc As IMxDocument
         Dim strLayers(1) As String
         Dim strTmp(0) As String
@@ -290,12 +290,12 @@ Partial Module basArcCommon
             '複数ポリゴン数取得
             For i = 0 To UBound(ptHeadArc) - 1
                 If ptHeadArc(i).lID = 6 Then
-                    lngMaxLayer = lngMaxLayer + 1
+                    lngLeadInCnt = lngLeadInCnt + 1
                 End If
             Next i
             ' Asking applies only when lID 6 records exist; Cancel hides the progress bar and
             ' returns False without creating anything.
-            If lngMaxLayer > 0 Then
+            If lngLeadInCnt > 0 Then
                 strErrMsg = "多重ポリゴンが含まれています。一括ポリゴン定義をしますか？"
                 If MessageBox.Show(strErrMsg, "一括ポリゴン定義", MessageBoxButtons.OKCancel, _
                                    MessageBoxIcon.Warning) = DialogResult.Cancel Then
@@ -320,15 +320,15 @@ Partial Module basArcCommon
 
                     pPoint.dX = ptPointArc(ptHeadArc(i).lPosition).dX
                     pPoint.dY = ptPointArc(ptHeadArc(i).lPosition).dY
-                    pColl = New Collection
-                    pEditCol = New Collection
+                    pArcCol = New Collection
+                    pWayCol = New Collection
 
                     ' Each starting arc gets fresh collections, so nothing collected for one arc
                     ' carries over to the next.
-                    DoByBunch(pPoint, pPoint, pFeatLayer, i, pColl, pEditCol)
+                    DoByBunch(pPoint, pPoint, pFeatLayer, i, pArcCol, pWayCol)
 
-                    pColl = Nothing
-                    pEditCol = Nothing
+                    pArcCol = Nothing
+                    pWayCol = Nothing
                 End If
             Next i
             ' When at least one error occurred only the error list is shown; warnings appear only
@@ -361,26 +361,26 @@ Partial Module basArcCommon
 
     Private Function fncMakeSinglePlg(ByVal pFeatureName As String) As Boolean
 
-        Dim pColl As Collection
+        Dim pArcCol As Collection
         Dim pPoint As tPoint
         Dim pFeatLayer As IFeatureLayer
         Dim i As Long
-        Dim lngMaxLayer As Long
+        Dim lngLeadInCnt As Long
         Dim pEditLayer As IEditLayers
         Dim pID As New UID
         Dim pLayer As ILayer
-        Dim pEditCol As Collection
+        Dim pWayCol As Collection
         Dim pMxDoc As IMxDocument
         Dim strLayers(1) As String
         Dim strTmp(0) As String
         Dim strTable(,) As String
         Dim SQL As String
         Dim j As Integer
-        Dim lngSPnt As Integer
-        Dim lngEPnt As Integer
+        Dim lngArcCnt As Integer
+        Dim lngLeadInIdx As Integer
         Dim bFlg As Boolean
         Dim bMakeFlg As Boolean
-        Dim pEditorTmp As IEditor
+        Dim pEditor As IEditor
 
         Try
             '指定レイヤーの取得
@@ -388,16 +388,16 @@ Partial Module basArcCommon
             pMxDoc = My.ArcMap.Document
             For i = 0 To UBound(ptHeadArc) - 1
                 If ptHeadArc(i).lID = 6 Then
-                    lngMaxLayer = lngMaxLayer + 1
+                    lngLeadInCnt = lngLeadInCnt + 1
                 End If
             Next i
             '活性化されている編集タスクの取得
             pID.Value = "esriEditor.Editor"
-            pEditorTmp = gApp.FindExtensionByCLSID(pID)
-            For i = 0 To pEditorTmp.TaskCount - 1
-                If UCase(pEditorTmp.Task(i).Name) = "新規フィーチャ作成" Then
+            pEditor = gApp.FindExtensionByCLSID(pID)
+            For i = 0 To pEditor.TaskCount - 1
+                If UCase(pEditor.Task(i).Name) = "新規フィーチャ作成" Then
                     'ターゲットレイヤ取得
-                    pEditorTmp.CurrentTask = pEditorTmp.Task(i)
+                    pEditor.CurrentTask = pEditor.Task(i)
                     Exit For
                 End If
             Next i
@@ -410,7 +410,7 @@ Partial Module basArcCommon
             End If
 
             '目的レイヤーセット
-            pEditLayer = pEditorTmp
+            pEditLayer = pEditor
             pLayer = fncGetLayerObjct(strLayers(0))
             ' Stop with a message when the Zuyou lookup finds no polygon layer, before the
             ' editor's target layer is changed.
@@ -425,41 +425,41 @@ Partial Module basArcCommon
             pEditLayer.SetCurrentLayer(pLayer, 0)
 
             'ポリゴンの始点終点座標を取得
-            Dim PolygonSpoint_Gpoint(ptHeadArc.Length) As tPoint    '総ポリゴンの始点座標(外部管理用)
-            Dim PolygonEpoint_Gpoint(ptHeadArc.Length) As tPoint    '総ポリゴンの終点座標(外部管理用)
-            Dim i_arcSPnt(ptHeadArc.Length) As tPoint              '外部用ライン始点座標
-            lngSPnt = 0
-            lngEPnt = 0
+            Dim arcSPnt(ptHeadArc.Length) As tPoint    '総ポリゴンの始点座標(外部管理用)
+            Dim arcEPnt(ptHeadArc.Length) As tPoint    '総ポリゴンの終点座標(外部管理用)
+            Dim leadInSPnt(ptHeadArc.Length) As tPoint '外部用ライン始点座標
+            lngArcCnt = 0
+            lngLeadInIdx = 0
             For i = 0 To UBound(ptHeadArc) - 1
-                ' Records with lID 6 go into i_arcSPnt and are never used as polygon boundaries or
+                ' Records with lID 6 go into leadInSPnt and are never used as polygon boundaries or
                 ' as starting arcs.
                 If ptHeadArc(i).lID <> 6 Then
-                    PolygonSpoint_Gpoint(lngSPnt).dX = ptPointArc(ptHeadArc(i).lPosition).dX
-                    PolygonSpoint_Gpoint(lngSPnt).dY = ptPointArc(ptHeadArc(i).lPosition).dY
+                    arcSPnt(lngArcCnt).dX = ptPointArc(ptHeadArc(i).lPosition).dX
+                    arcSPnt(lngArcCnt).dY = ptPointArc(ptHeadArc(i).lPosition).dY
                     ' The end point is the last point of the arc's block, e.g. lPosition 10 and
                     ' lRecCnt 4 cover points 10 to 13, so the end is point 13.
-                    PolygonEpoint_Gpoint(lngSPnt).dX = ptPointArc((ptHeadArc(i).lPosition + ptHeadArc(i).lRecCnt) - 1).dX
-                    PolygonEpoint_Gpoint(lngSPnt).dY = ptPointArc((ptHeadArc(i).lPosition + ptHeadArc(i).lRecCnt) - 1).dY
-                    lngSPnt = lngSPnt + 1
+                    arcEPnt(lngArcCnt).dX = ptPointArc((ptHeadArc(i).lPosition + ptHeadArc(i).lRecCnt) - 1).dX
+                    arcEPnt(lngArcCnt).dY = ptPointArc((ptHeadArc(i).lPosition + ptHeadArc(i).lRecCnt) - 1).dY
+                    lngArcCnt = lngArcCnt + 1
                 Else
-                    i_arcSPnt(lngEPnt).dX = ptPointArc(ptHeadArc(i).lPosition).dX
-                    i_arcSPnt(lngEPnt).dY = ptPointArc(ptHeadArc(i).lPosition).dY
-                    lngEPnt = lngEPnt + 1
+                    leadInSPnt(lngLeadInIdx).dX = ptPointArc(ptHeadArc(i).lPosition).dX
+                    leadInSPnt(lngLeadInIdx).dY = ptPointArc(ptHeadArc(i).lPosition).dY
+                    lngLeadInIdx = lngLeadInIdx + 1
                 End If
             Next i
             ' Every record with lID 6 must start on some other arc's start or end within the
             ' layer's tolerance; the first one that fails stops the command before any polygon is
             ' made.
-            For i = 0 To lngEPnt
+            For i = 0 To lngLeadInIdx
                 bFlg = False
-                For j = 0 To lngSPnt
+                For j = 0 To lngArcCnt
                     '引き込み線終端が始点or終点と接続している
-                    If isXYEqualTolerance(pLayer, i_arcSPnt(i).dX, PolygonSpoint_Gpoint(j).dX, _
-                                                i_arcSPnt(i).dY, PolygonSpoint_Gpoint(j).dY) Then
+                    If isXYEqualTolerance(pLayer, leadInSPnt(i).dX, arcSPnt(j).dX, _
+                                                leadInSPnt(i).dY, arcSPnt(j).dY) Then
                         bFlg = True
                         Exit For
-                    ElseIf isXYEqualTolerance(pLayer, i_arcSPnt(i).dX, PolygonEpoint_Gpoint(j).dX, _
-                                                    i_arcSPnt(i).dY, PolygonEpoint_Gpoint(j).dY) Then
+                    ElseIf isXYEqualTolerance(pLayer, leadInSPnt(i).dX, arcEPnt(j).dX, _
+                                                    leadInSPnt(i).dY, arcEPnt(j).dY) Then
                         bFlg = True
                         Exit For
                     End If
@@ -480,17 +480,17 @@ Partial Module basArcCommon
 
                     pPoint.dX = ptPointArc(ptHeadArc(i).lPosition).dX
                     pPoint.dY = ptPointArc(ptHeadArc(i).lPosition).dY
-                    pColl = New Collection
-                    pEditCol = New Collection
+                    pArcCol = New Collection
+                    pWayCol = New Collection
                     ' Each remaining arc is tried as a start, passing its start point as both the
                     ' start and the end so the walk must close on itself; the loop stops at the
                     ' first polygon built.
-                    bMakeFlg = fncSortArcMakePlg(pPoint, pPoint, pFeatLayer, i, pColl, pEditCol, UBound(ptHeadArc) + lngMaxLayer)
+                    bMakeFlg = fncSortArcMakePlg(pPoint, pPoint, pFeatLayer, i, pArcCol, pWayCol, UBound(ptHeadArc) + lngLeadInCnt)
                     If bMakeFlg Then
                         Exit For
                     Else
-                        pColl = Nothing
-                        pEditCol = Nothing
+                        pArcCol = Nothing
+                        pWayCol = Nothing
                     End If
                 End If
             Next i

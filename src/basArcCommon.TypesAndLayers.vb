@@ -83,8 +83,8 @@ Partial Module basArcCommon
 
                 pFSel.SelectionChanged()
 
-                Dim sSelectionSet As ISelectionSet = pFSel.SelectionSet
-                If sSelectionSet.Count < 1 Then
+                Dim pSelSet As ISelectionSet = pFSel.SelectionSet
+                If pSelSet.Count < 1 Then
                     Call MsgBox(EditLayerName & "が選択されていません。", MsgBoxStyle.Exclamation, "コマンド")
                     fncGetOrgPrg = True
                     Exit Function
@@ -92,14 +92,12 @@ Partial Module basArcCommon
 
                 ' 選択 クリア
                 pFSel.Clear()
-                ' Both cursors below read through sSelectionSet, which was taken before this
+                ' Both cursors below read through pSelSet, which was taken before this
                 ' clear.
                 pFSel.SelectionChanged()
 
                 'カーソルを定義
-                Dim pFeatCur As IFeatureCursor = Nothing
-                sSelectionSet.Search(Nothing, False, pFeatCur)
-                pFeatureCursor = pFeatCur
+                pSelSet.Search(Nothing, False, pFeatureCursor)
                 pComReleaser.ManageLifetime(pFeatureCursor)
 
                 'フィーチャを取得
@@ -107,10 +105,10 @@ Partial Module basArcCommon
 
                 If pSFlg = 0 Then
                     '配列の初期化
-                    ReDim ptHeadPgnOrg(sSelectionSet.Count)
+                    ReDim ptHeadPgnOrg(pSelSet.Count)
                     ReDim ptPointPgnOrg(0)
                 ElseIf pSFlg = 1 Then
-                    ReDim ptHeadPgn(sSelectionSet.Count)
+                    ReDim ptHeadPgn(pSelSet.Count)
                     ReDim ptPointPgn(0)
                 Else
                     fncGetOrgPrg = True
@@ -150,8 +148,7 @@ Partial Module basArcCommon
                 ' pass's total is reused, so positions do not depend on the two passes matching.
                 pFeatureCursor = Nothing
                 ' Select Set Search
-                sSelectionSet.Search(Nothing, False, pFeatCur)
-                pFeatureCursor = pFeatCur
+                pSelSet.Search(Nothing, False, pFeatureCursor)
                 ' Both cursors are released when the Using block ends.
                 pComReleaser.ManageLifetime(pFeatureCursor)
 
@@ -309,7 +306,7 @@ Partial Module basArcCommon
         ' "123456,234567" passes, while "12345" and "12345A" fail, and " 123456" fails because the
         ' space makes seven characters.
         Dim i As Long
-        Dim sMeshCd As Long
+        Dim lMeshCd As Long
 
         Try
             fncChkMeshCmStr = False
@@ -326,7 +323,7 @@ Partial Module basArcCommon
                 Else
                     ' This assignment is only a numeric check. A non-numeric item throws, and the
                     ' Catch turns that into False.
-                    sMeshCd = strMeshCds(i)
+                    lMeshCd = strMeshCds(i)
                 End If
             Next i
 
@@ -507,22 +504,22 @@ Partial Module basArcCommon
             Dim keys As New List(Of Integer)(ManageLayerToAdd.Keys)
             keys.Sort()
             Dim LayerLine As String(,) = Nothing
-            Dim LayerIndex As String = String.Empty
+            Dim LayerAliasName As String = String.Empty
 
 
             'Indexの順番によってレイヤーを追加する
-            For Each key As String In keys
+            For Each key As Integer In keys
                 LayerLine = ManageLayerToAdd.Item(key)
                 ' The display name is Name, plus LCode in parentheses when present. For example,
                 ' Name "River" with LCode "12" gives "River(12)". A Null LCode stays Nothing, so
                 ' it is left out. Columns 3 and 7 are FeatureClassName and Type2.
-                LayerIndex = LayerLine(0, 1)
+                LayerAliasName = LayerLine(0, 1)
                 If LayerLine(0, 2) IsNot Nothing Then
-                    LayerIndex = LayerIndex & "(" & LayerLine(0, 2) & ")"
+                    LayerAliasName = LayerAliasName & "(" & LayerLine(0, 2) & ")"
                 End If
 
                 'レイヤーを追加する
-                CreateLayerFromGeodatabaseName(GDBNAME, LayerLine(0, 3), LayerIndex, LayerLine(0, 7))
+                CreateLayerFromGeodatabaseName(GDBNAME, LayerLine(0, 3), LayerAliasName, LayerLine(0, 7))
             Next
 
             ManageLayerToAdd.Clear()
