@@ -27,22 +27,22 @@ Public Class CreateGDB
     '作成ボタン(CreateDataset)
     Public Function CreateDataset(ByVal GDBPath As String, ByVal GDBName As String, ByVal GDBType As Integer, ByVal GeoCoordType As String) As Boolean
         ' These five feature datasets are created in this order.
-        Dim DatasetNamesY() As String
-        DatasetNamesY = {"河川図", "流域図", "ダム環境", "メッシュ", "河川環境"}
+        Dim DatasetNames() As String
+        DatasetNames = {"河川図", "流域図", "ダム環境", "メッシュ", "河川環境"}
         Try
-            Dim myAccessWorkspace As IWorkspace = Nothing
-            Dim myAWF As IWorkspaceFactory
+            Dim myWorkspace As IWorkspace = Nothing
+            Dim myWSF As IWorkspaceFactory
 
             ' 0 opens a personal geodatabase (.mdb) and 1 a file geodatabase (.gdb). GDBPath is
             ' joined without a separator, so it must end with "\", e.g. "C:\data\" + "river" gives
             ' "C:\data\river.gdb". Any other type leaves the workspace Nothing, nothing is
             ' created, an error shows and False is returned.
             If GDBType = 0 Then
-                myAWF = New AccessWorkspaceFactoryClass
-                myAccessWorkspace = myAWF.OpenFromFile(GDBPath + GDBName + ".mdb", 0)
+                myWSF = New AccessWorkspaceFactoryClass
+                myWorkspace = myWSF.OpenFromFile(GDBPath + GDBName + ".mdb", 0)
             ElseIf GDBType = 1 Then
-                myAWF = New FileGDBWorkspaceFactoryClass
-                myAccessWorkspace = myAWF.OpenFromFile(GDBPath + GDBName + ".gdb", 0)
+                myWSF = New FileGDBWorkspaceFactoryClass
+                myWorkspace = myWSF.OpenFromFile(GDBPath + GDBName + ".gdb", 0)
             End If
 
             'SpatialReference生成
@@ -62,10 +62,10 @@ Public Class CreateGDB
             End If
             mySRe = myGeoCoordSystem
 
-            If createDatasetExec(DatasetNamesY, myAccessWorkspace, mySRe) Is Nothing Then Throw New Exception("フィーチャデータセットを作成できませんでした。")
+            If createDatasetExec(DatasetNames, myWorkspace, mySRe) Is Nothing Then Throw New Exception("フィーチャデータセットを作成できませんでした。")
 
-            myAccessWorkspace = Nothing
-            myAWF = Nothing
+            myWorkspace = Nothing
+            myWSF = Nothing
 
             Return True
 
@@ -104,22 +104,22 @@ Public Class CreateGDB
     Public Sub AddGeodb(ByVal mypath As String, ByVal GDBType As Integer)
 
         Dim myAccessWorkspace As IFeatureWorkspace
-        Dim myWorkspace As IWorkspaceFactory
-        Dim fmyAccessWorkspace As IFeatureWorkspace
-        Dim fmyWorkspace As IWorkspaceFactory
+        Dim myAccessWSF As IWorkspaceFactory
+        Dim myFileGDBWorkspace As IFeatureWorkspace
+        Dim myFileGDBWSF As IWorkspaceFactory
         Try
 
             ' Only types 0 and 1 open anything. Errors are written to the log only when gLogDMChk
             ' is set, and are never shown.
             Select Case GDBType
                 Case 0 'AccessGDB
-                    myWorkspace = New AccessWorkspaceFactoryClass
-                    myAccessWorkspace = myWorkspace.OpenFromFile(mypath, 0)
+                    myAccessWSF = New AccessWorkspaceFactoryClass
+                    myAccessWorkspace = myAccessWSF.OpenFromFile(mypath, 0)
 
 
                 Case 1 'FileGDB
-                    fmyWorkspace = New FileGDBWorkspaceFactoryClass
-                    fmyAccessWorkspace = fmyWorkspace.OpenFromFile(mypath, 0)
+                    myFileGDBWSF = New FileGDBWorkspaceFactoryClass
+                    myFileGDBWorkspace = myFileGDBWSF.OpenFromFile(mypath, 0)
             End Select
 
 
@@ -132,9 +132,9 @@ Public Class CreateGDB
 
 
     '実行本体
-    Public Function createDatasetExec(ByVal Name() As String, ByVal workspace As IWorkspace, ByVal pSR As ISpatialReference) As IFeatureDataset
+    Public Function createDatasetExec(ByVal DatasetNames() As String, ByVal workspace As IWorkspace, ByVal pSR As ISpatialReference) As IFeatureDataset
         '出力 pFeatureDataset As IFeatureDataset
-        '入力 Name() as string , workspace As IWorkspace
+        '入力 DatasetNames() as string , workspace As IWorkspace
         Dim i As Short
         Dim FWS As IFeatureWorkspace
         Try
@@ -143,8 +143,8 @@ Public Class CreateGDB
             FWS = workspace
             ' Returns only the last dataset created. An exception stops the loop, keeps the
             ' datasets already created, and returns Nothing.
-            For i = 0 To Name.Length - 1
-                createDatasetExec = FWS.CreateFeatureDataset(Name(i), pSR)
+            For i = 0 To DatasetNames.Length - 1
+                createDatasetExec = FWS.CreateFeatureDataset(DatasetNames(i), pSR)
             Next
 
 
@@ -189,7 +189,7 @@ Public Class CreateGDB
         Try
             '宣言部
             Dim myNewFields As IFields
-            Dim myFMD As IEnumFieldError
+            Dim myFieldErrors As IEnumFieldError
             Dim myFieldChecker As IFieldChecker
             Dim myTable As ITable
             Dim myOldFields As IFields
@@ -231,22 +231,22 @@ Public Class CreateGDB
             myTable = CType(CType(myOldTableName, IName).Open, ITable)
 
             myNewFields = Nothing
-            myFMD = Nothing
+            myFieldErrors = Nothing
             myFieldChecker = New FieldCheckerClass
             myOldFields = myTable.Fields
 
-            ' myFMD is filled only when fields would need changing. The copy is then skipped and
+            ' myFieldErrors is filled only when fields would need changing. The copy is then skipped and
             ' False is returned.
-            myFieldChecker.Validate(myOldFields, myFMD, myNewFields)
+            myFieldChecker.Validate(myOldFields, myFieldErrors, myNewFields)
 
-            If myFMD Is Nothing Then
+            If myFieldErrors Is Nothing Then
 
                 Dim myFeatureDataConverter As IFeatureDataConverter = New FeatureDataConverterClass '新しく作ったテーブルにコピー
                 ' With no query filter every row is copied. 1000 is the flush interval in rows.
                 myFeatureDataConverter.ConvertTable(myOldDatasetName, Nothing, myNewDatasetName, myNewFields, "", 1000, 0)
             End If
 
-            Return myFMD Is Nothing
+            Return myFieldErrors Is Nothing
 
         Catch ex As Exception
             If gLogDMChk = True Then

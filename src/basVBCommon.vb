@@ -113,7 +113,7 @@ Module basVBCommon
     ''' The header lines are written to ZUYOU_KIJYUTSU first.
     ''' </summary>
     Public Function GetCsvFile_ZUYOU(ByVal Filename As String) As ArrayList
-        Dim Arrow_Array(22) As String
+        Dim ZuyouRecord(22) As String
         Dim reader As StreamReader = Nothing
         Dim line As Object
         Dim FullLIST As New ArrayList
@@ -136,29 +136,29 @@ Module basVBCommon
                 GetCsvFile_ZUYOU = Nothing
                 Exit Function
             End If
-            Arrow_Array(1) = FullLIST(0)
-            Arrow_Array(2) = FullLIST(1)
-            Arrow_Array(3) = FullLIST(2)
-            Arrow_Array(4) = FullLIST(3)
-            Arrow_Array(5) = FullLIST(4)
-            Arrow_Array(6) = FullLIST(5)
+            ZuyouRecord(1) = FullLIST(0)
+            ZuyouRecord(2) = FullLIST(1)
+            ZuyouRecord(3) = FullLIST(2)
+            ZuyouRecord(4) = FullLIST(3)
+            ZuyouRecord(5) = FullLIST(4)
+            ZuyouRecord(6) = FullLIST(5)
             'CSV上付き横破断線の取得
             TmpLine = Split(FullLIST(6), ",")
             For k As Integer = 0 To TmpLine.Length - 1
-                Arrow_Array(7 + k) = TmpLine(k)
+                ZuyouRecord(7 + k) = TmpLine(k)
                 ' Stopping at k = 4 keeps the fields in slots 7 to 11, so slot 12 is not
                 ' overwritten.
                 If k = 4 Then Exit For
             Next
-            Arrow_Array(12) = FullLIST(7)
+            ZuyouRecord(12) = FullLIST(7)
             'CSV下付き横破断線の取得
             TmpLine = Split(FullLIST(8), ",")
             For k As Integer = 0 To TmpLine.Length - 1
-                Arrow_Array(13 + k) = TmpLine(k)
+                ZuyouRecord(13 + k) = TmpLine(k)
                 If k = 8 Then Exit For
             Next
             '表の取得
-            Call InsertGDBTable("ZUYOU_KIJYUTSU", "", Arrow_Array)
+            Call InsertGDBTable("ZUYOU_KIJYUTSU", "", ZuyouRecord)
             '''''!!ファイルの中に空行が混じっているので、ここで全データから取り出し
             While ctr < FullLIST.Count
                 ' Len(Nothing) is 0, so this drops the trailing Nothing along with blank and
@@ -304,22 +304,22 @@ Module basVBCommon
     ''' </summary>
     Public Function IniFileIO_Kasen(ByVal mode As Short) As Boolean
         Try
-            Dim cIni1 As cIni
-            cIni1 = New cIni(BasePath2 & "RiverCensus.ini")
+            Dim objIni As cIni
+            objIni = New cIni(BasePath2 & "RiverCensus.ini")
             If mode = 0 Then
-                gvlArrowHyoujiSize = cIni1.GetIniString("View", "ArrowSize", 3)
-                gvlDMOutputScale = cIni1.GetIniString("View", "DMOut", 2)
-                gZFNameHaveDName = cIni1.GetIniString("View", "MeshFolderName", 0)
-                gCutShpByMesh = cIni1.GetIniString("View", "MeshBorderCut", 0)
-                gLogDMChk = cIni1.GetIniString("View", "Errlog", 0)
-                gEditTipText = cIni1.GetIniString("View", "EditTipText", 0)
+                gvlArrowHyoujiSize = objIni.GetIniString("View", "ArrowSize", 3)
+                gvlDMOutputScale = objIni.GetIniString("View", "DMOut", 2)
+                gZFNameHaveDName = objIni.GetIniString("View", "MeshFolderName", 0)
+                gCutShpByMesh = objIni.GetIniString("View", "MeshBorderCut", 0)
+                gLogDMChk = objIni.GetIniString("View", "Errlog", 0)
+                gEditTipText = objIni.GetIniString("View", "EditTipText", 0)
             ElseIf mode = 1 Then
-                cIni1.SetIniString("View", "ArrowSize", gvlArrowHyoujiSize)
-                cIni1.SetIniString("View", "DMOut", gvlDMOutputScale)
-                cIni1.SetIniString("View", "MeshFolderName", gZFNameHaveDName)
-                cIni1.SetIniString("View", "MeshBorderCut", gCutShpByMesh)
-                cIni1.SetIniString("View", "Errlog", gLogDMChk)
-                cIni1.SetIniString("View", "EditTipText", gEditTipText)
+                objIni.SetIniString("View", "ArrowSize", gvlArrowHyoujiSize)
+                objIni.SetIniString("View", "DMOut", gvlDMOutputScale)
+                objIni.SetIniString("View", "MeshFolderName", gZFNameHaveDName)
+                objIni.SetIniString("View", "MeshBorderCut", gCutShpByMesh)
+                objIni.SetIniString("View", "Errlog", gLogDMChk)
+                objIni.SetIniString("View", "EditTipText", gEditTipText)
             End If
             Return True
         Catch ex As Exception

@@ -20,16 +20,13 @@ Public Class cIni
         ' character for the terminator. A missing key returns lpszDefault, and a Nothing default
         ' gives "".
         Dim lpszBuff As New StringBuilder(BUFF_LEN)
-        Dim dwLen As UInt32
-        dwLen = GetPrivateProfileString(lpszSection, lpszEntry, lpszDefault, lpszBuff, Convert.ToUInt32(lpszBuff.Capacity), m_strIniFileName)
+        GetPrivateProfileString(lpszSection, lpszEntry, lpszDefault, lpszBuff, Convert.ToUInt32(lpszBuff.Capacity), m_strIniFileName)
         Return lpszBuff.ToString()
     End Function
 
     Public Function SetIniString(ByVal lpszSection As String, ByVal lpszEntry As String, ByVal lpszString As String) As Boolean
-        Dim lRet As Boolean
         ' Returns False when the write fails. A missing file is created.
-        lRet = WritePrivateProfileString(lpszSection, lpszEntry, lpszString, m_strIniFileName)
-        Return lRet
+        Return WritePrivateProfileString(lpszSection, lpszEntry, lpszString, m_strIniFileName)
     End Function
 
 

@@ -71,7 +71,7 @@ Public Class clsGeoDB
     ''' for DBNull.
     ''' </summary>
     Public Function getRecNext(ByVal pCur As ICursor)
-        Dim ss() As String
+        Dim rowValues() As String
         Dim i As Integer
 
         Try
@@ -79,11 +79,11 @@ Public Class clsGeoDB
 
             Dim pRow As IRow
             pRow = pCur.NextRow
-            ReDim ss(pRow.Fields.FieldCount - 1)
+            ReDim rowValues(pRow.Fields.FieldCount - 1)
             For i = 0 To pRow.Fields.FieldCount - 1
-                ss(i) = IIf(IsDBNull(pRow.Value(i)), "", pRow.Value(i))
+                rowValues(i) = IIf(IsDBNull(pRow.Value(i)), "", pRow.Value(i))
             Next
-            Return ss
+            Return rowValues
         Catch ex As Exception
             getRecNext = DBNull.Value
             ' The log is written only when gLogDMChk is set.

@@ -21,15 +21,15 @@ Public Class frmCreateGDB
 
 
     '新規作成
-    Const DBNothingWaring As String = "マスターデータベースが見つかりません"
-    Const DBNothingWaring_Title As String = "新規作成－マスタDBエラー"
+    Const DBNothingWarning As String = "マスターデータベースが見つかりません"
+    Const DBNothingWarning_Title As String = "新規作成－マスタDBエラー"
     Const PLEASESELECT As String = "（選択してください）"
     Const ZAHYOUKEIKOUHO As String = "都道府県の代表座標系を設定しています。" & vbNewLine & "必要に応じて正しい座標系を設定して下さい"
     Const ZAHYOUKEIKOUHO_Title As String = "新規作成－座標系設定"
     Const INPUTCHECK_Text As String = "以下の項目が選択・入力されていません。" & vbNewLine & "再度選択を行って下さい" & vbNewLine & vbNewLine
     Const INPUTCHECK_Title As String = "ジオデータベース作成"
-    Const GDBPATHNOTHING_Text As String = "すでにジオデータベースが存在します。" & vbNewLine & "別のフォルダーを指定して下さい。"
-    Const GDBPATHNOTHING_Title As String = "ジオデータベース作成"
+    Const GDBEXISTS_Text As String = "すでにジオデータベースが存在します。" & vbNewLine & "別のフォルダーを指定して下さい。"
+    Const GDBEXISTS_Title As String = "ジオデータベース作成"
     Const RESULT_Text As String = "新規作成が完了しました"
     Const RESULT_Title As String = "ジオデータベース作成"
 
@@ -161,7 +161,7 @@ Public Class frmCreateGDB
             Dim ord_Str As String = " ORDER BY 地整都道府県コード"
             ' A return of zero rows is treated as a missing master database, and the form closes.
             If (basDBIO.GetMdb2ListInfo(basArcCommon.MASTERMDB, arrFieldName, SuikeiMei_SQLText, aryList, ord_Str) = 0) Then
-                MsgBox(DBNothingWaring, MsgBoxStyle.OkOnly, DBNothingWaring_Title)
+                MsgBox(DBNothingWarning, MsgBoxStyle.OkOnly, DBNothingWarning_Title)
                 Me.Close()
                 Me.Dispose()
 
@@ -198,7 +198,7 @@ Public Class frmCreateGDB
 
             Dim aryList(,) As String = Nothing
             If (basDBIO.GetMdb2ListInfo(basArcCommon.MASTERMDB, arrFieldName, HensyuTaisyo_SQLText, aryList, "") = 0) Then
-                MsgBox(DBNothingWaring, MsgBoxStyle.OkOnly, DBNothingWaring_Title)
+                MsgBox(DBNothingWarning, MsgBoxStyle.OkOnly, DBNothingWarning_Title)
                 Me.Close()
                 Me.Dispose()
 
@@ -289,8 +289,8 @@ Public Class frmCreateGDB
     End Sub
 
     Private Sub btnSrcGDBSelect_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnSrcGDBSelect.Click
-        Dim Ret As Integer
-        Dim Strtmp As String
+        Dim hParentWnd As Integer
+        Dim strFullName As String
         Try
             'ArcGISアプリケーションの取得
             Dim arcApp As IGxApplication = My.ArcMap.ThisApplication
@@ -316,11 +316,11 @@ Public Class frmCreateGDB
 
             ' Multi-select is off, so only the first returned object is used. A blank name leaves
             ' the earlier label unchanged.
-            If pGxDialog.DoModalOpen(Ret, gxObjEnum) = True Then
+            If pGxDialog.DoModalOpen(hParentWnd, gxObjEnum) = True Then
                 Dim gxObj As IGxObject = gxObjEnum.Next
-                Strtmp = gxObj.FullName
-                If Trim(Strtmp) <> "" Then
-                    Me.labSrcGDBFolder.Text = Trim(Strtmp)
+                strFullName = gxObj.FullName
+                If Trim(strFullName) <> "" Then
+                    Me.labSrcGDBFolder.Text = Trim(strFullName)
                 End If
             End If
 
@@ -534,7 +534,7 @@ Public Class frmCreateGDB
     End Sub
 
     ''レイヤ取り込み
-    Public Function AddFC2ArcMap(ByVal GDBTypeName As String, ByVal GDBType As Integer, ByVal FeatureClassName As String, _
+    Public Function AddFC2ArcMap(ByVal GDBPath As String, ByVal GDBType As Integer, ByVal FeatureClassName As String, _
                            ByVal FeatureClassAliasName As String) As Boolean
         Dim pFeatWorkspaceFact As IWorkspaceFactory = Nothing
         Dim pWorkspace As IWorkspace = Nothing
@@ -551,12 +551,12 @@ Public Class frmCreateGDB
             ' value leaves pWorkspace as Nothing, so the open fails and the message box appears.
             If GDBType = 0 Then   ' MDB 
                 pFeatWorkspaceFact = New AccessWorkspaceFactory
-                pWorkspace = pFeatWorkspaceFact.OpenFromFile(GDBTypeName, 0)
+                pWorkspace = pFeatWorkspaceFact.OpenFromFile(GDBPath, 0)
 
             ElseIf GDBType = 1 Then  ' GDB 
 
                 pFeatWorkspaceFact = New FileGDBWorkspaceFactory
-                pWorkspace = pFeatWorkspaceFact.OpenFromFile(GDBTypeName, 0)
+                pWorkspace = pFeatWorkspaceFact.OpenFromFile(GDBPath, 0)
 
             End If
 
@@ -595,19 +595,18 @@ Public Class frmCreateGDB
 
 
     'メッシュ設定
-    Private Sub AddLayerFile2Map_Mesh(ByVal LyrFileName As String, ByVal pFeatureFlassName As String)
+    Private Sub AddLayerFile2Map_Mesh(ByVal LyrFileName As String, ByVal pFeatureClassName As String)
         ' GDBNAME must already be set by CreateGDB or ImportGDB. The last three characters choose
         ' the workspace factory.
         Dim GDBPath As String = GDBNAME
-        Dim gxGroupLayer As ESRI.ArcGIS.Carto.IGroupLayer
+        Dim pGroupLayer As ESRI.ArcGIS.Carto.IGroupLayer
         Dim gxFile As IGxFile
         Dim pGxLayer As IGxLayer
         Dim pDocument As IMxDocument
         Dim pMap As IMap
         Dim pMapLayers As IMapLayers
         Dim pFeatLayer As IFeatureLayer
-        Dim identifyLayer As ILayer
-        Dim pLayer As ILayer
+        Dim pMeshLayer As ILayer
         Dim pFeatClass As IFeatureClass
         Dim pFeatWorkspace As IFeatureWorkspace
         Dim pFeatWorkspaceFact As IWorkspaceFactory = Nothing
@@ -628,11 +627,10 @@ Public Class frmCreateGDB
             End If
             pFeatWorkspace = pFeatWorkspaceFact.OpenFromFile(GDBPath, 0)
             'フィーチャクラスを開いてレイヤに設定
-            pFeatClass = pFeatWorkspace.OpenFeatureClass(pFeatureFlassName)
-            pLayer = pGxLayer.Layer
-            pFeatLayer = pLayer
+            pFeatClass = pFeatWorkspace.OpenFeatureClass(pFeatureClassName)
+            pFeatLayer = pGxLayer.Layer
             pFeatLayer.FeatureClass = pFeatClass
-            identifyLayer = pFeatLayer
+            pMeshLayer = pFeatLayer
 
             'mxdocument でとれる mapは焦点が合っているもの，レイヤーを取得し直す
             pDocument = My.ArcMap.Document
@@ -641,18 +639,18 @@ Public Class frmCreateGDB
 
             ' One "メッシュ" group layer is shared. It is created at the top of the map only when none
             ' exists yet.
-            gxGroupLayer = basArcCommon.GetLayerObjct_Grp(pMap, "メッシュ")
-            If gxGroupLayer Is Nothing Then
-                gxGroupLayer = New ESRI.ArcGIS.Carto.GroupLayer
-                gxGroupLayer.Name = "メッシュ"
-                pMapLayers.InsertLayer(gxGroupLayer, False, 0)
+            pGroupLayer = basArcCommon.GetLayerObjct_Grp(pMap, "メッシュ")
+            If pGroupLayer Is Nothing Then
+                pGroupLayer = New ESRI.ArcGIS.Carto.GroupLayer
+                pGroupLayer.Name = "メッシュ"
+                pMapLayers.InsertLayer(pGroupLayer, False, 0)
 
             End If
 
-            If identifyLayer Is Nothing = False Then
+            If pMeshLayer Is Nothing = False Then
                 ' Each mesh layer goes to position 0 of the group. Since Mesh3 is added before
                 ' Mesh2, Mesh2 ends up above it.
-                pMapLayers.InsertLayerInGroup(gxGroupLayer, identifyLayer, False, 0)
+                pMapLayers.InsertLayerInGroup(pGroupLayer, pMeshLayer, False, 0)
 
             End If
 
@@ -764,7 +762,7 @@ Public Class frmCreateGDB
                 ' a file.
                 If Dir(GDBNAME) <> "" Then
                     'すでに存在する場合、終わり
-                    MsgBox(GDBPATHNOTHING_Text, MsgBoxStyle.Information, GDBPATHNOTHING_Title)
+                    MsgBox(GDBEXISTS_Text, MsgBoxStyle.Information, GDBEXISTS_Title)
                     Exit Sub
                 End If
                 ' GDBNAME is built so the folder and file name are joined once, with or without a
@@ -782,7 +780,7 @@ Public Class frmCreateGDB
                 ' A file geodatabase is a folder, so vbDirectory is needed for Dir to find it.
                 If Dir(GDBNAME, vbDirectory) <> "" Then
                     'すでに存在する場合、終わり
-                    MsgBox(GDBPATHNOTHING_Text, MsgBoxStyle.Information, GDBPATHNOTHING_Title)
+                    MsgBox(GDBEXISTS_Text, MsgBoxStyle.Information, GDBEXISTS_Title)
                     Exit Sub
                 End If
                 objCreateGDB.createFGDBWorkspace(Me.labGDBFolder.Text, Me.KASENGDBNAME)
@@ -990,18 +988,18 @@ Public Class frmCreateGDB
                     'レイヤマスターから大元のフィーチャクラスを指定するとそのまま河川データベースになるので必要ない
                     'よって１回目からfor each に入る
 
-                    For Each Sets1 As String() In GeoFeatures
+                    For Each fcNameRow As String() In GeoFeatures
 
                         ChkFlg = False
                         ' Mesh2 and Mesh3 are skipped here because AddLayerFile2Map_Mesh adds them
                         ' below.
-                        If Sets1(2) = "Mesh2" Or Sets1(2) = "Mesh3" Then
+                        If fcNameRow(2) = "Mesh2" Or fcNameRow(2) = "Mesh3" Then
                             'なにもしない
                         Else
                             For I = 0 To Rets - 1
                                 ' A class is kept only when both element 2 matches
                                 ' FeatureClassName and element 0 matches Type in some master row.
-                                If aryList(I, 0) = Sets1(2) And aryList(I, 1) = Sets1(0) Then
+                                If aryList(I, 0) = fcNameRow(2) And aryList(I, 1) = fcNameRow(0) Then
                                     ChkFlg = True
                                     Exit For
 
@@ -1010,10 +1008,10 @@ Public Class frmCreateGDB
                             If Not ChkFlg Then
                                 ' Unmatched classes are appended to the log and left off the map.
                                 ' The import itself continues.
-                                subMyLogWrite("ジオデータベースのファイル形式が異なります。" & ControlChars.NewLine & "[" & Sets1(2) & "]は河川ツールの対象レイヤーではありません。", ERRNAME, True)
+                                subMyLogWrite("ジオデータベースのファイル形式が異なります。" & ControlChars.NewLine & "[" & fcNameRow(2) & "]は河川ツールの対象レイヤーではありません。", ERRNAME, True)
 
                             Else
-                                vLayerSets.Add(Sets1)
+                                vLayerSets.Add(fcNameRow)
 
                             End If
 
@@ -1045,7 +1043,7 @@ Public Class frmCreateGDB
                 For I = 0 To HensyuTaisyo_List.GetUpperBound(0)
                     If HensyuTaisyo_List(I, 1) = KUBUN And HensyuTaisyo_List(I, 3) = VER Then NewOld = HensyuTaisyo_List(I, 2)
                 Next
-                SetCoordinateSys(CInt(SOKUCHIKEI))
+                SetCoordinateSys(SOKUCHIKEI)
 
                 MsgBox(READRESULT_Text, MsgBoxStyle.Information, READRESULT_Title)
                 Me.Hide()           'フォームを非表示

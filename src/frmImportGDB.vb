@@ -21,7 +21,7 @@ Public Class frmImportGDB
     ' ReadMe
     ' データセットを増やす場合: DataSetListを修正してください。
     ' コンボボックス選択時の調査項目の表示を変える場合:
-    '   cboSuikeiSetting_SelectedIndexChanged内、または
+    '   cboDataset_SelectedIndexChanged内、または
     ' それが呼び出すSetLayerList内のSELECTクエリにWHEREを追加してください。
     Private DataSetList_Kasen() As String =
         New String() {"河川図", "流域図", "河川環境", "ダム環境"}
@@ -155,13 +155,13 @@ Public Class frmImportGDB
                 ' row, because SetLayerList fills the list and the array in the same order.
                 For i As Integer = lstAddLayerList.SelectedItems.Count - 1 To 0 Step -1
                     Dim FeatureName As String = LayerArray(lstAddLayerList.SelectedIndices(i), 1)
-                    Dim LayerName As String = LayerArray(lstAddLayerList.SelectedIndices(i), 2)
-                    Dim TableName As String = LayerArray(lstAddLayerList.SelectedIndices(i), 0)
-                    Dim DataSetName As String = LayerArray(lstAddLayerList.SelectedIndices(i), 3)
+                    Dim DatasetName As String = LayerArray(lstAddLayerList.SelectedIndices(i), 2)
+                    Dim LayerName As String = LayerArray(lstAddLayerList.SelectedIndices(i), 0)
+                    Dim GroupLayerName As String = LayerArray(lstAddLayerList.SelectedIndices(i), 3)
                     ' The layer is added to the map only when CopyFeatureClass returns True for that
                     ' feature class.
-                    If CopyFeatureClass(MASTERGDB, GDBNAME, FeatureName, LayerName) = True Then
-                        Call CreateLayerFromGeodatabaseName(GDBNAME, FeatureName, TableName, DataSetName)
+                    If CopyFeatureClass(MASTERGDB, GDBNAME, FeatureName, DatasetName) = True Then
+                        Call CreateLayerFromGeodatabaseName(GDBNAME, FeatureName, LayerName, GroupLayerName)
                     End If
 
                 Next
@@ -246,15 +246,10 @@ Public Class frmImportGDB
             Next
 
             Dim dicImpGDB = New Dictionary(Of Integer, String)()
-            Dim KasenLayerName As String
             ' lngAreaMax starts at 0 by default, so when no area rows were read the loop is
             ' skipped and KasenAreaList, still Nothing, is never indexed.
             For i As Integer = 0 To lngAreaMax - 1
-                KasenLayerName = String.Empty
-
-                KasenLayerName = KasenAreaList(i, 3)
-
-                dicImpGDB.Add(i, KasenLayerName)
+                dicImpGDB.Add(i, KasenAreaList(i, 3))
             Next
 
             For Each Values As String In dicImpGDB.Values
@@ -262,12 +257,12 @@ Public Class frmImportGDB
                 ' An area name missing from the import source is logged only if a map layer of
                 ' that name exists and gLogDMChk is on.
                 If dicGDB.ContainsValue(Values) = False Then
-                    Dim demoLayer As ILayer = fncGetLayerObjct(Values)
+                    Dim pLayer As ILayer = fncGetLayerObjct(Values)
 
                     'レイヤが存在した場合
-                    If demoLayer IsNot Nothing Then
+                    If pLayer IsNot Nothing Then
                         If gLogDMChk = True Then
-                            subMyLogWrite("インポート元に存在しません。【" & demoLayer.Name & "】", "システムエラー.txt", True)
+                            subMyLogWrite("インポート元に存在しません。【" & pLayer.Name & "】", "システムエラー.txt", True)
                         End If
 
                     End If
@@ -281,10 +276,7 @@ Public Class frmImportGDB
             My.ArcMap.Document.ActivatedView.Refresh()
             MapRescale()
 
-            Dim pStepPro As IStepProgressor =
-            My.ArcMap.Application.StatusBar.ProgressBar
-            pStepPro.Hide()
-            pStepPro = Nothing
+            My.ArcMap.Application.StatusBar.ProgressBar.Hide()
 
             '表示コントロール（追加）のときにはlstAddLayerなので処理をしない
             '--2014/2/13--CHG---S
@@ -455,10 +447,9 @@ Public Class frmImportGDB
 
 
     ''' <summary>
-    ''' This handler belongs to cboDataset despite its name. Only the two environment datasets get
-    ''' survey items.
+    ''' Only the two environment datasets get survey items.
     ''' </summary>
-    Private Sub cboSuikeiSetting_SelectedIndexChanged(sender As System.Object, e As System.EventArgs) Handles cboDataset.SelectedIndexChanged
+    Private Sub cboDataset_SelectedIndexChanged(sender As System.Object, e As System.EventArgs) Handles cboDataset.SelectedIndexChanged
         Try
             If cboDataset.Text = "河川環境" Then
                 cboKoumoku.Items.Clear()

@@ -226,7 +226,7 @@ Public Class frmImportSHP
 
         Dim bolImportShp As Boolean = False
         Dim arrImportFileList As ArrayList
-        Dim strErrMsg As String
+        Dim strErrLogName As String
         Dim strOriFeatureClass As String
         Dim pFeatureWork As IFeatureWorkspace
         Dim pWorkspaceFactory As IWorkspaceFactory
@@ -236,9 +236,9 @@ Public Class frmImportSHP
         Dim pshpFeatureWorkspace As IFeatureWorkspace
         Dim pshpWorkspaceFactory As IWorkspaceFactory
         Dim strLayerName As String
-        Dim strOriOID As Array
-        Dim hsOriOID As HashSet(Of String)
-        Dim oid As Object
+        Dim strSystemFields As Array
+        Dim hsSystemFields As HashSet(Of String)
+        Dim fieldName As Object
         Dim strShapeFileName As String
         Dim strKey(,) As String
         Dim strFields() As String
@@ -262,7 +262,7 @@ Public Class frmImportSHP
             ERRLOGFlg = False
             ERRLOGFileName = ERRLOGPath & ".\" & Now.ToString("yyyyMMddHHmmss") & "_シェープファイルインポートエラー.txt"
             ' This holds the log file name passed to subMyLogWrite, not a message text.
-            strErrMsg = "シェープファイルインポートエラー.txt"
+            strErrLogName = "シェープファイルインポートエラー.txt"
 
             '一覧にシェープファイルの名前がセットする
             arrImportFileList = basVBCommon.Selection2List(lstImportFileList)
@@ -305,7 +305,7 @@ Public Class frmImportSHP
 
                 If 0 = GetMdb2ListInfo(MASTERMDB, strFields, strWhere, strKey, "") Then
 
-                    subMyLogWrite(strShapeFileName & ".shp は河川ツール対象レイヤーではありません。", strErrMsg, True)
+                    subMyLogWrite(strShapeFileName & ".shp は河川ツール対象レイヤーではありません。", strErrLogName, True)
 
                 Else
 
@@ -318,7 +318,7 @@ Public Class frmImportSHP
                         Case Is = "ダム"
 
                             If strKey(0, 4) = "河川環境" Then
-                                subMyLogWrite(strShapeFileName & ".shp はダム環境情報地図にインポートできません。[データセット名：" & strKey(0, 4) & "]", strErrMsg, True)
+                                subMyLogWrite(strShapeFileName & ".shp はダム環境情報地図にインポートできません。[データセット名：" & strKey(0, 4) & "]", strErrLogName, True)
 
                                 GoTo passed
 
@@ -327,7 +327,7 @@ Public Class frmImportSHP
                         Case Is = "河川"
 
                             If strKey(0, 4) = "ダム環境" Then
-                                subMyLogWrite(strShapeFileName & ".shp は河川環境情報地図にインポートできません。[データセット名：" & strKey(0, 4) & "]", strErrMsg, True)
+                                subMyLogWrite(strShapeFileName & ".shp は河川環境情報地図にインポートできません。[データセット名：" & strKey(0, 4) & "]", strErrLogName, True)
 
                                 GoTo passed
 
@@ -336,7 +336,7 @@ Public Class frmImportSHP
                         Case Else
 
                             If strKey(0, 4) <> "河川図" And strKey(0, 4) <> "流域図" Then
-                                subMyLogWrite(strShapeFileName & ".shp は河川基盤地図にインポートできません。[データセット名：" & strKey(0, 4) & "]", strErrMsg, True)
+                                subMyLogWrite(strShapeFileName & ".shp は河川基盤地図にインポートできません。[データセット名：" & strKey(0, 4) & "]", strErrLogName, True)
 
                                 GoTo passed
 
@@ -352,7 +352,7 @@ Public Class frmImportSHP
 
                         index = srcFeature.Fields.FindField("河川コード")
                         If index < 0 Then
-                            subMyLogWrite(strShapeFileName & ".shp の属性項目「河川コード」が存在しない、あるいは文字化けしています。シェープファイルの文字コードを Shift-JIS にして、河川コードを追加してください。", strErrMsg, True)
+                            subMyLogWrite(strShapeFileName & ".shp の属性項目「河川コード」が存在しない、あるいは文字化けしています。シェープファイルの文字コードを Shift-JIS にして、河川コードを追加してください。", strErrLogName, True)
                             GoTo passed
                         End If
 
@@ -364,7 +364,7 @@ Public Class frmImportSHP
 
                     If 0 = strRiverCode.Length Then
 
-                        subMyLogWrite(strShapeFileName & ".shp は河川ツール対象レイヤーではありません。属性項目「河川コード」が存在しません。", strErrMsg, True)
+                        subMyLogWrite(strShapeFileName & ".shp は河川ツール対象レイヤーではありません。属性項目「河川コード」が存在しません。", strErrLogName, True)
 
                     Else
                         strFields = {"地整都道府県コード", "水系コード"}
@@ -372,7 +372,7 @@ Public Class frmImportSHP
                         strRiverInfo = Nothing
 
                         If 0 = GetMdb2ListInfo(MASTERMDB, strFields, strWhere, strRiverInfo, "") Then
-                            subMyLogWrite(strShapeFileName & ".shp は河川ツール対象レイヤーではありません。該当する水系が存在しません。[河川コード＝" & strRiverCode & "]", strErrMsg, True)
+                            subMyLogWrite(strShapeFileName & ".shp は河川ツール対象レイヤーではありません。該当する水系が存在しません。[河川コード＝" & strRiverCode & "]", strErrLogName, True)
 
                         Else
 
@@ -383,16 +383,16 @@ Public Class frmImportSHP
                             strWhere = "from 水系マスタ Where 地整都道府県コード = " & strRiverInfo(0, 0) & " And 水系コード = " & strRiverInfo(0, 1)
                             strSuikeiInfo = Nothing
                             If 0 = GetMdb2ListInfo(MASTERMDB, strFields, strWhere, strSuikeiInfo, "") Then
-                                subMyLogWrite(strShapeFileName & ".shp は河川ツール対象レイヤーではありません。該当する水系が存在しません。", strErrMsg, True)
+                                subMyLogWrite(strShapeFileName & ".shp は河川ツール対象レイヤーではありません。該当する水系が存在しません。", strErrLogName, True)
                             Else
 
                                 ' These are system fields; the geometry is copied separately
                                 ' through Shape, and ids and lengths are produced by the target
                                 ' class.
-                                strOriOID = {"OBJECTID", "SHAPE", "SHAPE_Leng", "FID"}
-                                hsOriOID = New HashSet(Of String)
-                                For Each oid In strOriOID
-                                    hsOriOID.Add(oid)
+                                strSystemFields = {"OBJECTID", "SHAPE", "SHAPE_Leng", "FID"}
+                                hsSystemFields = New HashSet(Of String)
+                                For Each fieldName In strSystemFields
+                                    hsSystemFields.Add(fieldName)
                                 Next
                                 ' レイヤーがない場合、レイヤーをインポートする
                                 If Nothing Is OBVOZO.ArcGIS.RiverCensus.basArcCommon.fncGetLayerObjct_FC(strKey(0, 3)) Then
@@ -443,7 +443,7 @@ Public Class frmImportSHP
                                         ' HashSet uses its own case-sensitive comparer, not Option
                                         ' Compare Text, so system field names must match in case
                                         ' exactly.
-                                        If hsOriOID.Contains(strFieldName) Then
+                                        If hsSystemFields.Contains(strFieldName) Then
                                             Continue For
                                         End If
 
@@ -452,21 +452,21 @@ Public Class frmImportSHP
                                         ' "0001/01/01" for dates.
                                         Select Case srcFeature.Fields.Field(index).Type
                                             Case esriFieldType.esriFieldTypeDouble
-                                                Dim double1 As Double = 0
-                                                Double.TryParse(srcFeature.Value(index), double1)
-                                                destFeature.Value(a) = double1
+                                                Dim dblValue As Double = 0
+                                                Double.TryParse(srcFeature.Value(index), dblValue)
+                                                destFeature.Value(a) = dblValue
                                             Case esriFieldType.esriFieldTypeInteger
-                                                Dim int1 As Integer = 0
-                                                Integer.TryParse(srcFeature.Value(index), int1)
-                                                destFeature.Value(a) = int1
+                                                Dim intValue As Integer = 0
+                                                Integer.TryParse(srcFeature.Value(index), intValue)
+                                                destFeature.Value(a) = intValue
                                             Case esriFieldType.esriFieldTypeString
                                                 destFeature.Value(a) = srcFeature.Value(index).ToString().Trim()
                                             Case esriFieldType.esriFieldTypeDate
-                                                Dim date1 As DateTime = Nothing
-                                                DateTime.TryParse(srcFeature.Value(index), date1)
+                                                Dim dtValue As DateTime = Nothing
+                                                DateTime.TryParse(srcFeature.Value(index), dtValue)
                                                 ' Dates are written as "yyyy/MM/dd" text into the
                                                 ' target field.
-                                                destFeature.Value(a) = date1.ToString("yyyy/MM/dd")
+                                                destFeature.Value(a) = dtValue.ToString("yyyy/MM/dd")
                                             Case Else
                                                 destFeature.Value(a) = srcFeature.Value(index)
                                         End Select
@@ -494,7 +494,7 @@ Public Class frmImportSHP
                             End If
                         End If
                     End If ' footer strRiverCode.Length = 0
-                End If ' footer GetDbInfo
+                End If ' footer GetMdb2ListInfo
 ' Every rejected file jumps here and the loop goes on with the next selected file.
 passed:
             Next
