@@ -145,7 +145,7 @@ Public Class EditEnd
     Private Sub ClearAllSelectable()
         Dim fname As String
         Dim pDataSet As IDataset
-        Dim pFea As IFeatureLayer
+        Dim pFeaLayer As IFeatureLayer
         Dim pFeaSelection As IFeatureSelection
         Dim pUID As UID = New UID
 
@@ -156,25 +156,25 @@ Public Class EditEnd
             ' The UID limits the enumeration to feature layers. True also searches inside
             ' group layers.
             Dim enmLayer As IEnumLayer = vMap.Layers(pUID, True)
-            Dim pLayer2 As ILayer = Nothing
+            Dim pLayer As ILayer = Nothing
             enmLayer.Reset()
-            pLayer2 = enmLayer.Next()
-            While Not pLayer2 Is Nothing
+            pLayer = enmLayer.Next()
+            While Not pLayer Is Nothing
                 ' A layer that cannot be cast here raises an exception that ends the loop, so
                 ' later layers keep their selectability and selection.
-                pDataSet = pLayer2
+                pDataSet = pLayer
                 fname = UCase(pDataSet.BrowseName)
                 '全レイヤを選択可にする
-                pFea = pLayer2
-                pFea.Selectable = True
+                pFeaLayer = pLayer
+                pFeaLayer.Selectable = True
 
                 '全レイヤの選択をクリアする
-                pFeaSelection = pFea
+                pFeaSelection = pFeaLayer
                 pFeaSelection.Clear()
                 ' Notifies listeners of this layer's cleared selection.
                 pFeaSelection.SelectionChanged()
 
-                pLayer2 = enmLayer.Next()
+                pLayer = enmLayer.Next()
 
             End While
             ClearSelectionRedraw(EditLayerName)

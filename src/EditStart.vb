@@ -190,7 +190,6 @@ Public Class EditStart
             If pEditor Is Nothing Then Exit Sub
 
 
-            Dim pEditSketch As IEditSketch = CType(pEditor, IEditSketch)
             Dim pEditProperties As IEditProperties4 = CType(pEditor, IEditProperties4)
             ' ClassicSnapping False makes the snapping environment set below take effect.
             ' SnapToSketch also allows snapping to the sketch being drawn.
