@@ -2,7 +2,7 @@ Imports ESRI.ArcGIS.Carto
 Imports ESRI.ArcGIS.Geodatabase
 Imports ESRI.ArcGIS.Geometry
 
-''' <summary>J1 新規作成 (issue 5): the CreateGDB command and frmCreateGDB; GetGDBPath's branches.</summary>
+''' <summary>新規作成: the CreateGDB command and frmCreateGDB; GetGDBPath's branches.</summary>
 Public Class CreateGDBTests
     Inherits HostTest
 

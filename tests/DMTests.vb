@@ -1,6 +1,6 @@
 ''' <summary>
-''' DM files (issues 7, 9): the readers on good and bad files; インポート (J3 mesh folders, J4 kankyo.ctl,
-''' J5 新規レイヤー追加) through frmImportGDB; エクスポート (J7) through frmExportGDB and the export→import round trip.
+''' DM files: the readers on good and bad files; インポート (mesh folders, kankyo.ctl,
+''' 新規レイヤー追加) through frmImportGDB; エクスポート through frmExportGDB and the export→import round trip.
 ''' </summary>
 Public Class DMTests
     Inherits HostTest

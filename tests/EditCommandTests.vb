@@ -5,7 +5,7 @@ Imports ESRI.ArcGIS.Geodatabase
 Imports ESRI.ArcGIS.Geometry
 
 ''' <summary>
-''' J12, J16–J18 (issue 13): 点作成・アーク作成, アーク方向表示/非表示/反転, アーク結合/分割, 属性データ編集, 無属性図形チェック,
+''' 点作成・アーク作成, アーク方向表示/非表示/反転, アーク結合/分割, 属性データ編集, 無属性図形チェック,
 ''' each run by MapPointEdit on 河川中心線 arcs drawn with アーク作成 and the host's line tool.
 ''' </summary>
 Public Class EditCommandTests

@@ -4,7 +4,7 @@ Imports ESRI.ArcGIS.Editor
 Imports ESRI.ArcGIS.esriSystem
 Imports ESRI.ArcGIS.Geometry
 
-''' <summary>J9–J11 編集開始・編集の保存・編集終了 (issue 10): the session, the edit-layer window, MapPointEdit, KasenExt.</summary>
+''' <summary>編集開始・編集の保存・編集終了: the session, the edit-layer window, MapPointEdit, KasenExt.</summary>
 Public Class EditSessionTests
     Inherits HostTest
 

@@ -1,5 +1,5 @@
 
-''' <summary>J6 シェープファイルのインポート (issue 8): the ImportSHP command and frmImportSHP.</summary>
+''' <summary>シェープファイルのインポート: the ImportSHP command and frmImportSHP.</summary>
 Public Class ImportSHPTests
     Inherits HostTest
 

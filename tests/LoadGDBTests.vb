@@ -1,6 +1,6 @@
 Imports ESRI.ArcGIS.Geometry
 
-''' <summary>J2 ジオデータベース読み込み (issue 6): frmCreateGDB's load mode.</summary>
+''' <summary>ジオデータベース読み込み: frmCreateGDB's load mode.</summary>
 Public Class LoadGDBTests
     Inherits HostTest
 

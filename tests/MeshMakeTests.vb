@@ -2,7 +2,7 @@ Imports ESRI.ArcGIS.Carto
 Imports ESRI.ArcGIS.Geodatabase
 Imports ESRI.ArcGIS.Geometry
 
-''' <summary>J13 メッシュ作成 (issue 11): MapPointEdit on ２次メッシュ (frmMeshmake), ３次メッシュ and R_SOHAN_MSH (frmSplitInput).</summary>
+''' <summary>メッシュ作成: MapPointEdit on ２次メッシュ (frmMeshmake), ３次メッシュ and R_SOHAN_MSH (frmSplitInput).</summary>
 Public Class MeshMakeTests
     Inherits HostTest
 

@@ -4,7 +4,7 @@ Imports ESRI.ArcGIS.esriSystem
 Imports ESRI.ArcGIS.Geodatabase
 Imports ESRI.ArcGIS.Geometry
 
-''' <summary>J14, J15, J18 ポリゴン定義・一括ポリゴン定義・ポリゴン編集・ポリゴンチェック (issue 12), run by MapPointEdit.</summary>
+''' <summary>ポリゴン定義・一括ポリゴン定義・ポリゴン編集・ポリゴンチェック, run by MapPointEdit.</summary>
 Public Class PolygonEditTests
     Inherits HostTest
 

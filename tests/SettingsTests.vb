@@ -1,4 +1,4 @@
-''' <summary>J8 動作設定 (issue 4): the ConverterSetting command and frmIniSetting; cIni against an ini file.</summary>
+''' <summary>動作設定: the ConverterSetting command and frmIniSetting; cIni against an ini file.</summary>
 Public Class SettingsTests
     Inherits HostTest
 
