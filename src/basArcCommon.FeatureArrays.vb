@@ -641,7 +641,7 @@ Partial Module basArcCommon
                     pLabelEngineLayerProps.BasicOverposterLayerProperties.BufferRatio = 5
                     pLabelEngineLayerProps.BasicOverposterLayerProperties.LineLabelPlacementPriorities = pLineLabelPlacementPriorities
                     pLabelEngineLayerProps.BasicOverposterLayerProperties.LineLabelPosition = pLineLabelPosition
-                    pLabelEngineLayerProps.BasicOverposterLayerProperties.NumLabelsOption = 2
+                    pLabelEngineLayerProps.BasicOverposterLayerProperties.NumLabelsOption = esriBasicNumLabelsOption.esriOneLabelPerShape
                     ' The label text is each feature's Arrow_Id value. With IsExpressionSimple set
                     ' below, it is read as a plain field reference.
                     pLabelEngineLayerProps.Expression = "[Arrow_Id]"

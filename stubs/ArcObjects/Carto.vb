@@ -16,9 +16,9 @@ Namespace ESRI.ArcGIS.Carto
         esriViewGeoSelection = 4
     End Enum
 
-    ''' <summary>The add-in assigns the number 2 (one label per part).</summary>
+    ''' <summary>Duplicate label options; the add-in sets one label per shape.</summary>
     Public Enum esriBasicNumLabelsOption
-        esriOneLabelPerPart = 2
+        esriOneLabelPerShape = 2
     End Enum
 
     Public Interface ILayer
