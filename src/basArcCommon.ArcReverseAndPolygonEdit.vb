@@ -25,7 +25,7 @@ Partial Module basArcCommon
     Private Function fncArcRev(ByVal psFeatureName As String) As Boolean
         Try
             Using pCom As New ComReleaser
-                Dim bArrowErr As Boolean
+                Dim bArrowNotSet As Boolean
                 Dim pPolyline As IPointCollection
                 Dim lpCnt As Long
 
@@ -96,7 +96,7 @@ Partial Module basArcCommon
                             pIF.Shape = pLine
                             ' The arrow is set on the feature after the reversed shape is assigned
                             ' and before Store, so both changes go into one store.
-                            bArrowErr = fncArrowSet(pIF)          '矢印方向を設定
+                            bArrowNotSet = fncArrowSet(pIF)       '矢印方向を設定
 
                             pIF.Store()
                             pPolyline = Nothing

@@ -318,12 +318,12 @@ Partial Module basArcCommon
         ' shared end point is copied from both pieces, so every join appears twice in the output.
         ' Returns False once every piece is used, and True when a pass finds no piece that
         ' continues the chain.
-        Dim bStartShared As Boolean                     '既読フラグ（追加不要時はT）
+        Dim bStartShared As Boolean                     '始点が他のピースの端点と一致すればTRUE
         Dim bArcChgFlag As Boolean                  '既読フラグ（アークの向きを変更なしで連結が完了した時にTRUE]）
-        Dim bEndShared As Boolean           'アークの向きを変更する必要が有ればTRUEがセットされる
+        Dim bEndShared As Boolean           '終点が他のピースの端点と一致すればTRUE
         Dim bRes As Boolean
         Dim lFindPos As Long                        '最小値/最大値のある位置
-        Dim lOutPos As Long                    '開始位置
+        Dim lOutPos As Long                    'tOutPntに最後に書いた位置
         Dim lHeadToPos As Long                      '終了位置
         Dim lHeadCnt As Long                        'ArcFromのカウンタ
         Dim lHeadCnt2 As Long                       'ArcToのカウンタ

@@ -10,7 +10,7 @@ Imports ESRI.ArcGIS.CatalogUI
 Imports ESRI.ArcGIS.DataSourcesFile
 Imports ESRI.ArcGIS.SystemUI
 Imports ESRI.ArcGIS.Geodatabase
-Imports ESRI.ArcGIS.geometry
+Imports ESRI.ArcGIS.Geometry
 Imports ESRI.ArcGIS.esriSystem
 
 

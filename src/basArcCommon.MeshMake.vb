@@ -26,7 +26,7 @@ Partial Module basArcCommon
     ''' </summary>
     Public Function Mesh2_Make() As Boolean
 #Region "2次メッシュ作成"
-        Dim iCode As Long
+        Dim iMesh As Long
         Dim lMeshIdFld As Long
         Dim pFeaLay As IFeatureLayer
         Dim pFeaClass As IFeatureClass
@@ -71,14 +71,14 @@ Partial Module basArcCommon
             Try
 
 #Region "２分の１地域メッシュの作成"
-                For iCode = 0 To UBound(sMeshCds)
+                For iMesh = 0 To UBound(sMeshCds)
                     ' Each code splits into two latitude digits, two longitude digits, one row
                     ' digit and one column digit. A non-numeric part makes the conversion throw,
                     ' and the outer Catch turns that into a True return.
-                    dMinY = Left(sMeshCds(iCode), 2)
-                    dMinX = Mid(sMeshCds(iCode), 3, 2)
-                    nor = Mid(sMeshCds(iCode), 5, 1)
-                    east = Right(sMeshCds(iCode), 1)
+                    dMinY = Left(sMeshCds(iMesh), 2)
+                    dMinX = Mid(sMeshCds(iMesh), 3, 2)
+                    nor = Mid(sMeshCds(iMesh), 5, 1)
+                    east = Right(sMeshCds(iMesh), 1)
 
                     ' The five points run top-left, top-right, bottom-right, bottom-left and back
                     ' to top-left, closing the ring clockwise.
@@ -107,7 +107,7 @@ Partial Module basArcCommon
                     pFea.Shape = pNewPointColl
                     ' FindField gives -1 when the field is missing; the shape is still stored,
                     ' just without an ID.
-                    If lMeshIdFld >= 0 Then pFea.Value(lMeshIdFld) = sMeshCds(iCode)
+                    If lMeshIdFld >= 0 Then pFea.Value(lMeshIdFld) = sMeshCds(iMesh)
                     Call subSetFeatureID(pFea, 0)
                     pFea.Store()
                 Next
